@@ -1,0 +1,164 @@
+Namespace WinForms
+
+    Public Class GunaElipse : Inherits System.ComponentModel.Component
+
+        Private Declare Function CreateRoundRectRgn Lib "Gdi32.dll" (ByVal x1 As Integer, ByVal y1 As Integer, ByVal x2 As Integer, ByVal y2 As Integer, ByVal x3 As Integer, ByVal y3 As Integer) As IntPtr
+        Private Sub DropAnimation(ByVal f As Form, ByVal n As Integer)
+            Try
+                f.FormBorderStyle = FormBorderStyle.None
+                ' The region is fixed to the size at this moment, so it must be rebuilt after
+                ' every resize.
+                f.Region = Region.FromHrgn(CreateRoundRectRgn(0, 0, f.Width, f.Height, n, n))
+            Catch ex As Exception
+            End Try
+        End Sub
+        Private Sub DropAnimation(ByVal f As Control, ByVal n As Integer)
+            Try
+                f.Region = Region.FromHrgn(CreateRoundRectRgn(0, 0, f.Width, f.Height, n, n))
+            Catch ex As Exception
+            End Try
+        End Sub
+
+        ''' <summary>
+        ''' Raised after the region has been reapplied for the new size.
+        ''' </summary>
+        Public Event TargetControlResized As EventHandler
+
+        Public Sub New()
+            InitializeComponent()
+            If TargetControl Is Nothing Then
+                TargetControl = HostContainer
+            End If
+        End Sub
+
+        Public Sub ApplyElipse()
+            Try
+                If _targetControl IsNot Nothing Then
+                    ' CreateRoundRectRgn takes the corner ellipse's width and height, so the
+                    ' radius is turned into a diameter: Radius 4 gives 9.
+                    DropAnimation(_targetControl, Radius * 2 + 1)
+                End If
+            Catch ex As Exception
+            End Try
+        End Sub
+        Public Sub ApplyElipse(ByVal Radius As Integer)
+            If _targetControl IsNot Nothing Then
+                DropAnimation(_targetControl, Radius)
+            End If
+        End Sub
+        Public Sub ApplyElipse(ByVal control As Windows.Forms.Control)
+            If control IsNot Nothing Then
+                DropAnimation(control, Radius)
+            End If
+        End Sub
+        Public Sub ApplyElipse(ByVal control As Windows.Forms.Control, ByVal Radius As Integer)
+            If control IsNot Nothing Then
+                DropAnimation(control, Radius)
+            End If
+        End Sub
+
+        Private Sub TargetControl_Resize(ByVal sender As Object, ByVal e As System.EventArgs)
+            ' Reapplies the region because the previous one keeps the old size.
+            DropAnimation(_targetControl, Radius)
+            RaiseEvent TargetControlResized(sender, e)
+        End Sub
+
+        Protected Overrides Sub Dispose(disposing As Boolean)
+            If disposing Then
+                If components IsNot Nothing Then
+                    components.Dispose()
+                End If
+            End If
+            MyBase.Dispose(disposing)
+        End Sub
+
+        Private components As System.ComponentModel.IContainer
+        Private Sub InitializeComponent()
+            Me.components = New System.ComponentModel.Container()
+            Me.applyTimer = New System.Windows.Forms.Timer(Me.components)
+            Me.applyTimer.Enabled = True
+            Me.applyTimer.Interval = 5
+            AddHandler Me.applyTimer.Tick, New Global.System.EventHandler(AddressOf Me.ApplyTimer_Tick)
+        End Sub
+        Private _radius As Int32 = 4
+        Private applyTimer As System.Windows.Forms.Timer
+        Private Sub ApplyTimer_Tick(sender As Object, ByVal e As System.EventArgs)
+            Try
+                ' Stopped first so the Resize handler is attached only once; the short delay lets
+                ' the designer set Site and TargetControl before the first run.
+                applyTimer.Stop()
+                If _targetControl IsNot Nothing Then
+                    AddHandler _targetControl.Resize, AddressOf TargetControl_Resize
+                Else
+                    ' With no target set, the form found through Site is rounded.
+                    _targetControl = HostContainer
+                    AddHandler _targetControl.Resize, AddressOf TargetControl_Resize
+                End If
+                If _targetControl.GetType Is GetType(Form) Then
+                    CType(_targetControl, Form).FormBorderStyle = FormBorderStyle.None
+                End If
+                ApplyElipse()
+            Catch ex As Exception
+                ' After a failure the timer is discarded, so nothing is retried.
+                applyTimer.Dispose()
+            End Try
+        End Sub
+
+        Private _targetControl As Windows.Forms.Control
+        Private _hostContainer As ContainerControl
+
+        <System.ComponentModel.DefaultValue(4)>
+        Public Property Radius As Integer
+            Get
+                Return _radius
+            End Get
+            Set(value As Int32)
+                _radius = value
+                ApplyElipse()
+            End Set
+        End Property
+
+        Private Property HostContainer As ContainerControl
+            Get
+                Return _hostContainer
+            End Get
+            Set(value As ContainerControl)
+                _hostContainer = value
+                ApplyElipse()
+            End Set
+        End Property
+
+        Public Overrides Property Site As ComponentModel.ISite
+            Get
+                Return MyBase.Site
+            End Get
+            Set(value As ComponentModel.ISite)
+                MyBase.Site = value
+                If value Is Nothing Then
+                Else
+                    ' The designer host is only available when sited by a designer; its root
+                    ' component is the form or user control being designed.
+                    Dim s As ComponentModel.Design.IDesignerHost = TryCast(value.GetService(GetType(ComponentModel.Design.IDesignerHost)), ComponentModel.Design.IDesignerHost)
+                    If s IsNot Nothing Then
+                        Dim root As ComponentModel.IComponent = s.RootComponent
+                        If TypeOf root Is System.Windows.Forms.ContainerControl Then
+                            HostContainer = TryCast(root, ContainerControl)
+                        End If
+                    End If
+                End If
+            End Set
+        End Property
+
+        Public Property TargetControl As Control
+            Get
+                Return _targetControl
+            End Get
+            Set(value As Control)
+                ' Setting this does not attach a Resize handler; only the timer tick does.
+                _targetControl = value
+            End Set
+        End Property
+
+    End Class
+
+End Namespace
