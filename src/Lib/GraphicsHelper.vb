@@ -142,6 +142,32 @@ Public Class GraphicsHelper
         Return Drawing.Color.FromArgb(alpha, red, green, blue)
     End Function
 
+    ''' <summary>
+    ''' The colour percent of the way from fromColor to toColor, each channel (alpha too) moved
+    ''' linearly: 0 gives fromColor and 100 gives toColor. Percent is held within 0 to 100.
+    ''' </summary>
+    Public Shared Function GetColorScale(ByVal percent As Integer, ByVal fromColor As Color, ByVal toColor As Color) As Color
+        Dim p As Double = Math.Max(0, Math.Min(100, percent)) / 100.0
+        Return Color.FromArgb(CInt(fromColor.A + (CInt(toColor.A) - fromColor.A) * p),
+                              CInt(fromColor.R + (CInt(toColor.R) - fromColor.R) * p),
+                              CInt(fromColor.G + (CInt(toColor.G) - fromColor.G) * p),
+                              CInt(fromColor.B + (CInt(toColor.B) - fromColor.B) * p))
+    End Function
+
+    ''' <summary>
+    ''' Reads a "#rrggbb" colour.
+    ''' </summary>
+    Public Shared Function ColorFromHex(ByVal hex As String) As Color
+        Return Color.FromArgb(Convert.ToInt32(hex.TrimStart("#"c), 16) Or &HFF000000)
+    End Function
+
+    ''' <summary>
+    ''' The library's primary accent colour.
+    ''' </summary>
+    Public Shared Function GetMainColor() As Color
+        Return PaintHelper.AccentColors.PrimaryAccent
+    End Function
+
 #End Region
 
 #Region "Effects Methods"

@@ -138,6 +138,23 @@ Partial Friend Class PaintHelper
     End Sub
 
     ''' <summary>
+    ''' Draws source into bounds in grey tones mixed with tint, the look of a disabled image: half
+    ''' grey, half tint, or all tint when fullTint is True. Transparency is kept.
+    ''' </summary>
+    Friend Shared Sub DrawTintedImage(ByVal g As Graphics, ByVal source As Image, ByVal bounds As Rectangle, ByVal tint As Color, ByVal fullTint As Boolean)
+        Dim k As Single = If(fullTint, 1.0F, 0.5F)
+        Dim grey As Single = 1.0F - k
+        If threadImageAttributes Is Nothing Then threadImageAttributes = New ImageAttributes()
+        threadImageAttributes.SetColorMatrix(New ColorMatrix(New Single()() {
+            New Single() {0.3F * grey, 0.3F * grey, 0.3F * grey, 0, 0},
+            New Single() {0.59F * grey, 0.59F * grey, 0.59F * grey, 0, 0},
+            New Single() {0.11F * grey, 0.11F * grey, 0.11F * grey, 0, 0},
+            New Single() {0, 0, 0, 1, 0},
+            New Single() {tint.R / 255.0F * k, tint.G / 255.0F * k, tint.B / 255.0F * k, 0, 1}}))
+        g.DrawImage(source, bounds, 0, 0, source.Width, source.Height, GraphicsUnit.Pixel, threadImageAttributes)
+    End Sub
+
+    ''' <summary>
     ''' Only pixels that exactly match oldColor, alpha included, are replaced. The whole source, in
     ''' pixels, is scaled into destination.
     ''' </summary>

@@ -596,7 +596,7 @@ Namespace WinForms
             Dim progress As Double = AnimationManager.GetProgress(i)
             Dim p As Point = AnimationManager.GetSource(i)
             ' The first argument falls from 101 at progress 0 to 1 at progress 1.
-            Using shaderClr As Brush = New SolidBrush(Blend.ColorBlending(CInt(101 - (progress * 100)), OnPressedColor))
+            Using shaderClr As Brush = New SolidBrush(Color.FromArgb(CInt(101 - (progress * 100)), OnPressedColor))
                 ' The ripple diameter is progress × Width × 2, centred on the press point. With
                 ' Width 160 and progress 0.25 the diameter is 80, so the ellipse starts 40 px left
                 ' of and above the press.

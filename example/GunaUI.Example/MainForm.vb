@@ -1,0 +1,109 @@
+Namespace Example
+    Public Module Program
+        Public Sub Main()
+            Application.EnableVisualStyles()
+            Application.Run(New MainForm())
+        End Sub
+    End Module
+
+    ''' <summary>
+    ''' One control of each kind of the library, each in a captioned cell, so a person can use it.
+    ''' </summary>
+    Public Class MainForm
+        Inherits Form
+
+        Private ReadOnly cells As New FlowLayoutPanel With {.Dock = DockStyle.Fill, .AutoScroll = True}
+        Private ReadOnly status As New Label With {.Dock = DockStyle.Bottom, .Height = 20, .Text = "Ready"}
+
+        ''' <summary>
+        ''' Adds the control under a caption.
+        ''' </summary>
+        Private Sub Add(caption As String, ParamArray controls As Control())
+            Dim cell As New FlowLayoutPanel With {.FlowDirection = FlowDirection.TopDown, .AutoSize = True, .WrapContents = False, .Margin = New Padding(6)}
+            cell.Controls.Add(New Label With {.Text = caption, .AutoSize = True})
+            cell.Controls.AddRange(controls)
+            cells.Controls.Add(cell)
+        End Sub
+
+        Private Sub Say(text As String)
+            status.Text = text
+        End Sub
+
+        ''' <summary>
+        ''' A small picture for the image controls: a filled circle in the colour.
+        ''' </summary>
+        Private Shared Function Dot(c As Color, Optional size As Integer = 32) As Bitmap
+            Dim b As New Bitmap(size, size)
+            Using g = Graphics.FromImage(b), br As New SolidBrush(c)
+                g.FillEllipse(br, 2, 2, size - 4, size - 4)
+            End Using
+            Return b
+        End Function
+
+        Public Sub New()
+            Text = "Library example"
+            ClientSize = New Size(1000, 720)
+            Controls.Add(cells)
+            Controls.Add(status)
+
+            ' Toggles and choices
+            Dim sw As New GunaSwitch()
+            AddHandler sw.CheckedChanged, Sub() Say("GunaSwitch: " & sw.Checked)
+            Dim ws As New GunaWinSwitch()
+            AddHandler ws.CheckedChanged, Sub() Say("GunaWinSwitch: " & ws.Checked)
+            Dim gs As New GunaGoogleSwitch()
+            AddHandler gs.CheckedChanged, Sub() Say("GunaGoogleSwitch: " & gs.Checked)
+            Add("Switches", sw, ws, gs)
+            Dim mc As New GunaMediumCheckBox()
+            AddHandler mc.CheckedChanged, Sub() Say("GunaMediumCheckBox: " & mc.Checked)
+            Dim ic As New GunaImageCheckBox With {.ImageCheckedOn = Dot(Color.SeaGreen), .ImageCheckedOff = Dot(Color.IndianRed), .Size = New Size(36, 36), .ImageSize = New Size(32, 32)}
+            AddHandler ic.CheckedChanged, Sub() Say("GunaImageCheckBox: " & ic.Checked)
+            Add("Check boxes", mc, ic)
+
+            ' Buttons
+            Dim ib As New GunaImageButton With {.Image = Dot(Color.SteelBlue), .OnHoverImage = Dot(Color.Orange), .Size = New Size(40, 40), .ImageSize = New Size(32, 32)}
+            AddHandler ib.Click, Sub() Say("GunaImageButton clicked")
+            Add("Image button", ib)
+
+            ' Input
+            Dim tb As New GunaTextBox With {.Text = "Type here"}
+            AddHandler tb.TextChanged, Sub() Say("GunaTextBox: " & tb.Text)
+            Dim pw As New GunaTextBox With {.PasswordChar = "*"c, .Text = "secret"}
+            Add("Text boxes", tb, pw)
+            Dim nu As New GunaNumeric()
+            AddHandler nu.ValueChanged, Sub() Say("GunaNumeric: " & nu.Value)
+            Add("Numeric", nu)
+            Dim tr As New GunaTrackBar()
+            AddHandler tr.ValueChanged, Sub() Say("GunaTrackBar: " & tr.Value)
+            Dim vt As New GunaVTrackBar With {.Size = New Size(23, 100)}
+            AddHandler vt.ValueChanged, Sub() Say("GunaVTrackBar: " & vt.Value)
+            Add("Track bars", tr, vt)
+            Dim hs As New GunaHScrollBar()
+            AddHandler hs.ValueChanged, Sub() Say("GunaHScrollBar: " & hs.Value)
+            Add("Scroll bar", hs)
+
+            ' Display
+            Dim pb As New GunaProgressBar With {.Value = 60}
+            Dim pm As New GunaProgressBar With {.Style = ProgressBarStyle.Marquee}
+            Dim vp As New GunaVProgressBar With {.Value = 40}
+            AddHandler tr.ValueChanged, Sub() pb.Value = tr.Value
+            Add("Progress bars", pb, pm, vp)
+            Add("Label and separator", New GunaLabel With {.Text = "GunaLabel", .AutoSize = True}, New GunaSeparator With {.LineColor = Color.SteelBlue})
+            Add("Picture boxes", New GunaPictureBox With {.Image = Dot(Color.Goldenrod, 80), .Radius = 12, .BaseColor = Color.LightGray}, New GunaTransfarantPictureBox With {.Image = Dot(Color.Purple, 60), .Size = New Size(60, 60)})
+
+            ' Containers
+            Add("Panels", New GunaPanel With {.Size = New Size(80, 40), .BackColor = Color.LightSteelBlue},
+                New GunaLinePanel With {.Size = New Size(80, 40), .LineColor = Color.Red, .LineLeft = 3},
+                New GunaGradientPanel With {.Size = New Size(80, 40)},
+                New GunaGradient2Panel With {.Size = New Size(80, 40), .Radius = 8})
+            Add("Group box", New GunaGroupBox With {.Text = "GunaGroupBox", .Size = New Size(160, 80)})
+
+            ' Components and helpers
+            Dim ms As New GunaMouseStateHelper With {.Size = New Size(80, 40), .BackColor = Color.Linen}
+            AddHandler ms.MouseStateChanged, Sub(s, st) Say("GunaMouseStateHelper: " & st.ToString())
+            Add("Mouse state", ms)
+            Dim rc As New GunaImageReplaceColor With {.Image = Dot(Color.Black, 32), .NewColor = Color.Crimson, .OldColor = Color.Black}
+            Add("Image replace colour", New PictureBox With {.Image = rc.Value, .Size = New Size(32, 32)})
+        End Sub
+    End Class
+End Namespace
