@@ -64,12 +64,19 @@ Namespace Example
             Dim ib As New GunaImageButton With {.Image = Dot(Color.SteelBlue), .OnHoverImage = Dot(Color.Orange), .Size = New Size(40, 40), .ImageSize = New Size(32, 32)}
             AddHandler ib.Click, Sub() Say("GunaImageButton clicked")
             Add("Image button", ib)
+            Dim cb As New GunaCircleButton With {.Text = "Circle", .Animated = True, .Size = New Size(70, 70)}
+            AddHandler cb.Click, Sub() Say("GunaCircleButton clicked")
+            Dim gcb As New GunaGradientCircleButton With {.Text = "Gradient", .Animated = True, .Size = New Size(70, 70)}
+            AddHandler gcb.Click, Sub() Say("GunaGradientCircleButton clicked")
+            Add("Circle buttons", cb, gcb)
 
             ' Input
             Dim tb As New GunaTextBox With {.Text = "Type here"}
             AddHandler tb.TextChanged, Sub() Say("GunaTextBox: " & tb.Text)
             Dim pw As New GunaTextBox With {.PasswordChar = "*"c, .Text = "secret"}
             Add("Text boxes", tb, pw)
+            Dim lt As New GunaLineTextBox With {.Animated = True, .Text = "Line text box"}
+            Add("Line text box", lt, New GunaLinkLabel With {.Text = "GunaLinkLabel", .AutoSize = True})
             Dim nu As New GunaNumeric()
             AddHandler nu.ValueChanged, Sub() Say("GunaNumeric: " & nu.Value)
             Add("Numeric", nu)

@@ -430,6 +430,7 @@ Namespace WinForms
                 Else
                     _AnimationSpeed_x = value
                 End If
+                If manager IsNot Nothing Then manager.Increment = _AnimationSpeed_x
             End Set
         End Property
         Dim _AnimationHoverSpeed As Single = 0.07
@@ -444,6 +445,7 @@ Namespace WinForms
                 Else
                     _AnimationHoverSpeed = value
                 End If
+                If hoverManager IsNot Nothing Then hoverManager.Increment = _AnimationHoverSpeed
             End Set
         End Property
         Protected Overrides Sub OnPaintBackground(e As PaintEventArgs)

@@ -446,6 +446,7 @@ Namespace WinForms
                 Else
                     flatSpeed = value
                 End If
+                If AnimationMngr IsNot Nothing Then AnimationMngr.Increment = flatSpeed
             End Set
         End Property
 
@@ -463,6 +464,7 @@ Namespace WinForms
                 Else
                     flatSpeedHv = value
                 End If
+                If SwitchAnimationMngr IsNot Nothing Then SwitchAnimationMngr.Increment = flatSpeedHv
             End Set
         End Property
 

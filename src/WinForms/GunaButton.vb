@@ -306,6 +306,7 @@ Namespace WinForms
             Else
                 _AnimationSpeed = value
             End If
+            If _AnimationManager IsNot Nothing Then _AnimationManager.Increment = _AnimationSpeed
         End Set
     End Property
 
@@ -321,6 +322,7 @@ Namespace WinForms
             Else
                 _AnimationHoverSpeed = value
             End If
+            If _OnHoverAnimationManager IsNot Nothing Then _OnHoverAnimationManager.Increment = _AnimationHoverSpeed
         End Set
     End Property
 

@@ -245,6 +245,7 @@ Namespace WinForms
                 Else
                     _animationSpeed = Value
                 End If
+                If AnimationManager IsNot Nothing Then AnimationManager.Increment = _animationSpeed
             End Set
         End Property
 
@@ -259,6 +260,7 @@ Namespace WinForms
                 Else
                     _animationHoverSpeed = Value
                 End If
+                If HoverAnimationManager IsNot Nothing Then HoverAnimationManager.Increment = _animationHoverSpeed
             End Set
         End Property
 

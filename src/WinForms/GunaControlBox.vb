@@ -226,10 +226,12 @@ Namespace WinForms
                 ' become 1.0.
                 If value <= 0.0F OrElse value > 10.0F Then
                     _animationSpeed = 1.0F
+                    If animator IsNot Nothing Then animator.Increment = _animationSpeed
                     Return
                 End If
 
                 _animationSpeed = value
+                If animator IsNot Nothing Then animator.Increment = _animationSpeed
             End Set
         End Property
 
@@ -243,10 +245,12 @@ Namespace WinForms
             Set(value As Single)
                 If value <= 0.0F OrElse value > 10.0F Then
                     _animationHoverSpeed = 1.0F
+                    If hoverAnimator IsNot Nothing Then hoverAnimator.Increment = _animationHoverSpeed
                     Return
                 End If
 
                 _animationHoverSpeed = value
+                If hoverAnimator IsNot Nothing Then hoverAnimator.Increment = _animationHoverSpeed
             End Set
         End Property
 

@@ -221,6 +221,7 @@ Public Class GunaDateTimePicker
             Else
                 _animationSpeed = value
             End If
+            If _animationManager IsNot Nothing Then _animationManager.Increment = _animationSpeed
         End Set
     End Property
 
@@ -238,6 +239,7 @@ Public Class GunaDateTimePicker
             Else
                 _animationHoverSpeed = value
             End If
+            If _hoverAnimationManager IsNot Nothing Then _hoverAnimationManager.Increment = _animationHoverSpeed
         End Set
     End Property
 

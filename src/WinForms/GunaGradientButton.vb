@@ -357,6 +357,7 @@ Namespace WinForms
                 Else
                     _animationSpeed = value
                 End If
+                If _animationManager IsNot Nothing Then _animationManager.Increment = _animationSpeed
             End Set
         End Property
 
@@ -372,6 +373,7 @@ Namespace WinForms
                 Else
                     _animationHoverSpeed = value
                 End If
+                If _onHoverAnimationManager IsNot Nothing Then _onHoverAnimationManager.Increment = _animationHoverSpeed
             End Set
         End Property
 

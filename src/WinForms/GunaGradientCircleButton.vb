@@ -360,6 +360,7 @@ Namespace WinForms
                 Else
                     _animationspeed = v
                 End If
+                If _animationColorManager IsNot Nothing Then _animationColorManager.Increment = _animationspeed
             End Set
         End Property
 
@@ -375,6 +376,7 @@ Namespace WinForms
                 Else
                     _animationhoverspeed = v
                 End If
+                If _animationHoverManager IsNot Nothing Then _animationHoverManager.Increment = _animationhoverspeed
             End Set
         End Property
 

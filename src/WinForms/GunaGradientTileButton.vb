@@ -325,6 +325,7 @@ Public Class GunaGradientTileButton
             Else
                 _animationSpeed = value
             End If
+            If basecoloranimationmanager IsNot Nothing Then basecoloranimationmanager.Increment = _animationSpeed
         End Set
         Get
             Return _animationSpeed
@@ -339,6 +340,7 @@ Public Class GunaGradientTileButton
             Else
                 _onHoverAnimationSpeed = value
             End If
+            If _onHoverAnimationManager IsNot Nothing Then _onHoverAnimationManager.Increment = _onHoverAnimationSpeed
         End Set
         Get
             Return _onHoverAnimationSpeed

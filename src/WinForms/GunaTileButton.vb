@@ -313,6 +313,7 @@ Public Class GunaTileButton
             Else
                 m_AnimationSpeed = value
             End If
+            If m_AnimationManager IsNot Nothing Then m_AnimationManager.Increment = m_AnimationSpeed
         End Set
     End Property
     ''' <summary>
@@ -329,6 +330,7 @@ Public Class GunaTileButton
             Else
                 m_AnimationHoverSpeed = value
             End If
+            If m_OnHoverAnimationManager IsNot Nothing Then m_OnHoverAnimationManager.Increment = m_AnimationHoverSpeed
         End Set
     End Property
     ''' <summary>
