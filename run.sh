@@ -5,7 +5,7 @@ set -euo pipefail
 cd "$(dirname "$0")"
 
 need=()
-for p in mono-devel libmono-system-windows-forms4.0-cil libgdiplus xvfb gcc; do
+for p in mono-devel libmono-system-windows-forms4.0-cil libgdiplus xvfb openbox gcc; do
     dpkg -s "$p" >/dev/null 2>&1 || need+=("$p")
 done
 if [ ${#need[@]} -gt 0 ]; then
@@ -20,7 +20,7 @@ test)
     dotnet build tests/GunaUI.Tests -nologo -v q
     packages=$(dotnet nuget locals global-packages --list | sed 's/^[^:]*: *//')
     set +e
-    xvfb-run -a mono "$packages/xunit.runner.console/2.9.3/tools/net48/xunit.console.exe" \
+    xvfb-run -a sh -c 'openbox >/dev/null 2>&1 & sleep 1; exec mono "$@"' sh "$packages/xunit.runner.console/2.9.3/tools/net48/xunit.console.exe" \
         tests/GunaUI.Tests/bin/Debug/net48/GunaUI.Tests.dll -noshadow | tee /tmp/gunaui-tests.log
     rc=${PIPESTATUS[0]}
     set -e
@@ -32,7 +32,7 @@ test)
 example)
     dotnet build example/GunaUI.Example -nologo -v q
     exe=example/GunaUI.Example/bin/Debug/net48/GunaUI.Example.exe
-    if [ -n "${DISPLAY:-}" ]; then mono "$exe"; else xvfb-run -a -s "-screen 0 1280x900x24" mono "$exe"; fi
+    if [ -n "${DISPLAY:-}" ]; then mono "$exe"; else xvfb-run -a -s "-screen 0 1280x900x24" sh -c 'openbox & exec mono "$0"' "$exe"; fi
     ;;
 *)
     echo "usage: $0 test|example" >&2; exit 2

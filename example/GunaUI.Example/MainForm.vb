@@ -45,6 +45,11 @@ Namespace Example
             ClientSize = New Size(1000, 720)
             Controls.Add(cells)
             Controls.Add(status)
+            Dim bar As New Panel With {.Dock = DockStyle.Top, .Height = 29, .BackColor = Color.FromArgb(100, 88, 255)}
+            For Each t In {FormControlBoxType.CloseBox, FormControlBoxType.MaximizeBox, FormControlBoxType.MinimizeBox}
+                bar.Controls.Add(New GunaControlBox With {.ControlBoxType = t, .Dock = DockStyle.Right, .Animated = True, .BackColor = bar.BackColor, .OnHoverBackColor = Color.FromArgb(151, 143, 255)})
+            Next
+            Controls.Add(bar)
 
             ' Toggles and choices
             Dim sw As New GunaSwitch()
@@ -64,6 +69,16 @@ Namespace Example
             Dim ib As New GunaImageButton With {.Image = Dot(Color.SteelBlue), .OnHoverImage = Dot(Color.Orange), .Size = New Size(40, 40), .ImageSize = New Size(32, 32)}
             AddHandler ib.Click, Sub() Say("GunaImageButton clicked")
             Add("Image button", ib)
+            Dim bt As New GunaButton With {.Text = "GunaButton", .Animated = True, .Radius = 6, .Size = New Size(140, 40)}
+            AddHandler bt.Click, Sub() Say("GunaButton clicked")
+            Dim gb As New GunaGradientButton With {.Text = "Gradient", .Animated = True, .Size = New Size(140, 40)}
+            AddHandler gb.Click, Sub() Say("GunaGradientButton clicked")
+            Add("Buttons", bt, gb)
+            Dim tl As New GunaTileButton With {.Text = "Tile", .Animated = True, .Size = New Size(90, 90)}
+            AddHandler tl.Click, Sub() Say("GunaTileButton clicked")
+            Dim gtl As New GunaGradientTileButton With {.Text = "Gradient tile", .Animated = True, .Size = New Size(90, 90)}
+            AddHandler gtl.Click, Sub() Say("GunaGradientTileButton clicked")
+            Add("Tile buttons", tl, gtl)
             Dim cb As New GunaCircleButton With {.Text = "Circle", .Animated = True, .Size = New Size(70, 70)}
             AddHandler cb.Click, Sub() Say("GunaCircleButton clicked")
             Dim gcb As New GunaGradientCircleButton With {.Text = "Gradient", .Animated = True, .Size = New Size(70, 70)}
@@ -80,6 +95,13 @@ Namespace Example
             Dim nu As New GunaNumeric()
             AddHandler nu.ValueChanged, Sub() Say("GunaNumeric: " & nu.Value)
             Add("Numeric", nu)
+            Dim cbx As New GunaComboBox With {.Width = 160}
+            cbx.Items.AddRange({"First", "Second", "Third"})
+            AddHandler cbx.SelectedIndexChanged, Sub() Say("GunaComboBox: " & cbx.SelectedIndex)
+            Add("Combo box", cbx)
+            Dim dp As New GunaDateTimePicker With {.Width = 200}
+            AddHandler dp.ValueChanged, Sub() Say("GunaDateTimePicker: " & dp.Value.ToShortDateString())
+            Add("Date picker", dp)
             Dim tr As New GunaTrackBar()
             AddHandler tr.ValueChanged, Sub() Say("GunaTrackBar: " & tr.Value)
             Dim vt As New GunaVTrackBar With {.Size = New Size(23, 100)}
@@ -96,6 +118,17 @@ Namespace Example
             AddHandler tr.ValueChanged, Sub() pb.Value = tr.Value
             Add("Progress bars", pb, pm, vp)
             Add("Label and separator", New GunaLabel With {.Text = "GunaLabel", .AutoSize = True}, New GunaSeparator With {.LineColor = Color.SteelBlue})
+            Add("Circle progress", New GunaWinCircleProgressIndicator With {.ProgressColor = Color.MediumVioletRed, .Margin = New Padding(3)})
+            Dim grid As New GunaDataGridView With {.Size = New Size(260, 120)}
+            grid.Columns.Add("Name", "Name")
+            grid.Columns.Add("Value", "Value")
+            For i = 1 To 20
+                grid.Rows.Add("Row " & i, i * 10)
+            Next
+            Dim themes As New ComboBox With {.DropDownStyle = ComboBoxStyle.DropDownList, .Width = 160}
+            themes.Items.AddRange([Enum].GetNames(GetType(GunaDataGridViewPresetThemes)))
+            AddHandler themes.SelectedIndexChanged, Sub() grid.Theme = CType([Enum].Parse(GetType(GunaDataGridViewPresetThemes), CStr(themes.SelectedItem)), GunaDataGridViewPresetThemes)
+            Add("Data grid (pick a theme)", themes, grid)
             Add("Picture boxes", New GunaPictureBox With {.Image = Dot(Color.Goldenrod, 80), .Radius = 12, .BaseColor = Color.LightGray}, New GunaTransfarantPictureBox With {.Image = Dot(Color.Purple, 60), .Size = New Size(60, 60)})
 
             ' Containers

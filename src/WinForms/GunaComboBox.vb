@@ -54,6 +54,9 @@ Namespace WinForms
 
             ForeColor = Color.FromArgb(17, 44, 78)
             DoubleBuffered = True
+            ' The list style that CreateHandle forces, set first: Mono gives an editable combo box
+            ' an inner text box that refuses the transparent colour below.
+            DropDownStyle = Windows.Forms.ComboBoxStyle.DropDownList
             BackColor = Color.Transparent
             m_BaseColor = C.White
             m_OnHoverItemBaseColor = PaintHelper.AccentColors.PrimaryAccent

@@ -122,9 +122,9 @@ Namespace WinForms
             _default_6 = ImageResizer(
             ColorOverlay(Resources2.Image006, DefaultForeColor, Me._brushColor), Width, Height)
             _default_7 = ImageResizer(
-            ColorOverlay(Resources2.Image008, DefaultForeColor, Me._brushColor), Width, Height)
-            _default_8 = ImageResizer(
             ColorOverlay(Resources2.Image007, DefaultForeColor, Me._brushColor), Width, Height)
+            _default_8 = ImageResizer(
+            ColorOverlay(Resources2.Image008, DefaultForeColor, Me._brushColor), Width, Height)
 
             ' Shows the next frame at once rather than waiting for the first tick.
             changeImage()

@@ -17,7 +17,7 @@ Public Class ButtonTests
             If rippleCount IsNot Nothing Then Assert.Equal(1, rippleCount())
             Assert.True(UI.WaitFor(Function() Not UI.Near(px(), baseColor, 3)), "ripple " & px().ToString())
             Assert.True(UI.WaitFor(Function() UI.Near(px(), baseColor, 3)), "ripple ends " & px().ToString())
-            If rippleCount IsNot Nothing Then Assert.Equal(0, rippleCount())
+            If rippleCount IsNot Nothing Then Assert.True(UI.WaitFor(Function() rippleCount() = 0))
         End Using
     End Sub
 
@@ -31,5 +31,54 @@ Public Class ButtonTests
     Public Sub GunaGradientCircleButton_HoverFadesAndRippleEnds()
         HoverFadesAndRippleEnds(New GunaGradientCircleButton With {.Animated = True, .Text = "", .Image = Nothing, .BaseColor1 = Color.Blue, .BaseColor2 = Color.Blue, .OnHoverBaseColor1 = Color.Red, .OnHoverBaseColor2 = Color.Red},
                                 New Point(60, 30), Color.Blue, Color.Red)
+    End Sub
+    <Fact>
+    Public Sub GunaButton_DefaultImageHoverFadeRippleAndSpeedSetLater()
+        Dim b As New GunaButton With {.Animated = True, .Text = "", .BaseColor = Color.Blue, .OnHoverBaseColor = Color.Red, .Size = New Size(160, 42)}
+        ' The default profile glyph is drawn white at the image's place on the left.
+        Assert.True(UI.Count(UI.Snap(b), Color.White) > 20)
+        b.AnimationHoverSpeed = 0.5F
+        Assert.Equal(0.5, b.OnHoverAnimationManager.Increment, 5)
+        HoverFadesAndRippleEnds(b, New Point(120, 20), Color.Blue, Color.Red, Function() b.AnimationManager.GetAnimationCount())
+    End Sub
+
+    <Fact>
+    Public Sub GunaGradientButton_HoverFadesAndRippleEnds()
+        Dim b As New GunaGradientButton With {.Animated = True, .Text = "", .Image = Nothing, .BaseColor1 = Color.Blue, .BaseColor2 = Color.Blue, .OnHoverBaseColor1 = Color.Red, .OnHoverBaseColor2 = Color.Red}
+        HoverFadesAndRippleEnds(b, New Point(60, 20), Color.Blue, Color.Red, Function() b.AnimationManager.GetAnimationCount())
+    End Sub
+
+    <Fact>
+    Public Sub GunaTileButton_DefaultImageHoverFadeAndRipple()
+        Dim b As New GunaTileButton With {.Animated = True, .Text = "", .BaseColor = Color.Blue, .OnHoverBaseColor = Color.Red, .Size = New Size(100, 100)}
+        Assert.True(UI.Count(UI.Snap(b), Color.White) > 200)
+        HoverFadesAndRippleEnds(b, New Point(5, 90), Color.Blue, Color.Red, Function() b.AnimationManager.GetAnimationCount())
+    End Sub
+
+    <Fact>
+    Public Sub GunaGradientTileButton_HoverFadesAndRippleEnds()
+        Dim b As New GunaGradientTileButton With {.Animated = True, .Text = "", .Image = Nothing, .BaseColor1 = Color.Blue, .BaseColor2 = Color.Blue, .OnHoverBaseColor1 = Color.Red, .OnHoverBaseColor2 = Color.Red, .Size = New Size(100, 100)}
+        HoverFadesAndRippleEnds(b, New Point(50, 50), Color.Blue, Color.Red, Function() b.AnimationManager.GetAnimationCount())
+    End Sub
+    <Fact>
+    Public Sub GunaControlBox_IconsInIconColorAndBoxesCloseMaximizeMinimize()
+        Dim close As New GunaControlBox With {.IconColor = Color.Red, .OnHoverIconColor = Color.Lime, .BackColor = Color.Black, .OnHoverBackColor = Color.Black}
+        Dim max As New GunaControlBox With {.ControlBoxType = FormControlBoxType.MaximizeBox, .Left = 50, .IconColor = Color.Red, .BackColor = Color.Black}
+        Dim min As New GunaControlBox With {.ControlBoxType = FormControlBoxType.MinimizeBox, .Left = 100, .IconColor = Color.Red, .BackColor = Color.Black}
+        Using f = UI.Show(close, max, min)
+            Assert.True(UI.Count(UI.Snap(close), Color.Red) >= 16)
+            UI.Enter(close)
+            Assert.Equal(0, UI.Count(UI.Snap(close), Color.Red))
+            Assert.True(UI.Count(UI.Snap(close), Color.Lime) >= 16)
+            ' Mono does not read the maximized state back from the window manager, so the
+            ' maximize is seen by the form filling the screen.
+            UI.Click(max)
+            Assert.True(UI.WaitFor(Function() f.Width >= Screen.PrimaryScreen.Bounds.Width))
+            UI.Click(min)
+            Assert.True(UI.WaitFor(Function() f.WindowState = FormWindowState.Minimized))
+            f.WindowState = FormWindowState.Normal
+            UI.Click(close)
+            Assert.True(f.IsDisposed OrElse Not f.Visible)
+        End Using
     End Sub
 End Class

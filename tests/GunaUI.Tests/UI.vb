@@ -83,6 +83,13 @@ Public Module UI
     Public Function Snap(c As Control) As Bitmap
         Dim b As New Bitmap(c.Width, c.Height)
         c.DrawToBitmap(b, New Rectangle(0, 0, c.Width, c.Height))
+        ' Mono draws the control alone: its children are drawn over it here, as on screen.
+        Using g = Graphics.FromImage(b)
+            For i = c.Controls.Count - 1 To 0 Step -1
+                Dim child = c.Controls(i)
+                If child.Visible AndAlso child.Width > 0 AndAlso child.Height > 0 Then g.DrawImage(Snap(child), child.Location)
+            Next
+        End Using
         Return b
     End Function
 
