@@ -40,9 +40,27 @@ Namespace Example
             Return b
         End Function
 
+        ''' <summary>
+        ''' A small window made borderless by GunaResize, rounded by GunaElipse, dragged by its header
+        ''' (GunaDragControl), sized by a GunaResizeControl grip and shown by GunaAnimateWindow.
+        ''' </summary>
+        Private Sub ShowBorderless()
+            Dim w As New Form With {.Size = New Size(300, 180), .StartPosition = FormStartPosition.CenterParent, .BackColor = Color.White}
+            Dim header As New Panel With {.Dock = DockStyle.Top, .Height = 29, .BackColor = Color.FromArgb(100, 88, 255)}
+            header.Controls.Add(New GunaControlBox With {.Dock = DockStyle.Right, .BackColor = header.BackColor, .OnHoverBackColor = Color.Crimson})
+            w.Controls.Add(header)
+            w.Controls.Add(New GunaResizeControl With {.TargetControl = w, .Location = New Point(278, 158), .ForeColor = Color.Gray})
+            Dim drag As New GunaDragControl With {.TargetControl = header}
+            Dim resize As New GunaResize With {.TargetForm = w}
+            Dim round As New GunaElipse With {.TargetControl = w, .Radius = 8}
+            Dim animate As New GunaAnimateWindow With {.TargetControl = w, .AnimationType = GunaAnimateWindow.AnimateWindowType.AW_BLEND, .Interval = 200}
+            w.Show(Me)
+            animate.Start()
+        End Sub
+
         Public Sub New()
             Text = "Library example"
-            ClientSize = New Size(1000, 720)
+            ClientSize = New Size(1260, 840)
             Controls.Add(cells)
             Controls.Add(status)
             Dim bar As New Panel With {.Dock = DockStyle.Top, .Height = 29, .BackColor = Color.FromArgb(100, 88, 255)}
@@ -50,6 +68,7 @@ Namespace Example
                 bar.Controls.Add(New GunaControlBox With {.ControlBoxType = t, .Dock = DockStyle.Right, .Animated = True, .BackColor = bar.BackColor, .OnHoverBackColor = Color.FromArgb(151, 143, 255)})
             Next
             Controls.Add(bar)
+            Dim dragBar As New GunaDragControl With {.TargetControl = bar}
 
             ' Toggles and choices
             Dim sw As New GunaSwitch()
@@ -139,6 +158,11 @@ Namespace Example
             Add("Group box", New GunaGroupBox With {.Text = "GunaGroupBox", .Size = New Size(160, 80)})
 
             ' Components and helpers
+            Dim rounded As New GunaPanel With {.Size = New Size(80, 50), .BackColor = Color.SteelBlue}
+            Dim el As New GunaElipse With {.TargetControl = rounded, .Radius = 10}
+            Dim openWindow As New Button With {.Text = "Borderless window", .AutoSize = True}
+            AddHandler openWindow.Click, Sub() ShowBorderless()
+            Add("Elipse; drag, resize, animate", rounded, openWindow)
             Dim ms As New GunaMouseStateHelper With {.Size = New Size(80, 40), .BackColor = Color.Linen}
             AddHandler ms.MouseStateChanged, Sub(s, st) Say("GunaMouseStateHelper: " & st.ToString())
             Add("Mouse state", ms)

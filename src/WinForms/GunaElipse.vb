@@ -59,7 +59,7 @@ Namespace WinForms
 
         Private Sub TargetControl_Resize(ByVal sender As Object, ByVal e As System.EventArgs)
             ' Reapplies the region because the previous one keeps the old size.
-            DropAnimation(_targetControl, Radius)
+            DropAnimation(_targetControl, Radius * 2 + 1)
             RaiseEvent TargetControlResized(sender, e)
         End Sub
 
@@ -94,7 +94,7 @@ Namespace WinForms
                     _targetControl = HostContainer
                     AddHandler _targetControl.Resize, AddressOf TargetControl_Resize
                 End If
-                If _targetControl.GetType Is GetType(Form) Then
+                If TypeOf _targetControl Is Form Then
                     CType(_targetControl, Form).FormBorderStyle = FormBorderStyle.None
                 End If
                 ApplyElipse()

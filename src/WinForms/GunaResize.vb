@@ -160,14 +160,14 @@ Namespace WinForms
         Private Sub form_MouseMove(ByVal sender As Object, ByVal e As MouseEventArgs)
             If e.Button = Windows.Forms.MouseButtons.Left Then
                 If sender.WindowState <> FormWindowState.Maximized Then
-                    sender.SendToBack = False
+                    sender.Capture = False
                     ' In a normal window only an edge or corner area sends a message; m(0) is sent
                     ' only while maximized.
                     If prevarea <> 0 Then
                         GunaPanel1.DefWndProc(m(prevarea))
                     End If
                 Else
-                    sender.SendToBack = False
+                    sender.Capture = False
                     GunaPanel1.DefWndProc(m(0))
                 End If
             End If
