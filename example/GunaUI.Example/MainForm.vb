@@ -25,6 +25,16 @@ Namespace Example
             cells.Controls.Add(cell)
         End Sub
 
+        ''' <summary>
+        ''' A box holding a scrollable control and the bar that its scroll helper places beside it.
+        ''' </summary>
+        Private Shared Function Beside(host As Control, bar As GunaVScrollBar) As Panel
+            Dim box As New Panel With {.Size = host.Size, .Margin = New Padding(0, 3, 0, 3)}
+            box.Controls.Add(host)
+            box.Controls.Add(bar)
+            Return box
+        End Function
+
         Private Sub Say(text As String)
             status.Text = text
         End Sub
@@ -128,7 +138,9 @@ Namespace Example
             Add("Track bars", tr, vt)
             Dim hs As New GunaHScrollBar()
             AddHandler hs.ValueChanged, Sub() Say("GunaHScrollBar: " & hs.Value)
-            Add("Scroll bar", hs)
+            Dim vs As New GunaVScrollBar With {.Height = 100}
+            AddHandler vs.ValueChanged, Sub() Say("GunaVScrollBar: " & vs.Value)
+            Add("Scroll bars", hs, vs)
 
             ' Display
             Dim pb As New GunaProgressBar With {.Value = 60}
@@ -147,7 +159,26 @@ Namespace Example
             Dim themes As New ComboBox With {.DropDownStyle = ComboBoxStyle.DropDownList, .Width = 160}
             themes.Items.AddRange([Enum].GetNames(GetType(GunaDataGridViewPresetThemes)))
             AddHandler themes.SelectedIndexChanged, Sub() grid.Theme = CType([Enum].Parse(GetType(GunaDataGridViewPresetThemes), CStr(themes.SelectedItem)), GunaDataGridViewPresetThemes)
-            Add("Data grid (pick a theme)", themes, grid)
+            Dim gridBar As New GunaVScrollBar()
+            Add("Data grid (pick a theme)", themes, Beside(grid, gridBar))
+            Dim scrolled As New Panel With {.Size = New Size(140, 120), .BorderStyle = BorderStyle.FixedSingle}
+            For i = 0 To 9
+                scrolled.Controls.Add(New Label With {.Text = "Panel line " & (i + 1), .Location = New Point(4, i * 30), .AutoSize = True})
+            Next
+            Dim panelBar As New GunaVScrollBar()
+            Dim list As New ListView With {.View = View.Details, .Size = New Size(140, 120)}
+            list.Columns.Add("Item", 110)
+            For i = 1 To 30
+                list.Items.Add("List item " & i)
+            Next
+            Dim listBar As New GunaVScrollBar With {.Width = 18}
+            Add("Panel and list with scroll bars", Beside(scrolled, panelBar), Beside(list, listBar))
+            ' The helpers bind once the hosts are laid out, so their own scroll bars are known.
+            AddHandler Shown, Sub()
+                                  Dim gridHelper As New [Lib].ScrollBar.DataGridViewScrollHelper(grid, gridBar, True)
+                                  Dim panelHelper As New [Lib].ScrollBar.PanelScrollHelper(scrolled, panelBar, True)
+                                  Dim listHelper As New [Lib].ScrollBar.ListViewScrollHelper(list, listBar, True)
+                              End Sub
             Add("Picture boxes", New GunaPictureBox With {.Image = Dot(Color.Goldenrod, 80), .Radius = 12, .BaseColor = Color.LightGray}, New GunaTransfarantPictureBox With {.Image = Dot(Color.Purple, 60), .Size = New Size(60, 60)})
 
             ' Containers

@@ -8,12 +8,18 @@ Namespace WinForms
 Public Class GunaHScrollBar
     Inherits Control
     Public Sub New()
+        Me.New(ScrollOrientation.HorizontalScroll)
+    End Sub
+
+    ''' <summary>
+    ''' Builds the bar for the orientation given (GunaVScrollBar passes the vertical one).
+    ''' </summary>
+    Protected Sub New(ByVal orientation As ScrollOrientation)
         ' SupportsTransparentBackColor must be set before BackColor becomes Transparent below,
         ' because WinForms rejects transparent back colours without it.
         SetStyle(ControlStyles.UserPaint Or ControlStyles.ResizeRedraw Or ControlStyles.Selectable Or ControlStyles.SupportsTransparentBackColor Or ControlStyles.OptimizedDoubleBuffer, True)
-        ' The field defaults to VerticalScroll. This must run before SetupBarVariables so that the
-        ' horizontal layout is built.
-        barOrientation = ScrollOrientation.HorizontalScroll
+        ' This must run before SetupBarVariables so that the layout of this orientation is built.
+        barOrientation = orientation
         Width = 200
         Height = 10
         SetupBarVariables()
@@ -89,7 +95,7 @@ Public Class GunaHScrollBar
         End Get
         Set(value As Integer)
             Scrollbar_Size = value
-            Update()
+            Invalidate()
         End Set
     End Property
 
@@ -264,7 +270,7 @@ Public Class GunaHScrollBar
     Private Sub ThumbHoverTimer_Tick(sender As Object, e As EventArgs)
         ' Clears the wheel highlight one second after the last value change.
         isHovered = False
-        Update()
+        Invalidate()
         hoverTimer.Enabled = False
     End Sub
 
@@ -328,7 +334,7 @@ Public Class GunaHScrollBar
         End Get
         Set(ByVal value As Color)
             _thumbHoverColor = value
-            Update()
+            Invalidate()
         End Set
     End Property
     Public Property ThumbColor As Color
@@ -337,7 +343,7 @@ Public Class GunaHScrollBar
         End Get
         Set(ByVal value As Color)
             _thumbColor = value
-            Update()
+            Invalidate()
         End Set
     End Property
     Public Property ThumbPressedColor As Color
@@ -346,7 +352,7 @@ Public Class GunaHScrollBar
         End Get
         Set(ByVal value As Color)
             _thumbPressedColor = value
-            Update()
+            Invalidate()
         End Set
     End Property
 
@@ -362,7 +368,7 @@ Public Class GunaHScrollBar
             If value > 0 And BackColor = Color.Transparent Then
                 BackColor = Color.Transparent
             End If
-            Update()
+            Invalidate()
         End Set
     End Property
     Public Property ScrollIdleColor As Color
@@ -371,7 +377,7 @@ Public Class GunaHScrollBar
         End Get
         Set(ByVal value As Color)
             _scrollIdleColor = value
-            Update()
+            Invalidate()
         End Set
     End Property
 
@@ -395,7 +401,18 @@ Public Class GunaHScrollBar
         Dim barBrush As New SolidBrush(trackColor)
         Try
             ' A radius of 0 draws plain rectangles with no anti-aliasing.
-            If _thumbRadius <> 0 Then
+            If barOrientation = ScrollOrientation.VerticalScroll Then
+                ' The vertical track is centred horizontally and ends at barEnd.
+                Dim track As New Rectangle(CInt(Width / 2 - Scrollbar_Size / 2), 0, Scrollbar_Size, barEnd)
+                If _thumbRadius <> 0 Then
+                    g.SmoothingMode = SmoothingMode.HighQuality
+                    Dim path = GraphicsHelper.RoundRect(New Rectangle(track.X, 0, track.Width - 1, track.Height - 1), _thumbRadius * 2)
+                    g.FillPath(barBrush, path)
+                    PaintHelper.DrawAlphaPathOutline(g, path, 100, trackColor, 1)
+                Else
+                    g.FillRectangle(barBrush, track)
+                End If
+            ElseIf _thumbRadius <> 0 Then
                 g.SmoothingMode = SmoothingMode.HighQuality
                 ' The track is centred vertically at Height/2 minus half of ScrollbarSize. For
                 ' example, Height 20 and size 10 put it at y = 5. The width and height are reduced
@@ -415,7 +432,16 @@ Public Class GunaHScrollBar
         ' The thumb is painted after the track so that it lies on top.
         Dim thumbBrush As New SolidBrush(barColor)
         Try
-            If _thumbRadius <> 0 Then
+            If barOrientation = ScrollOrientation.VerticalScroll Then
+                Dim thumb As New Rectangle(CInt(Width / 2 - Scrollbar_Size / 2), thumbRect.Y, Scrollbar_Size, thumbRect.Height)
+                If _thumbRadius <> 0 Then
+                    Dim path = GraphicsHelper.RoundRect(New Rectangle(thumb.X, thumb.Y, thumb.Width - 1, thumb.Height - 1), _thumbRadius * 2)
+                    g.FillPath(thumbBrush, path)
+                    PaintHelper.DrawAlphaPathOutline(g, path, 100, barColor, 1)
+                Else
+                    g.FillRectangle(thumbBrush, thumb)
+                End If
+            ElseIf _thumbRadius <> 0 Then
                 Dim path = GraphicsHelper.RoundRect(New Rectangle(thumbRect.X, CInt(Me.Height / 2 - Scrollbar_Size / 2), thumbRect.Width - 1, Scrollbar_Size - 1), _thumbRadius * 2)
                 g.FillPath(thumbBrush, path)
                 PaintHelper.DrawAlphaPathOutline(g, path, 100, barColor, 1)
@@ -431,7 +457,7 @@ Public Class GunaHScrollBar
     End Sub
 
     Protected Overrides Sub OnGotFocus(e As EventArgs)
-        Update()
+        Invalidate()
         MyBase.OnGotFocus(e)
     End Sub
     Protected Overrides Sub OnLostFocus(e As EventArgs)
@@ -439,17 +465,17 @@ Public Class GunaHScrollBar
         ' away.
         isHovered = False
         isPressed = False
-        Update()
+        Invalidate()
         MyBase.OnLostFocus(e)
     End Sub
     Protected Overrides Sub OnEnter(e As EventArgs)
-        Update()
+        Invalidate()
         MyBase.OnEnter(e)
     End Sub
     Protected Overrides Sub OnLeave(e As EventArgs)
         isHovered = False
         isPressed = False
-        Update()
+        Invalidate()
         MyBase.OnLeave(e)
     End Sub
     Protected Overrides Sub OnMouseWheel(e As MouseEventArgs)
@@ -477,7 +503,7 @@ Public Class GunaHScrollBar
     Protected Overrides Sub OnMouseDown(e As MouseEventArgs)
         If e.Button = Windows.Forms.MouseButtons.Left Then
             isPressed = True
-            Update()
+            Invalidate()
         End If
         MyBase.OnMouseDown(e)
         ' Focus is taken so that keys reach ProcessDialogKey and the focused-only hover and
@@ -533,18 +559,18 @@ Public Class GunaHScrollBar
                 downButtonPressed = False
                 StopTimer()
             End If
-            Update()
+            Invalidate()
         End If
     End Sub
 
     Protected Overrides Sub OnMouseEnter(e As EventArgs)
         isHovered = True
-        Update()
+        Invalidate()
         MyBase.OnMouseEnter(e)
     End Sub
     Protected Overrides Sub OnMouseLeave(e As EventArgs)
         isHovered = False
-        Update()
+        Invalidate()
         MyBase.OnMouseLeave(e)
         ' Leaving the control stops auto-repeat paging even while the button is held.
         ContinuesScrollStop()
@@ -557,25 +583,24 @@ Public Class GunaHScrollBar
                 Dim scrollThumbLastPosition As Integer = Me.barValue
                 Dim scrollThumbDragPosition As Integer = If(barOrientation <> ScrollOrientation.VerticalScroll, e.Location.X, e.Location.Y)
 
-                Dim thumbPosition As Integer = CInt(If(barOrientation = ScrollOrientation.VerticalScroll, scrollThumbDragPosition / CDbl(Height) / visibleLength, scrollThumbDragPosition / CDbl(Width) / visibleWidth))
+                Dim thumbPosition As Integer = If(barOrientation = ScrollOrientation.VerticalScroll, visibleLength, visibleWidth)
                 ' Past either end, allowing for the grab offset, the thumb pins to its limit and
                 ' the value becomes exactly Minimum or Maximum.
                 If scrollThumbDragPosition <= thumbTopLimit + thumbMousePosition Then
                     SetupThumbPosition(thumbTopLimit)
                     barValue = Minimum
-                    Update()
+                    Invalidate()
                 ElseIf scrollThumbDragPosition >= thumbBottomLimit + thumbMousePosition Then
                     SetupThumbPosition(thumbBottomLimit)
                     barValue = Maximum
-                    Update()
+                    Invalidate()
                 Else
                     SetupThumbPosition(scrollThumbDragPosition - thumbMousePosition)
                     Dim thumbSizePos, thumbPos As Integer
+                    thumbSizePos = barEnd - thumbPosition
                     If barOrientation = ScrollOrientation.VerticalScroll Then
-                        thumbSizePos = Height - thumbPosition
                         thumbPos = thumbRect.Top
                     Else
-                        thumbSizePos = Width - thumbPosition
                         thumbPos = thumbRect.Left
                     End If
                     Dim thumbPercent As Single = If(thumbSizePos = 0, 0F, thumbPos / CSng(thumbSizePos))
@@ -602,7 +627,7 @@ Public Class GunaHScrollBar
                     Return
                 End If
                 If ClientRectangle.Contains(e.Location) Then
-                    Update()
+                    Invalidate()
                 End If
             End If
         End If
@@ -611,13 +636,13 @@ Public Class GunaHScrollBar
         ' A key press shows the pressed colour until the key is released.
         isHovered = True
         isPressed = True
-        Update()
+        Invalidate()
         MyBase.OnKeyDown(e)
     End Sub
     Protected Overrides Sub OnKeyUp(e As KeyEventArgs)
         isHovered = False
         isPressed = False
-        Update()
+        Invalidate()
         MyBase.OnKeyUp(e)
     End Sub
     Protected Overrides Sub SetBoundsCore(x As Integer, y As Integer, widthValue As Integer, heightValue As Integer, specified As BoundsSpecified)
@@ -677,12 +702,16 @@ Public Class GunaHScrollBar
     End Function
     Protected Overrides Sub OnEnabledChanged(e As EventArgs)
         MyBase.OnEnabledChanged(e)
-        Update()
+        Invalidate()
     End Sub
 
     Private visibleWidth As Integer = 6
     Private visibleLength As Integer
     Private barEnd, thumbBottomLimit, thumbTopLimit As Integer
+    ''' <summary>
+    ''' How far above the bottom the vertical track ends (GunaVScrollBar.OffsetY).
+    ''' </summary>
+    Protected barEndOffset As Integer
     Private barRect As Rectangle
     Private thumbRect As Rectangle
     Private upButtonPressed As Boolean
@@ -693,7 +722,7 @@ Public Class GunaHScrollBar
     Private timerContinuesScroll As New Timer()
     Private isUpdating As Boolean
 
-    Private Sub SetupBarVariables()
+    Protected Sub SetupBarVariables()
         ' Skipped between BeginUpdate and EndUpdate. EndUpdate recomputes the layout once.
         If Not isUpdating Then
 
@@ -705,7 +734,7 @@ Public Class GunaHScrollBar
                 'Thumb Parameters
                 thumbRect = New Rectangle(ClientRectangle.Left, ClientRectangle.Top, visibleWidth, visibleLength)
                 thumbMousePosition = CInt(thumbRect.Height / 2)
-                barEnd = ClientRectangle.Bottom
+                barEnd = ClientRectangle.Bottom - barEndOffset
                 thumbBottomLimit = barEnd - thumbRect.Height
                 thumbTopLimit = ClientRectangle.Top
             Else
@@ -769,17 +798,13 @@ Public Class GunaHScrollBar
         Else
             Dim thumbPixel As Integer
             If barOrientation = ScrollOrientation.VerticalScroll Then
-                thumbPixel = CInt(thumbMousePosition / CDbl(Height) / visibleLength)
+                thumbPixel = visibleLength
             Else
-                thumbPixel = CInt(thumbMousePosition / CDbl(Width) / visibleWidth)
+                thumbPixel = visibleWidth
             End If
 
-            Dim pixelRange As Integer
-            If barOrientation = ScrollOrientation.VerticalScroll Then
-                pixelRange = Height - thumbPixel
-            Else
-                pixelRange = Width - thumbPixel
-            End If
+            ' The thumb's left (top) edge travels over the bar less the thumb's own length.
+            Dim pixelRange As Integer = barEnd - thumbPixel
             Dim totalValues As Integer = (Maximum - Minimum)
             ' A zero range maps to the start instead of dividing by zero.
             Dim thumbPercent As Single = If(totalValues = 0, 0.0F, (CSng(barValue) - CSng(Minimum)) / totalValues)
@@ -807,7 +832,7 @@ Public Class GunaHScrollBar
     Private Function CalculateThumbSize() As Integer
         Dim result As Integer
         Dim barLength As Integer = If(barOrientation = ScrollOrientation.VerticalScroll,
-            Height, Width)
+            Height - barEndOffset, Width)
         If Maximum = 0 OrElse LargeChange = 0 Then
             result = barLength
         Else
@@ -888,7 +913,7 @@ Public Class GunaHScrollBar
         ' raises nothing.
         If lastValue <> barValue Then
             OnScroll(eventType, lastValue, barValue, barOrientation)
-            Update()
+            Invalidate()
             If c_keepTimer Then
                 StartHoldTimer()
             End If
@@ -897,7 +922,7 @@ Public Class GunaHScrollBar
 
     Protected Overrides Sub OnResize(e As EventArgs)
         MyBase.OnResize(e)
-        Update()
+        Invalidate()
     End Sub
 
     Private hoverTimer As Timer

@@ -65,7 +65,7 @@ Namespace [Lib].ScrollBar
                 ' UserDeletedRow fires only for rows the user deletes.
                 AddHandler grid.UserDeletedRow, AddressOf dataGridView_RowsRemoved1
 
-                AddHandler grid.MouseWheel, AddressOf dataGridView_MouseWheel1
+                AddHandler grid.Scroll, AddressOf dataGridView_MouseWheel1
                 AddHandler grid.DataSourceChanged, AddressOf dataGridView_DataSourceChanged
 
                 AddHandler customScrollBar.Scroll, AddressOf vScrollBar_Scroll
@@ -105,16 +105,14 @@ Namespace [Lib].ScrollBar
                         Dim calc As Integer
                         If customScrollBar.Value >= 0 Then
                             If customScrollBar.Value < grid.Rows.Count Then
-                                ' Maps the bar value to a row index. Value 1 gives row 0; value 5
-                                ' gives row 6.
-                                calc = customScrollBar.Value + (If((customScrollBar.Value = 1), -1, 1))
+                                ' The bar value is the row index: value 0 gives row 0.
+                                calc = customScrollBar.Value
 
-                                ' Clamps to the last row. With 10 rows, value 9 gives 10, which
-                                ' becomes 9.
+                                ' Clamps to the last row.
                                 If calc >= grid.Rows.Count Then
                                     calc = grid.Rows.Count - 1
                                 Else
-                                    calc = customScrollBar.Value + (If((customScrollBar.Value = 1), -1, 1))
+                                    calc = customScrollBar.Value
                                 End If
 
                             Else
@@ -186,7 +184,7 @@ Namespace [Lib].ScrollBar
 
                         Dim dataGridColumnCount As Integer = VisibleRowCount()
                         customScrollBar.Maximum = grid.RowCount
-                        customScrollBar.Minimum = 1
+                        customScrollBar.Minimum = 0
                         customScrollBar.SmallChange = 1
                         ' One page is the number of displayed rows minus one, and never less than
                         ' 1. For example, 12 displayed rows give 11.

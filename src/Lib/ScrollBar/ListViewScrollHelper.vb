@@ -117,7 +117,7 @@ Namespace [Lib].ScrollBar
                                 ' Rounds half away from zero, so 8.5 becomes 9 rather than the 8
                                 ' that banker's rounding gives.
                                 Dim itemIndex As Integer = CInt(System.Math.Round(CDbl(scrollbarValue) / CDbl(averageItemHeight), 0, MidpointRounding.AwayFromZero))
-                                Me.ownerListView.TopItem = Me.ownerListView.Items(itemIndex + 1)
+                                Me.ownerListView.TopItem = Me.ownerListView.Items(Math.Min(itemIndex, Me.ownerListView.Items.Count - 1))
                             End If
                         End If
                     End If
