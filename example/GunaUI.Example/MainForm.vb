@@ -71,6 +71,7 @@ Namespace Example
         Public Sub New()
             Text = "Library example"
             ClientSize = New Size(1260, 840)
+            AddHandler Shown, Sub() [Lib].GraphicsHelper.ShadowForm(Me)
             Controls.Add(cells)
             Controls.Add(status)
             Dim bar As New Panel With {.Dock = DockStyle.Top, .Height = 29, .BackColor = Color.FromArgb(100, 88, 255)}
@@ -94,6 +95,18 @@ Namespace Example
             AddHandler ic.CheckedChanged, Sub() Say("GunaImageCheckBox: " & ic.Checked)
             Add("Check boxes", mc, ic)
 
+            Dim radios As New FlowLayoutPanel With {.FlowDirection = FlowDirection.TopDown, .AutoSize = True}
+            For i = 1 To 2
+                Dim r As New GunaRadioButton With {.Text = "Radio " & i, .AutoSize = True}
+                AddHandler r.CheckedChanged, Sub(o, e) If CType(o, GunaRadioButton).Checked Then Say(CType(o, GunaRadioButton).Text & " checked")
+                radios.Controls.Add(r)
+            Next
+            Dim imageRadios As New FlowLayoutPanel With {.AutoSize = True}
+            For Each c In {Color.SeaGreen, Color.DarkOrange}
+                imageRadios.Controls.Add(New GunaImageRadioButton With {.ImageCheckedOn = Dot(c), .ImageCheckedOff = Dot(Color.LightGray), .Size = New Size(36, 36), .ImageSize = New Size(32, 32)})
+            Next
+            Add("Radio buttons", radios, imageRadios)
+
             ' Buttons
             Dim ib As New GunaImageButton With {.Image = Dot(Color.SteelBlue), .OnHoverImage = Dot(Color.Orange), .Size = New Size(40, 40), .ImageSize = New Size(32, 32)}
             AddHandler ib.Click, Sub() Say("GunaImageButton clicked")
@@ -108,6 +121,18 @@ Namespace Example
             Dim gtl As New GunaGradientTileButton With {.Text = "Gradient tile", .Animated = True, .Size = New Size(90, 90)}
             AddHandler gtl.Click, Sub() Say("GunaGradientTileButton clicked")
             Add("Tile buttons", tl, gtl)
+            Dim advenced As New FlowLayoutPanel With {.FlowDirection = FlowDirection.TopDown, .AutoSize = True}
+            For Each t In {"Option A", "Option B"}
+                advenced.Controls.Add(New GunaAdvenceButton With {.Text = t, .ButtonType = AdvenceButtonType.RadioButton, .Animated = True, .Size = New Size(140, 36)})
+            Next
+            Dim toggle As New GunaAdvenceButton With {.Text = "Toggle", .ButtonType = AdvenceButtonType.ToogleButton, .Animated = True, .Size = New Size(140, 36)}
+            AddHandler toggle.CheckedChanged, Sub() Say("GunaAdvenceButton toggle: " & toggle.Checked)
+            advenced.Controls.Add(toggle)
+            Dim advencedTiles As New FlowLayoutPanel With {.AutoSize = True}
+            For Each t In {"Tile A", "Tile B"}
+                advencedTiles.Controls.Add(New GunaAdvenceTileButton With {.Text = t, .ButtonType = AdvenceButtonType.RadioButton, .Animated = True, .Size = New Size(80, 80)})
+            Next
+            Add("Advence buttons (radio, toggle)", advenced, advencedTiles)
             Dim cb As New GunaCircleButton With {.Text = "Circle", .Animated = True, .Size = New Size(70, 70)}
             AddHandler cb.Click, Sub() Say("GunaCircleButton clicked")
             Dim gcb As New GunaGradientCircleButton With {.Text = "Gradient", .Animated = True, .Size = New Size(70, 70)}
@@ -149,6 +174,16 @@ Namespace Example
             AddHandler tr.ValueChanged, Sub() pb.Value = tr.Value
             Add("Progress bars", pb, pm, vp)
             Add("Label and separator", New GunaLabel With {.Text = "GunaLabel", .AutoSize = True}, New GunaSeparator With {.LineColor = Color.SteelBlue})
+            Dim gauge As New GunaGauge With {.Value = 50}
+            AddHandler tr.ValueChanged, Sub() gauge.Value = tr.Value
+            Add("Gauge (follows the track bar)", gauge)
+            Dim menu As New GunaContextMenuStrip()
+            For Each t In {"Cut", "Copy", "Paste"}
+                menu.Items.Add(t, Nothing, Sub(o, e) Say("Menu: " & CType(o, ToolStripItem).Text))
+            Next
+            Dim menuButton As New Button With {.Text = "Open menu", .AutoSize = True, .ContextMenuStrip = menu}
+            AddHandler menuButton.Click, Sub() menu.Show(menuButton, New Point(0, menuButton.Height))
+            Add("Context menu", menuButton)
             Add("Circle progress", New GunaWinCircleProgressIndicator With {.ProgressColor = Color.MediumVioletRed, .Margin = New Padding(3)})
             Dim grid As New GunaDataGridView With {.Size = New Size(260, 120)}
             grid.Columns.Add("Name", "Name")

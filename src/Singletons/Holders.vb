@@ -72,3 +72,14 @@ Namespace Global.Singletons
         Friend Const ArgNameMouseWheelBarPartitions As String = "MouseWheelBarPartitions"
     End Module
 End Namespace
+
+Namespace Global.Singletons
+    Friend NotInheritable Class StaticHolder0722
+        ''' <summary>
+        ''' Makes the renderer paint the strip.
+        ''' </summary>
+        Public Shared Sub AttachRenderer(ByVal strip As ToolStrip, ByVal renderer As ToolStripRenderer)
+            strip.Renderer = renderer
+        End Sub
+    End Class
+End Namespace

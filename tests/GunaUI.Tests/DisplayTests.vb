@@ -44,4 +44,72 @@ Public Class DisplayTests
         End Using
         Assert.Equal([Enum].GetValues(GetType(GunaDataGridViewPresetThemes)).Length, seen.Count)
     End Sub
+    <Fact>
+    Public Sub GunaGauge_ArcSweepsByValueInItsColorStyle()
+        Dim g As New GunaGauge With {.IdleColor = Color.Silver, .MinimumColor = Color.Blue, .MaximumColor = Color.Red, .Thickness = 20, .BackThickness = 20}
+        Dim changes As Integer = 0
+        AddHandler g.ValueChanged, Sub() changes += 1
+        Using f = UI.Show(g)
+            ' Points on the arc's path: near the left end, at the top and near the right end.
+            Dim r As Double = (Math.Min(g.Width - 22, 2 * (g.Height - 22))) / 2 - 1
+            Dim cx As Double = g.Width / 2, cy As Double = 11 + r + 1
+            Dim at = Function(deg As Double) UI.Snap(g).GetPixel(CInt(cx + r * Math.Cos(deg * Math.PI / 180)), CInt(cy + r * Math.Sin(deg * Math.PI / 180)))
+            g.Value = 50
+            Assert.Equal(1, changes)
+            Assert.False(UI.Near(at(190), Color.Silver), at(190).ToString())
+            Assert.True(UI.Near(at(300), Color.Silver), at(300).ToString())
+            g.Value = 100
+            Assert.True(UI.Near(at(350), Color.Red, 40), at(350).ToString())
+            Assert.True(UI.Near(at(190), Color.Blue, 40), at(190).ToString())
+            ' Solid: the one colour between the two at the current percent.
+            g.ColorStyle = ColorStyle.Solid
+            g.Value = 50
+            Assert.True(UI.Near(at(190), Color.FromArgb(128, 0, 128), 3), at(190).ToString())
+            g.Value = 0
+            Assert.True(UI.Near(at(190), Color.Silver), at(190).ToString())
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub GraphicsHelper_ShadowFormFollowsItsForm()
+        Using f = UI.Show()
+            GraphicsHelper.ShadowForm(f)
+            Dim shadow = Application.OpenForms.OfType(Of ShadowForm)().Single()
+            Assert.False(shadow.ShowInTaskbar)
+            Assert.Equal(FormBorderStyle.None, shadow.FormBorderStyle)
+            Assert.True(shadow.Visible)
+            Assert.True(shadow.Bounds.Contains(f.Bounds) AndAlso shadow.Bounds <> f.Bounds)
+            f.Bounds = New Rectangle(50, 60, 300, 200)
+            UI.Pump()
+            Assert.True(shadow.Bounds.Contains(f.Bounds) AndAlso shadow.Width < 330)
+            f.Hide()
+            Assert.False(shadow.Visible)
+            f.Show()
+            Assert.True(shadow.Visible)
+            f.Close()
+            Assert.True(shadow.IsDisposed)
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub GunaContextMenuStrip_OpensPaintedByItsRendererAndItemsClick()
+        Dim m As New GunaContextMenuStrip()
+        Dim clicked As String = Nothing
+        m.Items.Add("First", Nothing, Sub() clicked = "First")
+        m.Items.Add("Second", Nothing, Sub() clicked = "Second")
+        Using f = UI.Show()
+            Assert.IsType(Of GunaToolStripProfessionalRenderer)(m.Renderer)
+            m.Show(f, New Point(10, 10))
+            UI.Pump()
+            Assert.True(m.Visible)
+            m.Items(1).Select()
+            Dim shot = UI.Snap(m)
+            Dim itemBounds = m.Items(1).Bounds
+            Assert.True(UI.Near(shot.GetPixel(itemBounds.Right - 4, itemBounds.Top + 2), Color.FromArgb(100, 88, 255), 3))
+            Assert.True(UI.Near(shot.GetPixel(m.Items(0).Bounds.Right - 4, m.Items(0).Bounds.Top + 2), m.BackColor, 3))
+            m.Items(1).PerformClick()
+            Assert.Equal("Second", clicked)
+            m.Close()
+        End Using
+    End Sub
 End Class
