@@ -54,6 +54,20 @@ Namespace Example
         ''' A small window made borderless by GunaResize, rounded by GunaElipse, dragged by its header
         ''' (GunaDragControl), sized by a GunaResizeControl grip and shown by GunaAnimateWindow.
         ''' </summary>
+        ''' <summary>
+        ''' A modal dialog whose OK and Cancel are library buttons with a DialogResult.
+        ''' </summary>
+        Private Function AskInDialog() As DialogResult
+            Using d As New Form With {.Text = "Dialog", .Size = New Size(320, 140), .StartPosition = FormStartPosition.CenterParent}
+                Dim ok As New GunaButton With {.Text = "OK", .DialogResult = DialogResult.OK, .Location = New Point(20, 40), .Size = New Size(120, 36), .Image = Nothing, .TextAlign = HorizontalAlignment.Center}
+                Dim cancel As New GunaGradientButton With {.Text = "Cancel", .DialogResult = DialogResult.Cancel, .Location = New Point(160, 40), .Size = New Size(120, 36), .Image = Nothing, .TextAlign = HorizontalAlignment.Center}
+                d.Controls.AddRange({ok, cancel})
+                d.AcceptButton = ok
+                d.CancelButton = cancel
+                Return d.ShowDialog(Me)
+            End Using
+        End Function
+
         Private Sub ShowBorderless()
             Dim w As New Form With {.Size = New Size(300, 180), .StartPosition = FormStartPosition.CenterParent, .BackColor = Color.White}
             Dim header As New Panel With {.Dock = DockStyle.Top, .Height = 29, .BackColor = Color.FromArgb(100, 88, 255)}
@@ -101,7 +115,7 @@ Namespace Example
                 AddHandler r.CheckedChanged, Sub(o, e) If CType(o, GunaRadioButton).Checked Then Say(CType(o, GunaRadioButton).Text & " checked")
                 radios.Controls.Add(r)
             Next
-            Dim imageRadios As New FlowLayoutPanel With {.AutoSize = True}
+            Dim imageRadios As New FlowLayoutPanel With {.AutoSize = True, .WrapContents = False}
             For Each c In {Color.SeaGreen, Color.DarkOrange}
                 imageRadios.Controls.Add(New GunaImageRadioButton With {.ImageCheckedOn = Dot(c), .ImageCheckedOff = Dot(Color.LightGray), .Size = New Size(36, 36), .ImageSize = New Size(32, 32)})
             Next
@@ -115,7 +129,9 @@ Namespace Example
             AddHandler bt.Click, Sub() Say("GunaButton clicked")
             Dim gb As New GunaGradientButton With {.Text = "Gradient", .Animated = True, .Size = New Size(140, 40)}
             AddHandler gb.Click, Sub() Say("GunaGradientButton clicked")
-            Add("Buttons", bt, gb)
+            Dim openDialog As New Button With {.Text = "Dialog (DialogResult)", .AutoSize = True}
+            AddHandler openDialog.Click, Sub() Say("Dialog closed with " & AskInDialog().ToString())
+            Add("Buttons", bt, gb, openDialog)
             Dim tl As New GunaTileButton With {.Text = "Tile", .Animated = True, .Size = New Size(90, 90)}
             AddHandler tl.Click, Sub() Say("GunaTileButton clicked")
             Dim gtl As New GunaGradientTileButton With {.Text = "Gradient tile", .Animated = True, .Size = New Size(90, 90)}
@@ -146,7 +162,7 @@ Namespace Example
             Add("Text boxes", tb, pw)
             Dim lt As New GunaLineTextBox With {.Animated = True, .Text = "Line text box"}
             Add("Line text box", lt, New GunaLinkLabel With {.Text = "GunaLinkLabel", .AutoSize = True})
-            Dim nu As New GunaNumeric()
+            Dim nu As New GunaNumeric With {.Width = 120}
             AddHandler nu.ValueChanged, Sub() Say("GunaNumeric: " & nu.Value)
             Add("Numeric", nu)
             Dim cbx As New GunaComboBox With {.Width = 160}

@@ -311,14 +311,14 @@ Partial Friend Class PaintHelper
         g.DrawImage(source, New Rectangle(x, y, imageSize.Width, imageSize.Height))
     End Sub
 
-    Friend Shared Sub DrawCenteredText(ByVal g As Graphics, ByVal text As String, ByVal textFont As Font, ByVal textColor As Color, ByVal bounds As Rectangle, ByVal verticalAlignment As StringAlignment)
+    Friend Shared Sub DrawCenteredText(ByVal g As Graphics, ByVal text As String, ByVal textFont As Font, ByVal textColor As Color, ByVal bounds As Rectangle, ByVal horizontalAlignment As StringAlignment)
 
-        ' NoWrap keeps the text on one line. Horizontal alignment is always centred, and the
-        ' caller picks the vertical alignment.
+        ' NoWrap keeps the text on one line. Vertical alignment is always centred, and the
+        ' caller picks the horizontal alignment.
         Using sf = New StringFormat() With {
                 .FormatFlags = StringFormatFlags.NoWrap,
-                .LineAlignment = verticalAlignment,
-                .Alignment = StringAlignment.Center}
+                .LineAlignment = StringAlignment.Center,
+                .Alignment = horizontalAlignment}
 
             Using brush As SolidBrush = New SolidBrush(textColor)
                 g.DrawString(text, textFont, brush, bounds, sf)

@@ -506,6 +506,8 @@ Namespace WinForms
             If Not _Checked Then
                 Focus()
             End If
+            ' As a form's button does: a DialogResult closes the modal dialog.
+            If DialogResult <> Windows.Forms.DialogResult.None AndAlso FindForm() IsNot Nothing Then FindForm().DialogResult = DialogResult
             MyBase.OnClick(e)
         End Sub
 

@@ -582,6 +582,8 @@ Namespace WinForms
             If Not boolT Then
                 Focus()
             End If
+            ' As a form's button does: a DialogResult closes the modal dialog.
+            If DialogResult <> Windows.Forms.DialogResult.None AndAlso FindForm() IsNot Nothing Then FindForm().DialogResult = DialogResult
             MyBase.OnClick(e)
         End Sub
 

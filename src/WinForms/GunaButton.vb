@@ -516,6 +516,8 @@ Namespace WinForms
     End Sub
 
     Protected Overrides Sub OnClick(e As EventArgs)
+        ' As a form's button does: a DialogResult closes the modal dialog.
+        If DialogResult <> Windows.Forms.DialogResult.None AndAlso FindForm() IsNot Nothing Then FindForm().DialogResult = DialogResult
         MyBase.OnClick(e)
     End Sub
 

@@ -330,6 +330,8 @@ Namespace WinForms
         ''' </summary>
         Protected Overrides Sub OnClick(e As EventArgs)
             Focus()
+            ' As a form's button does: a DialogResult closes the modal dialog.
+            If DialogResult <> Windows.Forms.DialogResult.None AndAlso FindForm() IsNot Nothing Then FindForm().DialogResult = DialogResult
             MyBase.OnClick(e)
         End Sub
 

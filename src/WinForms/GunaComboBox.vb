@@ -360,7 +360,7 @@ Namespace WinForms
             ' Drawn after the text and arrow so the focus border sits on top.
             PaintFocused(graph)
 
-            If Not ContainsFocus Then
+            If Not Enabled Then
                 graph.PixelOffsetMode = PixelOffsetMode.Default
                 If m_Radius = 0 Then
                     PaintHelper.FillBorderRectangle(graph, ClientRectangle)

@@ -152,10 +152,9 @@ Namespace WinForms
         End Property
 
         ''' <summary>
-        ''' Color.Empty until set. The constructor builds the first images while this is still
-        ''' empty.
+        ''' White, as the icon itself, until set; the constructor builds the first images with it.
         ''' </summary>
-        Private _onHoverIconColor As Color = Color.Empty
+        Private _onHoverIconColor As Color = Color.White
 
         Public Property OnHoverIconColor As Color
             Get

@@ -534,11 +534,9 @@ Public Class GunaDateTimePicker
             Return DateTimePicker1.Value
         End Get
         Set(ByVal value As DateTime)
+            ' The inner picker's ValueChanged raises this control's, as for keys and calendar
+            ' picks.
             DateTimePicker1.Value = value
-
-            ' Only assignments through this property raise ValueChanged. Picks made in the
-            ' dropdown reach DateTimePicker1_ValueChanged, which only repaints.
-            RaiseEvent ValueChanged(Me, EventArgs.Empty)
 
             Invalidate()
         End Set
@@ -906,6 +904,7 @@ Public Class GunaDateTimePicker
     End Sub
 
     Private Sub DateTimePicker1_ValueChanged(ByVal sender As Object, ByVal e As EventArgs) Handles DateTimePicker1.ValueChanged
+        RaiseEvent ValueChanged(Me, EventArgs.Empty)
         Invalidate()
     End Sub
 

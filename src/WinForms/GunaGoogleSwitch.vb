@@ -126,9 +126,8 @@ Public Class GunaGoogleSwitch
             Using b As New SolidBrush(If(Checked = True, checked_on_color, checked_off_color))
                 g.FillPath(b, p)
                 g.DrawPath(New Pen(Color.FromArgb(150, If(Checked = True, checked_on_color, checked_off_color)), 1.0F), p)
-                ' In the designer this PaintHelper overlay is skipped, so only the configured
-                ' colours show.
-                If Not Me.DesignMode Then
+                ' The disabled overlay.
+                If Not Me.Enabled Then
                     PaintHelper.FillAndOutlinePath(g, p)
                 End If
             End Using
@@ -140,13 +139,13 @@ Public Class GunaGoogleSwitch
                 g.FillEllipse(New SolidBrush(Color.FromArgb(50, Color.DarkGray)), New Rectangle(W - 14, 0, 17, 18))
                 g.FillEllipse(New SolidBrush(Color.FromArgb(20, Color.DarkGray)), New Rectangle(W - 15, 0, 19, 19))
                 g.FillEllipse(New SolidBrush(FillColor), New Rectangle(W - 14, 0, 17, 17))
-                If Not Me.DesignMode Then g.FillEllipse(New SolidBrush(PaintHelper.BorderColor), New Rectangle(W - 14, 0, 17, 17))
+                If Not Me.Enabled Then g.FillEllipse(New SolidBrush(PaintHelper.BorderColor), New Rectangle(W - 14, 0, 17, 17))
             Else
                 ' The off thumb repeats the same three layers at the left edge, x 0 to 1.
                 g.FillEllipse(New SolidBrush(Color.FromArgb(50, Color.DarkGray)), New Rectangle(1, 0, 17, 18))
                 g.FillEllipse(New SolidBrush(Color.FromArgb(20, Color.DarkGray)), New Rectangle(0, 0, 19, 19))
                 g.FillEllipse(New SolidBrush(FillColor), New Rectangle(1, 0, 17, 17))
-                If Not Me.DesignMode Then g.FillEllipse(New SolidBrush(PaintHelper.BorderColor), New Rectangle(1, 0, 17, 17))
+                If Not Me.Enabled Then g.FillEllipse(New SolidBrush(PaintHelper.BorderColor), New Rectangle(1, 0, 17, 17))
             End If
         End Using
     End Sub

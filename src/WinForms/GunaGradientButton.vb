@@ -536,6 +536,8 @@ Namespace WinForms
         Protected Overrides Sub OnClick(ByVal e As EventArgs)
             ' Taking focus on click lets the focus ring appear after a mouse press.
             Dim resp As Boolean = Focus()
+            ' As a form's button does: a DialogResult closes the modal dialog.
+            If DialogResult <> Windows.Forms.DialogResult.None AndAlso FindForm() IsNot Nothing Then FindForm().DialogResult = DialogResult
             MyBase.OnClick(e)
         End Sub
         Protected Overrides Sub OnGotFocus(ByVal e As EventArgs)

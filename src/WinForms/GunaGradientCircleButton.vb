@@ -426,6 +426,8 @@ Namespace WinForms
         Protected Overrides Sub OnClick(e As EventArgs)
             Dim AutoPerformClick = Me.DesignMode
 
+            ' As a form's button does: a DialogResult closes the modal dialog.
+            If DialogResult <> Windows.Forms.DialogResult.None AndAlso FindForm() IsNot Nothing Then FindForm().DialogResult = DialogResult
             MyBase.OnClick(e)
         End Sub
 
@@ -588,7 +590,7 @@ Namespace WinForms
                 ' Draw order is fill, border, focus ring, then image and text, with the ripple
                 ' last so it covers them.
                 If _animated Then
-                    Using _brush As LinearGradientBrush = New LinearGradientBrush(New Rectangle(ClientRectangle.Right - 1, ClientRectangle.Y, ClientRectangle.Width + 2, ClientRectangle.Height), _firstColor, _secondColor, _gradientmode)
+                    Using _brush As LinearGradientBrush = New LinearGradientBrush(New Rectangle(ClientRectangle.X - 1, ClientRectangle.Y, ClientRectangle.Width + 2, ClientRectangle.Height), _firstColor, _secondColor, _gradientmode)
                         G.FillPath(_brush, _path)
                     End Using
 
@@ -606,7 +608,7 @@ Namespace WinForms
                         End Using
                     End If
                 Else
-                    Using _brush As LinearGradientBrush = New LinearGradientBrush(New Rectangle(ClientRectangle.Right - 1, ClientRectangle.Y, ClientRectangle.Width + 2, ClientRectangle.Height), _firstColor, _secondColor, _gradientmode)
+                    Using _brush As LinearGradientBrush = New LinearGradientBrush(New Rectangle(ClientRectangle.X - 1, ClientRectangle.Y, ClientRectangle.Width + 2, ClientRectangle.Height), _firstColor, _secondColor, _gradientmode)
                         G.FillPath(_brush, _path)
                     End Using
 
@@ -615,7 +617,7 @@ Namespace WinForms
                     DrawBGImageOnAnim(G, _foreColor, If((MouseState = MouseState.HOVER) Or (MouseState = MouseState.DOWN), If((OnHoverImage IsNot Nothing), OnHoverImage, Image), Image))
                 End If
 
-                If Not Me.Focused Then
+                If Not Me.Enabled Then
                     G.FillPath(New SolidBrush(PaintHelper.BorderColor), _path)
                 End If
             End Using

@@ -486,6 +486,8 @@ Public Class GunaGradientTileButton
     ''' </summary>
     Protected Overrides Sub OnClick(e As EventArgs)
         Dim hasFocus As Boolean = Focus()
+        ' As a form's button does: a DialogResult closes the modal dialog.
+        If DialogResult <> Windows.Forms.DialogResult.None AndAlso FindForm() IsNot Nothing Then FindForm().DialogResult = DialogResult
         MyBase.OnClick(e)
     End Sub
 

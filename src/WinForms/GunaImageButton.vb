@@ -55,7 +55,7 @@ Public Class GunaImageButton
         End Get
         Set(value As Size)
             InternalImageSize = value
-            Update()
+            Invalidate()
         End Set
     End Property
 
@@ -66,7 +66,7 @@ Public Class GunaImageButton
         End Get
         Set(value As Image)
             InternalImage = value
-            Update()
+            Invalidate()
         End Set
     End Property
 
@@ -77,7 +77,7 @@ Public Class GunaImageButton
         End Get
         Set(value As Point)
             InternalOnHoverImageOffset = value
-            Update()
+            Invalidate()
         End Set
     End Property
 
@@ -92,7 +92,7 @@ Public Class GunaImageButton
         End Get
         Set(value As Image)
             _hoverImage = value
-            Update()
+            Invalidate()
         End Set
     End Property
 
@@ -104,31 +104,33 @@ Public Class GunaImageButton
     Protected Overrides Sub OnMouseDown(e As MouseEventArgs)
         MyBase.OnMouseDown(e)
         MouseState = MouseState.DOWN
-        Update()
+        Invalidate()
     End Sub
 
     Protected Overrides Sub OnMouseUp(e As MouseEventArgs)
         MyBase.OnMouseUp(e)
         ' After a release the state is HOVER, not OUT.
         MouseState = MouseState.HOVER
-        Update()
+        Invalidate()
     End Sub
 
     Protected Overrides Sub OnMouseEnter(e As EventArgs)
         MyBase.OnMouseEnter(e)
         MouseState = MouseState.HOVER
-        Update()
+        Invalidate()
     End Sub
 
     Protected Overrides Sub OnMouseLeave(e As EventArgs)
         MyBase.OnMouseLeave(e)
         MouseState = MouseState.OUT
-        Update()
+        Invalidate()
     End Sub
 
     Protected Overrides Sub OnClick(e As EventArgs)
         ' Focus comes first, so Space and Enter presses reach OnKeyDown afterwards.
         Focus()
+        ' As a form's button does: a DialogResult closes the modal dialog.
+        If DialogResult <> Windows.Forms.DialogResult.None AndAlso FindForm() IsNot Nothing Then FindForm().DialogResult = DialogResult
         MyBase.OnClick(e)
     End Sub
 
@@ -144,7 +146,7 @@ Public Class GunaImageButton
     End Sub
 
     Protected Overrides Sub OnResize(e As EventArgs)
-        Update()
+        Invalidate()
         MyBase.OnResize(e)
     End Sub
 

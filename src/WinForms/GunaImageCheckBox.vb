@@ -36,7 +36,7 @@ Public Class GunaImageCheckBox
         End Get
         Set(value As Size)
             InternalImageSize = value
-            Update()
+            Invalidate()
         End Set
     End Property
 
@@ -48,7 +48,7 @@ Public Class GunaImageCheckBox
         End Get
         Set(value As Image)
             InternalImageCheckedOff = value
-            Update()
+            Invalidate()
         End Set
     End Property
 
@@ -60,7 +60,7 @@ Public Class GunaImageCheckBox
         End Get
         Set(value As Image)
             InternalImageCheckedOn = value
-            Update()
+            Invalidate()
         End Set
     End Property
 
@@ -73,7 +73,7 @@ Public Class GunaImageCheckBox
         End Get
         Set(value As Boolean)
             InternalChecked = value
-            Update()
+            Invalidate()
             ' Raised on every assignment, even when the value is unchanged. A handler that sets
             ' Checked re-enters this setter.
             RaiseEvent CheckedChanged(Me, EventArgs.Empty)
@@ -81,7 +81,7 @@ Public Class GunaImageCheckBox
     End Property
 
     Protected Overrides Sub OnResize(e As EventArgs)
-        Update()
+        Invalidate()
         MyBase.OnResize(e)
     End Sub
 

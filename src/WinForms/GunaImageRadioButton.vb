@@ -101,10 +101,10 @@ Namespace WinForms
             ' image is Nothing, nothing is drawn.
             Dim img As Image = If(Checked, If(ImageCheckedOn IsNot Nothing, ImageCheckedOn, ImageCheckedOff), ImageCheckedOff)
             If img IsNot Nothing Then
-                If RightToLeft = RightToLeft.Yes Then
-                    g.DrawImage(img, New Rectangle(centerX, centerY, ImageSize.Height, ImageSize.Width))
+                If Enabled Then
+                    g.DrawImage(img, New Rectangle(centerX, centerY, ImageSize.Width, ImageSize.Height))
                 Else
-                    PaintHelper.DrawTintedImage(g, img, centerX, centerY, ImageSize, ForeColor)
+                    PaintHelper.DrawTintedImage(g, img, centerX, centerY, ImageSize, BackColor)
                 End If
             End If
             MyBase.OnPaint(e)

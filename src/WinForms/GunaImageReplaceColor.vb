@@ -18,6 +18,7 @@ Public Class GunaImageReplaceColor
         End Get
         Set(ByVal Value As Color)
             _oldColor = Value
+            Replace()
         End Set
     End Property
 
@@ -39,8 +40,7 @@ Public Class GunaImageReplaceColor
         End Get
         Set(ByVal Value As Color)
             _newColor = Value
-            ' Setting NewColor recomputes Value at once, so assign Image first. Changing OldColor
-            ' or Image does not recompute.
+            ' Setting NewColor, OldColor or Image recomputes Value at once.
             Dim img As Image = Replace()
         End Set
     End Property
@@ -52,6 +52,7 @@ Public Class GunaImageReplaceColor
         End Get
         Set(ByVal Value As Image)
             _img = Value
+            Replace()
         End Set
     End Property
 

@@ -27,6 +27,11 @@ Namespace WinForms
             SetStyle(ControlStyles.SupportsTransparentBackColor, True)
         End Sub
 
+        Protected Overrides Sub OnPaint(e As PaintEventArgs)
+            PaintHelper.ApplyTextRenderingHint(e.Graphics, miTextRenderingHint)
+            MyBase.OnPaint(e)
+        End Sub
+
 
     End Class
 

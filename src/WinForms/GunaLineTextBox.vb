@@ -448,5 +448,10 @@ Namespace WinForms
                 Invalidate()
             End Set
         End Property
+
+        Protected Overrides Sub OnPaint(e As PaintEventArgs)
+            PaintHelper.ApplyTextRenderingHint(e.Graphics, mTextHintRendering)
+            MyBase.OnPaint(e)
+        End Sub
     End Class
 End Namespace

@@ -183,9 +183,9 @@ Public Class GunaMediumCheckBox
             End Using
         End If
 
-        ' The border is painted only at run time. Outside the Radius = 0 branch, rect is the
-        ' rounded path built above.
-        If Not DesignMode Then
+        ' The disabled overlay. Outside the Radius = 0 branch, rect is the rounded path built
+        ' above.
+        If Not Enabled Then
             If Me._radius = 0 Then
                 g.PixelOffsetMode = Drawing2D.PixelOffsetMode.Default
                 Singletons.PaintHelper.FillBorderRectangle(g, Me.ClientRectangle)

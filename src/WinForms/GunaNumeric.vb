@@ -178,6 +178,7 @@ Public Class GunaNumeric
     Protected Overrides Sub OnKeyPress(e As KeyPressEventArgs)
         MyBase.OnKeyPress(e)
 
+        Dim before As Long = num
         Try
 
             If CState Then
@@ -186,11 +187,12 @@ Public Class GunaNumeric
                 ' catch leaves the value unchanged.
                 num = Long.Parse(num & e.KeyChar)
             End If
-            ' Only the upper bound is enforced here, and ValueChanged is not raised for typed
-            ' digits.
+            ' Only the upper bound is enforced here. A typed digit that changes the value raises
+            ' ValueChanged.
             If num > constlong Then
                 num = constlong
             End If
+            If num <> before Then RaiseEvent ValueChanged(Me, EventArgs.Empty)
             Invalidate()
         Catch ex As Exception
         End Try

@@ -132,10 +132,10 @@ Partial Public Class GunaRadioButton
     Private Sub AdjustAuto()
         If AutoSize = True Then
             Dim textSz As SizeF = CreateGraphics().MeasureString(Text, Font)
-            Width = CInt(Math.Max(20.0F, textSz.Width + 2.0F))
-            ' Height is text height plus 26, but never under 20. Text 40 × 15 gives a 42 × 41
-            ' control, and empty text gives a height of 20.
-            Height = CInt(Math.Max(20.0F, If(textSz.Height = 0.0F, 0.0F, textSz.Height + 26.0F)))
+            ' Width is the text width plus 26 for the circle and its gap, height the text height
+            ' plus 2, neither under 20. Text 40 × 15 gives a 66 × 20 control.
+            Width = CInt(Math.Max(20.0F, textSz.Width + 26.0F))
+            Height = CInt(Math.Max(20.0F, If(textSz.Height = 0.0F, 0.0F, textSz.Height + 2.0F)))
         End If
     End Sub
 

@@ -470,6 +470,8 @@ Public Class GunaTileButton
         ' Focus is taken before Click is raised, so the outline shows and handlers see a focused
         ' control. A click still fires if focus is refused.
         Dim _state As Boolean = Focus()
+        ' As a form's button does: a DialogResult closes the modal dialog.
+        If DialogResult <> Windows.Forms.DialogResult.None AndAlso FindForm() IsNot Nothing Then FindForm().DialogResult = DialogResult
         MyBase.OnClick(e)
     End Sub
     Protected Overrides Sub OnGotFocus(e As EventArgs)

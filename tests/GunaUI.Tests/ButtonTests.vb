@@ -81,4 +81,72 @@ Public Class ButtonTests
             Assert.True(f.IsDisposed OrElse Not f.Visible)
         End Using
     End Sub
+    <Fact>
+    Public Sub DialogResult_OfEachButtonClosesTheModalDialog()
+        Dim makers As New List(Of Func(Of IButtonControl)) From {
+            Function() New GunaButton(), Function() New GunaAdvenceButton(), Function() New GunaTileButton(),
+            Function() New GunaAdvenceTileButton(), Function() New GunaGradientButton(), Function() New GunaGradientTileButton(),
+            Function() New GunaCircleButton(), Function() New GunaGradientCircleButton(), Function() New GunaImageButton()}
+        For Each make In makers
+            Dim b = make()
+            b.DialogResult = DialogResult.OK
+            Using d As New Form
+                d.Controls.Add(CType(b, Control))
+                Dim t As New Timer With {.Interval = 50}
+                AddHandler t.Tick, Sub()
+                                       t.Stop()
+                                       UI.Click(CType(b, Control))
+                                   End Sub
+                AddHandler d.Shown, Sub() t.Start()
+                Dim closer As New Timer With {.Interval = 3000}
+                AddHandler closer.Tick, Sub()
+                                            closer.Stop()
+                                            d.Close()
+                                        End Sub
+                closer.Start()
+                Assert.Equal(DialogResult.OK, d.ShowDialog())
+                closer.Stop()
+            End Using
+        Next
+    End Sub
+
+    <Fact>
+    Public Sub GunaGradientCircleButton_GradientRunsAcrossWithoutSeamAndDimsOnlyWhenDisabled()
+        Dim b As New GunaGradientCircleButton With {.Text = "", .Image = Nothing, .BaseColor1 = Color.Blue, .BaseColor2 = Color.Red, .GradientMode = Drawing2D.LinearGradientMode.Horizontal}
+        Using f = UI.Show(b)
+            Dim row = UI.Snap(b)
+            Dim redAt = Function(x As Integer) CInt(row.GetPixel(x, b.Height \ 2).R)
+            Assert.True(redAt(20) < redAt(60) AndAlso redAt(60) < redAt(100), redAt(20) & " " & redAt(60) & " " & redAt(100))
+        End Using
+        ToggleTests.DimmedOnlyWhenDisabled(New GunaGradientCircleButton With {.Text = "", .Image = Nothing, .BaseColor1 = Color.Lime, .BaseColor2 = Color.Lime}, New Point(60, 30), Color.Lime)
+    End Sub
+
+    <Fact>
+    Public Sub GunaControlBox_DefaultHoverKeepsTheIconVisible()
+        Dim box As New GunaControlBox With {.BackColor = Color.Black, .OnHoverBackColor = Color.Black}
+        Using f = UI.Show(box)
+            UI.Enter(box)
+            Assert.True(UI.Count(UI.Snap(box), Color.White) >= 16)
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub GunaGradientButton_SideAlignedTextStaysVerticallyCentred()
+        Dim b As New GunaGradientButton With {.Text = "Text", .Image = Nothing, .TextAlign = HorizontalAlignment.Left, .BaseColor1 = Color.Black, .BaseColor2 = Color.Black, .ForeColor = Color.White, .Size = New Size(160, 60)}
+        Using f = UI.Show(b)
+            Dim shot = UI.Snap(b)
+            Dim top As Integer = -1, bottom As Integer = -1, left As Integer = b.Width
+            For y = 0 To b.Height - 1
+                For x = 0 To b.Width - 1
+                    If shot.GetPixel(x, y).R > 128 Then
+                        If top < 0 Then top = y
+                        bottom = y
+                        left = Math.Min(left, x)
+                    End If
+                Next
+            Next
+            Assert.InRange((top + bottom) \ 2, 24, 36)
+            Assert.True(left < 40, left.ToString())
+        End Using
+    End Sub
 End Class

@@ -112,4 +112,32 @@ Public Class DisplayTests
             m.Close()
         End Using
     End Sub
+    <Fact>
+    Public Sub GunaLabel_AndGunaLinkLabel_PaintWithTheirTextRenderingHint()
+        ' libgdiplus draws all hints alike, so the hint is read from the Graphics the label
+        ' paints its text with.
+        Dim labels As New List(Of Label) From {
+            New GunaLabel With {.Text = "Hint", .TextRenderingHint = DrawingTextRenderingHint.SingleBitPerPixel},
+            New GunaLinkLabel With {.Text = "Hint", .TextRenderingHint = DrawingTextRenderingHint.SingleBitPerPixel}}
+        For Each l In labels
+            Using f = UI.Show(l), b As New Bitmap(l.Width, l.Height), g = Graphics.FromImage(b)
+                l.GetType().GetMethod("OnPaint", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).Invoke(l, {New PaintEventArgs(g, l.ClientRectangle)})
+                Assert.Equal(Drawing.Text.TextRenderingHint.SingleBitPerPixel, g.TextRenderingHint)
+            End Using
+        Next
+    End Sub
+
+    <Fact>
+    Public Sub GunaImageReplaceColor_ValueFollowsImageNewColorAndOldColor()
+        Dim img As New Bitmap(4, 4)
+        Using g = Graphics.FromImage(img)
+            g.Clear(Color.Black)
+        End Using
+        Dim r As New GunaImageReplaceColor With {.Image = img, .NewColor = Color.Red, .OldColor = Color.Black}
+        Assert.Equal(Color.Red.ToArgb(), CType(r.Value, Bitmap).GetPixel(1, 1).ToArgb())
+        r.NewColor = Color.Blue
+        Assert.Equal(Color.Blue.ToArgb(), CType(r.Value, Bitmap).GetPixel(1, 1).ToArgb())
+        r.OldColor = Color.White
+        Assert.Equal(Color.Black.ToArgb(), CType(r.Value, Bitmap).GetPixel(1, 1).ToArgb())
+    End Sub
 End Class

@@ -42,4 +42,53 @@ Public Class InputTests
             End Using
         End Using
     End Sub
+    <Fact>
+    Public Sub GunaComboBox_LooksDisabledOnlyWhenDisabled()
+        ToggleTests.DimmedOnlyWhenDisabled(New GunaComboBox With {.BaseColor = Color.Lime, .Width = 160}, New Point(20, 10), Color.Lime)
+    End Sub
+
+    <Fact>
+    Public Sub GunaDateTimePicker_InnerPickerChangeRaisesValueChangedOnce()
+        Dim d As New GunaDateTimePicker()
+        Dim changes As Integer = 0
+        AddHandler d.ValueChanged, Sub() changes += 1
+        Using f = UI.Show(d)
+            Dim inner = d.Controls.OfType(Of DateTimePicker)().Single()
+            inner.Value = New Date(2020, 5, 6)
+            Assert.Equal(1, changes)
+            Assert.Equal(New Date(2020, 5, 6), d.Value.Date)
+            d.Value = New Date(2021, 1, 2)
+            Assert.Equal(2, changes)
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub GunaNumeric_ButtonsAndTypedDigitsChangeValueWithinRange()
+        Dim n As New GunaNumeric With {.Width = 120, .Maximum = 50}
+        Dim changes As Integer = 0
+        AddHandler n.ValueChanged, Sub() changes += 1
+        Using f = UI.Show(n)
+            UI.Move(n, n.Width - 10, 5)
+            UI.Down(n, n.Width - 10, 5)
+            Assert.Equal(1L, n.Value)
+            UI.Move(n, n.Width - 10, 25)
+            UI.Down(n, n.Width - 10, 25)
+            UI.Down(n, n.Width - 10, 25)
+            Assert.Equal(0L, n.Value)
+            Assert.Equal(2, changes)
+            ' A press on the text turns digit entry on; typing 4 then 7 gives 47, then 470 is held
+            ' at the maximum.
+            UI.Move(n, 10, 10)
+            UI.Down(n, 10, 10)
+            For Each ch In "47"
+                n.GetType().GetMethod("OnKeyPress", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).Invoke(n, {New KeyPressEventArgs(ch)})
+            Next
+            Assert.Equal(47L, n.Value)
+            Assert.Equal(4, changes)
+            n.GetType().GetMethod("OnKeyPress", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).Invoke(n, {New KeyPressEventArgs("0"c)})
+            Assert.Equal(50L, n.Value)
+            n.Value = 80
+            Assert.Equal(50L, n.Value)
+        End Using
+    End Sub
 End Class
