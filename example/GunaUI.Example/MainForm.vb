@@ -159,7 +159,8 @@ Namespace Example
             Dim tb As New GunaTextBox With {.Text = "Type here"}
             AddHandler tb.TextChanged, Sub() Say("GunaTextBox: " & tb.Text)
             Dim pw As New GunaTextBox With {.PasswordChar = "*"c, .Text = "secret"}
-            Add("Text boxes", tb, pw)
+            Dim ml As New GunaTextBox With {.MultiLine = True, .Height = 60, .Text = "Multi" & vbCrLf & "line"}
+            Add("Text boxes", tb, pw, ml)
             Dim lt As New GunaLineTextBox With {.Animated = True, .Text = "Line text box"}
             Add("Line text box", lt, New GunaLinkLabel With {.Text = "GunaLinkLabel", .AutoSize = True})
             Dim nu As New GunaNumeric With {.Width = 120}
@@ -169,7 +170,7 @@ Namespace Example
             cbx.Items.AddRange({"First", "Second", "Third"})
             AddHandler cbx.SelectedIndexChanged, Sub() Say("GunaComboBox: " & cbx.SelectedIndex)
             Add("Combo box", cbx)
-            Dim dp As New GunaDateTimePicker With {.Width = 200}
+            Dim dp As New GunaDateTimePicker With {.Width = 200, .ShowCheckBox = True}
             AddHandler dp.ValueChanged, Sub() Say("GunaDateTimePicker: " & dp.Value.ToShortDateString())
             Add("Date picker", dp)
             Dim tr As New GunaTrackBar()
@@ -184,7 +185,7 @@ Namespace Example
             Add("Scroll bars", hs, vs)
 
             ' Display
-            Dim pb As New GunaProgressBar With {.Value = 60}
+            Dim pb As New GunaProgressBar With {.Value = 60, .ColorStyle = ColorStyle.Solid, .ProgressMinColor = Color.SteelBlue, .ProgressMaxColor = Color.Crimson}
             Dim pm As New GunaProgressBar With {.Style = ProgressBarStyle.Marquee}
             Dim vp As New GunaVProgressBar With {.Value = 40}
             AddHandler tr.ValueChanged, Sub() pb.Value = tr.Value
@@ -230,13 +231,18 @@ Namespace Example
                                   Dim panelHelper As New [Lib].ScrollBar.PanelScrollHelper(scrolled, panelBar, True)
                                   Dim listHelper As New [Lib].ScrollBar.ListViewScrollHelper(list, listBar, True)
                               End Sub
-            Add("Picture boxes", New GunaPictureBox With {.Image = Dot(Color.Goldenrod, 80), .Radius = 12, .BaseColor = Color.LightGray}, New GunaTransfarantPictureBox With {.Image = Dot(Color.Purple, 60), .Size = New Size(60, 60)})
+            ' The transparent picture box stands over a striped panel and paints it behind its image, tinted.
+            Dim stripes As New GunaLinePanel With {.Size = New Size(120, 70), .BackColor = Color.LightSkyBlue, .LineColor = Color.Orange, .LineTop = 20, .LineBottom = 20}
+            Dim overlay As New Panel With {.Size = stripes.Size}
+            overlay.Controls.Add(New GunaTransfarantPictureBox With {.Image = Dot(Color.Purple, 40), .Bounds = New Rectangle(30, 5, 60, 60), .BaseColor = Color.Black, .BaseDepth = 60})
+            overlay.Controls.Add(stripes)
+            Add("Picture boxes", New GunaPictureBox With {.Image = Dot(Color.Goldenrod, 80), .Radius = 12, .BaseColor = Color.LightGray}, overlay)
 
             ' Containers
             Add("Panels", New GunaPanel With {.Size = New Size(80, 40), .BackColor = Color.LightSteelBlue},
                 New GunaLinePanel With {.Size = New Size(80, 40), .LineColor = Color.Red, .LineLeft = 3},
                 New GunaGradientPanel With {.Size = New Size(80, 40)},
-                New GunaGradient2Panel With {.Size = New Size(80, 40), .Radius = 8})
+                New GunaGradient2Panel With {.Size = New Size(80, 40), .Radius = 8, .GradientColor1 = Color.MediumSlateBlue, .GradientColor2 = Color.HotPink})
             Add("Group box", New GunaGroupBox With {.Text = "GunaGroupBox", .Size = New Size(160, 80)})
 
             ' Components and helpers
@@ -245,9 +251,13 @@ Namespace Example
             Dim openWindow As New Button With {.Text = "Borderless window", .AutoSize = True}
             AddHandler openWindow.Click, Sub() ShowBorderless()
             Add("Elipse; drag, resize, animate", rounded, openWindow)
-            Dim ms As New GunaMouseStateHelper With {.Size = New Size(80, 40), .BackColor = Color.Linen}
+            ' The helper is a transparent area over a label; the status line shows its mouse state.
+            Dim msArea As New Panel With {.Size = New Size(120, 40)}
+            Dim ms As New GunaMouseStateHelper With {.Size = msArea.Size}
             AddHandler ms.MouseStateChanged, Sub(s, st) Say("GunaMouseStateHelper: " & st.ToString())
-            Add("Mouse state", ms)
+            msArea.Controls.Add(ms)
+            msArea.Controls.Add(New Label With {.Text = "Hover or press here", .Dock = DockStyle.Fill, .BackColor = Color.Linen, .TextAlign = ContentAlignment.MiddleCenter})
+            Add("Mouse state", msArea)
             Dim rc As New GunaImageReplaceColor With {.Image = Dot(Color.Black, 32), .NewColor = Color.Crimson, .OldColor = Color.Black}
             Add("Image replace colour", New PictureBox With {.Image = rc.Value, .Size = New Size(32, 32)})
         End Sub

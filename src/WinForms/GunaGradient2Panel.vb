@@ -79,14 +79,14 @@ Public Class GunaGradient2Panel : Inherits Panel
         If Radius = 0 Then
             ' LinearGradientBrush needs a non-zero width and height, so a zero-height panel makes
             ' this constructor throw.
-            Using grad As New Drawing2D.LinearGradientBrush(New Rectangle(ClientRectangle.Right - 1, ClientRectangle.Y, ClientRectangle.Width + 2, ClientRectangle.Height), mBoundColor1, mBoundColor2, mGradientAngle)
+            Using grad As New Drawing2D.LinearGradientBrush(New Rectangle(ClientRectangle.X - 1, ClientRectangle.Y, ClientRectangle.Width + 2, ClientRectangle.Height), mBoundColor1, mBoundColor2, mGradientAngle)
                 G.FillRectangle(grad, ClientRectangle)
             End Using
         Else
             ' Radius is doubled here, so Radius 5 passes 10.
             mPanelPath = Guna.UI.Lib.GraphicsHelper.RoundRect(New Rectangle(0, 0, Width - 1, Height - 1), Radius * 2)
             G.SmoothingMode = Drawing2D.SmoothingMode.AntiAlias
-            Using grad As New Drawing2D.LinearGradientBrush(New Rectangle(ClientRectangle.Right - 1, ClientRectangle.Y, ClientRectangle.Width + 2, ClientRectangle.Height), mBoundColor1, mBoundColor2, mGradientAngle)
+            Using grad As New Drawing2D.LinearGradientBrush(New Rectangle(ClientRectangle.X - 1, ClientRectangle.Y, ClientRectangle.Width + 2, ClientRectangle.Height), mBoundColor1, mBoundColor2, mGradientAngle)
                 G.FillPath(grad, mPanelPath)
                 ' Reusing the fill brush makes the border colors match the gradient.
                 PaintHelper.DrawGradientRoundedBorder(G, grad, New Rectangle(0, 0, Width, Height), mBorderRadius, 1)

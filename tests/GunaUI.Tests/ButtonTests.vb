@@ -149,4 +149,36 @@ Public Class ButtonTests
             Assert.True(left < 40, left.ToString())
         End Using
     End Sub
+    Private Shared Function Filled(c As Color, Optional size As Integer = 20) As Bitmap
+        Dim b As New Bitmap(size, size)
+        Using g = Graphics.FromImage(b)
+            g.Clear(c)
+        End Using
+        Return b
+    End Function
+
+    <Fact>
+    Public Sub GunaImageButton_HoverShowsOnHoverImageAtItsOffsetClickAndGreyWhenDisabled()
+        Dim b As New GunaImageButton With {.Size = New Size(40, 40), .ImageSize = New Size(20, 20), .Image = Filled(Color.Blue), .OnHoverImage = Filled(Color.Red), .OnHoverImageOffset = New Point(5, 0), .BackColor = Color.White}
+        Dim clicks As Integer = 0, paints As Integer = 0
+        AddHandler b.Click, Sub() clicks += 1
+        AddHandler b.Paint, Sub() paints += 1
+        Using f = UI.Show(b)
+            Assert.True(UI.Near(UI.Snap(b).GetPixel(12, 20), Color.Blue))
+            paints = 0
+            UI.Enter(b)
+            UI.Pump()
+            Assert.True(paints > 0)
+            Dim shot = UI.Snap(b)
+            Assert.True(UI.Near(shot.GetPixel(16, 20), Color.Red))
+            Assert.True(UI.Near(shot.GetPixel(12, 20), Color.White))
+            UI.Click(b)
+            Assert.Equal(1, clicks)
+            UI.Leave(b)
+            b.Enabled = False
+            Dim grey = UI.Snap(b).GetPixel(20, 20)
+            Assert.False(UI.Near(grey, Color.Blue, 40), grey.ToString())
+            Assert.True(Math.Abs(CInt(grey.R) - grey.G) < 40 AndAlso Math.Abs(CInt(grey.G) - grey.B) < 60, grey.ToString())
+        End Using
+    End Sub
 End Class

@@ -140,4 +140,80 @@ Public Class DisplayTests
         r.OldColor = Color.White
         Assert.Equal(Color.Black.ToArgb(), CType(r.Value, Bitmap).GetPixel(1, 1).ToArgb())
     End Sub
+    ''' <summary>
+    ''' Value fills the bar from its start in proportion (clamped to the range, ValueChanged
+    ''' once a set); Solid paints the one colour between the two at the percent; Marquee moves a
+    ''' band of a third.
+    ''' </summary>
+    Private Shared Sub ProgressFills(p As GunaProgressBar, length As Integer, along As Func(Of Bitmap, Integer, Color))
+        p.ProgressMinColor = Color.Blue
+        p.ProgressMaxColor = Color.Red
+        p.IdleColor = Color.White
+        Dim changes As Integer = 0
+        AddHandler p.ValueChanged, Sub() changes += 1
+        Using f = UI.Show(p)
+            p.Value = 150
+            Assert.Equal(100, p.Value)
+            p.Value = 25
+            Assert.Equal(2, changes)
+            Dim shot = UI.Snap(p)
+            Assert.False(UI.Near(along(shot, length \ 5), Color.White), along(shot, length \ 5).ToString())
+            Assert.True(UI.Near(along(shot, length \ 2), Color.White))
+            p.ColorStyle = ColorStyle.Solid
+            Assert.True(UI.Near(along(UI.Snap(p), length \ 10), GraphicsHelper.GetColorScale(25, Color.Blue, Color.Red), 2))
+            p.Style = ProgressBarStyle.Marquee
+            Dim first = UI.Snap(p)
+            Assert.True(UI.WaitFor(Function()
+                                       Dim now = UI.Snap(p)
+                                       Return Enumerable.Range(0, length).Any(Function(i) along(now, i) <> along(first, i))
+                                   End Function))
+            Dim band = Enumerable.Range(0, length).Count(Function(i) Not UI.Near(along(UI.Snap(p), i), Color.White))
+            Assert.InRange(band, length \ 3 - 3, length \ 3 + 3)
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub GunaProgressBar_ValueFillsBlocksAndMarqueeInColorStyle()
+        ProgressFills(New GunaProgressBar(), 200, Function(b, i) b.GetPixel(i, 10))
+    End Sub
+
+    <Fact>
+    Public Sub GunaVProgressBar_FillsUpward()
+        ProgressFills(New GunaVProgressBar(), 200, Function(b, i) b.GetPixel(10, 199 - i))
+    End Sub
+
+    <Fact>
+    Public Sub GunaSeparator_DrawsItsLineInColorAndThickness()
+        Dim s As New GunaSeparator With {.LineColor = Color.Red, .Thickness = 3, .Size = New Size(100, 20)}
+        Using f = UI.Show(s)
+            Assert.Equal(300, UI.Count(UI.Snap(s), Color.Red))
+            s.Thickness = 0
+            Assert.Equal(100, UI.Count(UI.Snap(s), Color.Red))
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub GunaPictureBox_RoundsItsImage()
+        Dim img As New Bitmap(100, 100)
+        Using g = Graphics.FromImage(img)
+            g.Clear(Color.Red)
+        End Using
+        Dim p As New GunaPictureBox With {.Image = img, .Radius = 20, .Size = New Size(100, 100), .SizeMode = PictureBoxSizeMode.StretchImage, .BackColor = Color.White}
+        Using f = UI.Show(p)
+            Dim shot = UI.Snap(p)
+            Assert.True(UI.Near(shot.GetPixel(50, 50), Color.Red))
+            Assert.False(UI.Near(shot.GetPixel(1, 1), Color.Red, 40), shot.GetPixel(1, 1).ToString())
+            Assert.True(UI.Near(shot.GetPixel(50, 1), Color.Red))
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub GunaTransfarantPictureBox_PaintsTheSiblingBehindItTinted()
+        Dim behind As New Panel With {.BackColor = Color.Red, .Size = New Size(100, 100)}
+        Dim p As New GunaTransfarantPictureBox With {.Size = New Size(60, 60), .Location = New Point(20, 20), .BaseColor = Color.Black, .BaseDepth = 128}
+        Using f = UI.Show(p, behind)
+            Dim c = UI.Snap(p).GetPixel(30, 30)
+            Assert.True(UI.Near(c, Color.FromArgb(127, 0, 0), 6), c.ToString())
+        End Using
+    End Sub
 End Class

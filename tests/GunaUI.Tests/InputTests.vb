@@ -91,4 +91,94 @@ Public Class InputTests
             Assert.Equal(50L, n.Value)
         End Using
     End Sub
+    <Fact>
+    Public Sub GunaTextBox_TypingSetsTextWithFocusColoursPasswordAndMultiline()
+        Dim t As New GunaTextBox With {.BaseColor = Color.White, .FocusedBaseColor = Color.Yellow, .BorderColor = Color.Gray, .FocusedBorderColor = Color.Red}
+        Dim changes As Integer = 0
+        AddHandler t.TextChanged, Sub() changes += 1
+        Dim other As New TextBox With {.Top = 100}
+        Using f = UI.Show(t, other)
+            f.Activate()
+            t.Focus()
+            Assert.True(UI.WaitFor(Function() t.Focused))
+            SendKeys.SendWait("abc")
+            UI.Pump()
+            Assert.Equal("abc", t.Text)
+            Assert.True(changes >= 3)
+            Dim shot = UI.Snap(t)
+            Assert.True(UI.Near(shot.GetPixel(1, 1), Color.Red, 3), shot.GetPixel(1, 1).ToString())
+            Assert.True(UI.Near(shot.GetPixel(3, t.Height \ 2), Color.Yellow, 3), shot.GetPixel(3, t.Height \ 2).ToString())
+            other.Focus()
+            Assert.True(UI.WaitFor(Function() Not t.Focused))
+            Assert.True(UI.Near(UI.Snap(t).GetPixel(1, 1), Color.Gray, 3))
+            t.PasswordChar = "*"c
+            Assert.Equal("abc", t.Text)
+            Assert.Equal("*"c, t.Controls.OfType(Of TextBox)().Single().PasswordChar)
+            t.MultiLine = True
+            t.Height = 80
+            Assert.True(t.Controls.OfType(Of TextBox)().Single().Height > 50)
+        End Using
+    End Sub
+
+    ''' <summary>
+    ''' Clicks, drags, keys and the wheel move a track bar within Minimum..Maximum, raising
+    ''' Scroll; a Value outside the range is refused.
+    ''' </summary>
+    Private Shared Sub TrackBarMoves(bar As Control, length As Integer, vertical As Boolean, value As Func(Of Integer))
+        Dim scrolls As Integer = 0
+        Dim scrollEvent = bar.GetType().GetEvent("Scroll")
+        scrollEvent.AddEventHandler(bar, New ScrollEventHandler(Sub() scrolls += 1))
+        Using f = UI.Show(bar)
+            Dim at = Function(p As Integer) If(vertical, New Point(5, p), New Point(p, 5))
+            Dim click = at(CInt((length - 3) * 0.3))
+            UI.Down(bar, click.X, click.Y)
+            Assert.Equal(30, value())
+            UI.Move(bar, at(length * 3).X, at(length * 3).Y, MouseButtons.Left)
+            Assert.Equal(100, value())
+            UI.Up(bar, at(length * 3).X, at(length * 3).Y)
+            Assert.True(scrolls > 0)
+            Dim keyUp = bar.GetType().GetMethod("OnKeyUp", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic)
+            keyUp.Invoke(bar, {New KeyEventArgs(Keys.Left)})
+            Assert.Equal(99, value())
+            keyUp.Invoke(bar, {New KeyEventArgs(Keys.Home)})
+            Assert.Equal(0, value())
+            UI.Wheel(bar, 120)
+            Assert.Equal(10, value())
+            UI.Wheel(bar, -360)
+            Assert.Equal(0, value())
+            Assert.Throws(Of Reflection.TargetInvocationException)(Sub() bar.GetType().GetProperty("Value").SetValue(bar, 101))
+            Assert.Equal(0, value())
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub GunaTrackBar_ClickDragKeysAndWheelWithinRange()
+        Dim t As New GunaTrackBar With {.Width = 103}
+        Dim changes As Integer = 0
+        AddHandler t.ValueChanged, Sub() changes += 1
+        TrackBarMoves(t, 103, False, Function() t.Value)
+        Assert.True(changes > 0)
+    End Sub
+
+    <Fact>
+    Public Sub GunaVTrackBar_ClickDragKeysAndWheelWithinRange()
+        Dim t As New GunaVTrackBar With {.Size = New Size(23, 103)}
+        Dim changes As Integer = 0
+        AddHandler t.ValueChanged, Sub() changes += 1
+        TrackBarMoves(t, 103, True, Function() t.Value)
+        Assert.True(changes > 0)
+    End Sub
+
+    <Fact>
+    Public Sub GunaDateTimePicker_ShowCheckBoxClickTogglesChecked()
+        Dim d As New GunaDateTimePicker With {.ShowCheckBox = True}
+        Using f = UI.Show(d)
+            Dim before = d.Checked
+            UI.Move(d, 12, 10)
+            UI.Click(d, 12, 10)
+            Assert.NotEqual(before, d.Checked)
+            UI.Click(d, 12, 10)
+            Assert.Equal(before, d.Checked)
+        End Using
+    End Sub
 End Class

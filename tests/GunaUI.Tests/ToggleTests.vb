@@ -81,4 +81,18 @@ Public Class ToggleTests
             Assert.True(r.Height < 30, r.Size.ToString())
         End Using
     End Sub
+    <Fact>
+    Public Sub GunaWinSwitch_ClickFlipsCheckedInItsColours()
+        Dim s As New GunaWinSwitch With {.CheckedOnColor = Color.Red, .CheckedOffColor = Color.Blue}
+        Dim changes As Integer = 0
+        AddHandler s.CheckedChanged, Sub() changes += 1
+        Using f = UI.Show(s)
+            Assert.True(UI.Count(UI.Snap(s), Color.Blue) > 50)
+            UI.Click(s)
+            Assert.True(s.Checked)
+            Assert.Equal(1, changes)
+            Assert.True(UI.Count(UI.Snap(s), Color.Red) > 50)
+            Assert.Equal(0, UI.Count(UI.Snap(s), Color.Blue))
+        End Using
+    End Sub
 End Class
