@@ -403,15 +403,7 @@ Public Class GunaHScrollBar
             ' A radius of 0 draws plain rectangles with no anti-aliasing.
             If barOrientation = ScrollOrientation.VerticalScroll Then
                 ' The vertical track is centred horizontally and ends at barEnd.
-                Dim track As New Rectangle(CInt(Width / 2 - Scrollbar_Size / 2), 0, Scrollbar_Size, barEnd)
-                If _thumbRadius <> 0 Then
-                    g.SmoothingMode = SmoothingMode.HighQuality
-                    Dim path = GraphicsHelper.RoundRect(New Rectangle(track.X, 0, track.Width - 1, track.Height - 1), _thumbRadius * 2)
-                    g.FillPath(barBrush, path)
-                    PaintHelper.DrawAlphaPathOutline(g, path, 100, trackColor, 1)
-                Else
-                    g.FillRectangle(barBrush, track)
-                End If
+                FillVerticalPart(g, barBrush, New Rectangle(CInt(Width / 2 - Scrollbar_Size / 2), 0, Scrollbar_Size, barEnd), trackColor)
             ElseIf _thumbRadius <> 0 Then
                 g.SmoothingMode = SmoothingMode.HighQuality
                 ' The track is centred vertically at Height/2 minus half of ScrollbarSize. For
@@ -433,14 +425,7 @@ Public Class GunaHScrollBar
         Dim thumbBrush As New SolidBrush(barColor)
         Try
             If barOrientation = ScrollOrientation.VerticalScroll Then
-                Dim thumb As New Rectangle(CInt(Width / 2 - Scrollbar_Size / 2), thumbRect.Y, Scrollbar_Size, thumbRect.Height)
-                If _thumbRadius <> 0 Then
-                    Dim path = GraphicsHelper.RoundRect(New Rectangle(thumb.X, thumb.Y, thumb.Width - 1, thumb.Height - 1), _thumbRadius * 2)
-                    g.FillPath(thumbBrush, path)
-                    PaintHelper.DrawAlphaPathOutline(g, path, 100, barColor, 1)
-                Else
-                    g.FillRectangle(thumbBrush, thumb)
-                End If
+                FillVerticalPart(g, thumbBrush, New Rectangle(CInt(Width / 2 - Scrollbar_Size / 2), thumbRect.Y, Scrollbar_Size, thumbRect.Height), barColor)
             ElseIf _thumbRadius <> 0 Then
                 Dim path = GraphicsHelper.RoundRect(New Rectangle(thumbRect.X, CInt(Me.Height / 2 - Scrollbar_Size / 2), thumbRect.Width - 1, Scrollbar_Size - 1), _thumbRadius * 2)
                 g.FillPath(thumbBrush, path)
@@ -454,6 +439,21 @@ Public Class GunaHScrollBar
                 thumbBrush.Dispose()
             End If
         End Try
+    End Sub
+
+    ''' <summary>
+    ''' Fills the vertical track or thumb as the horizontal ones are filled: rounded with an outline,
+    ''' or a plain rectangle when the radius is 0.
+    ''' </summary>
+    Private Sub FillVerticalPart(g As Graphics, brush As Brush, part As Rectangle, outline As Color)
+        If _thumbRadius <> 0 Then
+            g.SmoothingMode = SmoothingMode.HighQuality
+            Dim path = GraphicsHelper.RoundRect(New Rectangle(part.X, part.Y, part.Width - 1, part.Height - 1), _thumbRadius * 2)
+            g.FillPath(brush, path)
+            PaintHelper.DrawAlphaPathOutline(g, path, 100, outline, 1)
+        Else
+            g.FillRectangle(brush, part)
+        End If
     End Sub
 
     Protected Overrides Sub OnGotFocus(e As EventArgs)
