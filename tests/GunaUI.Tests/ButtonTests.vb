@@ -122,6 +122,21 @@ Public Class ButtonTests
     End Sub
 
     <Fact>
+    Public Sub GunaControlBox_AnimatedHoverFadesInAndOutAndPressTints()
+        Dim box As New GunaControlBox With {.Animated = True, .BackColor = Color.Blue, .OnHoverBackColor = Color.Red, .OnPressedColor = Color.Black, .CustomClick = True}
+        Using f = UI.Show(box)
+            Dim px = Function() UI.Snap(box).GetPixel(5, 5)
+            UI.Enter(box)
+            Assert.True(UI.WaitFor(Function() UI.Near(px(), Color.Red)), px().ToString())
+            UI.Down(box)
+            Assert.True(px().R < 200, px().ToString())
+            UI.Up(box)
+            UI.Leave(box)
+            Assert.True(UI.WaitFor(Function() UI.Near(px(), Color.Blue)), px().ToString())
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub GunaControlBox_DefaultHoverKeepsTheIconVisible()
         Dim box As New GunaControlBox With {.BackColor = Color.Black, .OnHoverBackColor = Color.Black}
         Using f = UI.Show(box)

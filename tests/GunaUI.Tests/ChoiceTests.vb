@@ -46,6 +46,8 @@ Public Class ChoiceTests
             UI.Click(toggle)
             Assert.True(toggle.Checked)
         End Using
+        ButtonTests.HoverFadesAndRippleEnds(New GunaAdvenceButton With {.Animated = True, .Text = "", .Image = Nothing, .BaseColor = Color.Blue, .OnHoverBaseColor = Color.Red},
+                                            New Point(120, 20), Color.Blue, Color.Red)
     End Sub
 
     <Fact>
@@ -58,5 +60,7 @@ Public Class ChoiceTests
             UI.Click(toggle)
             Assert.False(toggle.Checked)
         End Using
+        ButtonTests.HoverFadesAndRippleEnds(New GunaAdvenceTileButton With {.Animated = True, .Text = "", .Image = Nothing, .BaseColor = Color.Blue, .OnHoverBaseColor = Color.Red, .Size = New Size(100, 100)},
+                                            New Point(50, 50), Color.Blue, Color.Red)
     End Sub
 End Class
