@@ -9,17 +9,24 @@ Namespace Global.Singletons
     Friend NotInheritable Class Resources2
         Private Shared ReadOnly cache As New Dictionary(Of String, Bitmap)
 
-        Private Shared Function Draw(name As String, size As Integer, paint As Action(Of Graphics)) As Bitmap
+        ''' <summary>
+        ''' The image of that name, made once.
+        ''' </summary>
+        Private Shared Function Cached(name As String, make As Func(Of Bitmap)) As Bitmap
             SyncLock cache
-                If Not cache.ContainsKey(name) Then
-                    Dim b As New Bitmap(size, size)
-                    Using g = Graphics.FromImage(b)
-                        paint(g)
-                    End Using
-                    cache(name) = b
-                End If
+                If Not cache.ContainsKey(name) Then cache(name) = make()
                 Return cache(name)
             End SyncLock
+        End Function
+
+        Private Shared Function Draw(name As String, size As Integer, paint As Action(Of Graphics)) As Bitmap
+            Return Cached(name, Function()
+                                    Dim b As New Bitmap(size, size)
+                                    Using g = Graphics.FromImage(b)
+                                        paint(g)
+                                    End Using
+                                    Return b
+                                End Function)
         End Function
 
         ''' <summary>
@@ -72,18 +79,15 @@ Namespace Global.Singletons
         ''' anti-aliasing, since the control box replaces exact colours.
         ''' </summary>
         Private Shared Function Glyph(name As String, ink As Color, back As Color, isInk As Func(Of Integer, Integer, Boolean)) As Bitmap
-            SyncLock cache
-                If Not cache.ContainsKey(name) Then
-                    Dim b As New Bitmap(10, 10)
-                    For y As Integer = 0 To 9
-                        For x As Integer = 0 To 9
-                            b.SetPixel(x, y, If(isInk(x, y), ink, back))
-                        Next
-                    Next
-                    cache(name) = b
-                End If
-                Return cache(name)
-            End SyncLock
+            Return Cached(name, Function()
+                                    Dim b As New Bitmap(10, 10)
+                                    For y As Integer = 0 To 9
+                                        For x As Integer = 0 To 9
+                                            b.SetPixel(x, y, If(isInk(x, y), ink, back))
+                                        Next
+                                    Next
+                                    Return b
+                                End Function)
         End Function
 
         ''' <summary>
