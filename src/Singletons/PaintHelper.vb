@@ -346,6 +346,13 @@ Partial Friend Class PaintHelper
         End Select
     End Sub
 
+    ''' <summary>
+    ''' The form for the controls that hold System.Drawing's hint: it is applied as it is.
+    ''' </summary>
+    Friend Shared Sub ApplyTextRenderingHint(ByVal g As Graphics, ByVal hint As TextRenderingHint)
+        g.TextRenderingHint = hint
+    End Sub
+
     Friend Class AccentColors
         Public Shared PrimaryAccent As Color = Color.FromArgb(100, 88, 255)
         Public Shared HoverAccent As Color = Color.FromArgb(151, 143, 255)

@@ -9,8 +9,9 @@ Namespace WinForms
     End Enum
 
     ''' <summary>
-    ''' The text rendering hints, in the order of System.Drawing.Text.TextRenderingHint less its
-    ''' SystemDefault, which comes last here; PaintHelper.ApplyTextRenderingHint maps each.
+    ''' The text rendering hints, in alphabetical order (SystemDefault = 5, as the controls'
+    ''' DefaultValue(5) implies), not numbered as System.Drawing.Text.TextRenderingHint;
+    ''' PaintHelper.ApplyTextRenderingHint maps each by name.
     ''' </summary>
     Public Enum DrawingTextRenderingHint
         AntiAlias = 0

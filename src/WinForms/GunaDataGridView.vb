@@ -414,6 +414,8 @@ Namespace WinForms
             ' its new state. It also replaces whatever the designer or caller had set on the
             ' previous instance.
             ThemeStyle = New GunaDataGridViewThemeStyle(Me)
+            ' Mono's grid does not repaint when a style's colour changes.
+            Invalidate()
         End Sub
 
     End Class

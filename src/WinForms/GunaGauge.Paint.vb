@@ -41,7 +41,9 @@ Namespace WinForms
             If sweep = 0 Then Return
             Dim fill As Brush
             If _ColorStyle = Guna.UI.WinForms.ColorStyle.Default Then
-                fill = New LinearGradientBrush(New Rectangle(bounds.X - 1, bounds.Y, bounds.Width + 2, bounds.Height), _minimumColor, _maximumColor, LinearGradientMode.Horizontal)
+                ' The pen reaches half its thickness past the arc's bounds: the brush covers all of it.
+                Dim half As Integer = CInt(Math.Ceiling(_GaugeThickness / 2)) + 1
+                fill = New LinearGradientBrush(Rectangle.Inflate(bounds, half, half), _minimumColor, _maximumColor, LinearGradientMode.Horizontal)
             Else
                 fill = New SolidBrush(GraphicsHelper.GetColorScale(percent, _minimumColor, _maximumColor))
             End If

@@ -445,7 +445,9 @@ Namespace WinForms
                         target = New Rectangle(0, 0, targetSize - 1, Height - 1)
                     End If
                     If _ColorStyle = UI.WinForms.ColorStyle.Default Then
-                        Brush = New LinearGradientBrush(target, _ProgressMinColor, _ProgressMaxColor, LinearGradientMode.Horizontal)
+                        ' Widened by 1 px on each side, as in OnFlatPaint, so a fill of 1 px or
+                        ' less still gives the brush a non-empty rectangle.
+                        Brush = New LinearGradientBrush(New Rectangle(target.Left - 1, target.Top, target.Width + 2, target.Height), _ProgressMinColor, _ProgressMaxColor, LinearGradientMode.Horizontal)
 
                         Using Brush
                             Texture.FillPath(Brush, GraphicsHelper.RoundRect(target, Radius * 2))

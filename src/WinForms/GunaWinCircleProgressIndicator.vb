@@ -103,8 +103,8 @@ Namespace WinForms
 
         ''' <summary>
         ''' Rebuilds all eight frames at the current size and color. The timer is held off during
-        ''' the rebuild so a tick cannot show a mix of old and new frames. It is restarted even
-        ''' while the control is disabled.
+        ''' the rebuild so a tick cannot show a mix of old and new frames. It is restarted only
+        ''' while the control is enabled, so a disabled indicator stays paused.
         ''' </summary>
         Public Sub updateImage()
             Timer1.Enabled = False
@@ -128,7 +128,7 @@ Namespace WinForms
 
             ' Shows the next frame at once rather than waiting for the first tick.
             changeImage()
-            Timer1.Enabled = True
+            Timer1.Enabled = Enabled
         End Sub
 
         Protected Overrides Sub OnEnabledChanged(e As EventArgs)

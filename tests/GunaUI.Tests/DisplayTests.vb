@@ -20,6 +20,14 @@ Public Class DisplayTests
             first = UI.Snap(p)
             UI.Pump(300)
             Assert.False(moved())
+            ' A new colour while disabled shows in the paused frame and does not restart it.
+            p.ProgressColor = Color.Blue
+            first = UI.Snap(p)
+            Assert.True(UI.Count(first, Color.Blue, 40) > 30)
+            UI.Pump(300)
+            Assert.False(moved())
+            p.Enabled = True
+            Assert.True(UI.WaitFor(moved, 2))
         End Using
     End Sub
     <Fact>
@@ -33,7 +41,9 @@ Public Class DisplayTests
         Using f = UI.Show(g)
             For Each theme As GunaDataGridViewPresetThemes In [Enum].GetValues(GetType(GunaDataGridViewPresetThemes))
                 g.Theme = theme
-                Dim shot = UI.Snap(g)
+                UI.Pump()
+                ' What the screen shows, as the grid painted itself.
+                Dim shot = UI.OnScreen(g)
                 Dim rowY = Function(r As Integer) g.GetRowDisplayRectangle(r, False).Top + 4
                 Assert.True(UI.Near(shot.GetPixel(150, 4), g.ColumnHeadersDefaultCellStyle.BackColor, 2), theme.ToString())
                 Assert.True(UI.Near(shot.GetPixel(150, rowY(2)), g.DefaultCellStyle.BackColor, 2), theme.ToString())
@@ -53,7 +63,8 @@ Public Class DisplayTests
             ' Points on the arc's path: near the left end, at the top and near the right end.
             Dim r As Double = (Math.Min(g.Width - 22, 2 * (g.Height - 22))) / 2 - 1
             Dim cx As Double = g.Width / 2, cy As Double = 11 + r + 1
-            Dim at = Function(deg As Double) UI.Snap(g).GetPixel(CInt(cx + r * Math.Cos(deg * Math.PI / 180)), CInt(cy + r * Math.Sin(deg * Math.PI / 180)))
+            Dim around = Function(deg As Double, radius As Double) UI.Snap(g).GetPixel(CInt(cx + radius * Math.Cos(deg * Math.PI / 180)), CInt(cy + radius * Math.Sin(deg * Math.PI / 180)))
+            Dim at = Function(deg As Double) around(deg, r)
             g.Value = 50
             Assert.Equal(1, changes)
             Assert.False(UI.Near(at(190), Color.Silver), at(190).ToString())
@@ -61,6 +72,9 @@ Public Class DisplayTests
             g.Value = 100
             Assert.True(UI.Near(at(350), Color.Red, 40), at(350).ToString())
             Assert.True(UI.Near(at(190), Color.Blue, 40), at(190).ToString())
+            ' The outer half of the stroke at each end keeps its end's colour.
+            Assert.True(UI.Near(around(182, r + 7), Color.Blue, 40), around(182, r + 7).ToString())
+            Assert.True(UI.Near(around(358, r + 7), Color.Red, 40), around(358, r + 7).ToString())
             ' Solid: the one colour between the two at the current percent.
             g.ColorStyle = ColorStyle.Solid
             g.Value = 50
@@ -113,15 +127,19 @@ Public Class DisplayTests
         End Using
     End Sub
     <Fact>
-    Public Sub GunaLabel_AndGunaLinkLabel_PaintWithTheirTextRenderingHint()
-        ' libgdiplus draws all hints alike, so the hint is read from the Graphics the label
+    Public Sub TextRenderingHint_PaintsAsSetOnLabelsTilesGradientButtonsGroupBoxesAndDatePickers()
+        ' libgdiplus draws all hints alike, so the hint is read from the Graphics the control
         ' paints its text with.
-        Dim labels As New List(Of Label) From {
+        Dim controls As New List(Of Control) From {
             New GunaLabel With {.Text = "Hint", .TextRenderingHint = DrawingTextRenderingHint.SingleBitPerPixel},
-            New GunaLinkLabel With {.Text = "Hint", .TextRenderingHint = DrawingTextRenderingHint.SingleBitPerPixel}}
-        For Each l In labels
-            Using f = UI.Show(l), b As New Bitmap(l.Width, l.Height), g = Graphics.FromImage(b)
-                l.GetType().GetMethod("OnPaint", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).Invoke(l, {New PaintEventArgs(g, l.ClientRectangle)})
+            New GunaLinkLabel With {.Text = "Hint", .TextRenderingHint = DrawingTextRenderingHint.SingleBitPerPixel},
+            New GunaTileButton With {.Text = "Hint", .TextRenderingHint = Drawing.Text.TextRenderingHint.SingleBitPerPixel},
+            New GunaGradientButton With {.Text = "Hint", .TextRenderingHint = Drawing.Text.TextRenderingHint.SingleBitPerPixel},
+            New GunaGroupBox With {.Text = "Hint", .TextRenderingHint = Drawing.Text.TextRenderingHint.SingleBitPerPixel},
+            New GunaDateTimePicker With {.TextRenderingHint = Drawing.Text.TextRenderingHint.SingleBitPerPixel}}
+        For Each c In controls
+            Using f = UI.Show(c), b As New Bitmap(c.Width, c.Height), g = Graphics.FromImage(b)
+                c.GetType().GetMethod("OnPaint", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).Invoke(c, {New PaintEventArgs(g, c.ClientRectangle)})
                 Assert.Equal(Drawing.Text.TextRenderingHint.SingleBitPerPixel, g.TextRenderingHint)
             End Using
         Next
@@ -169,6 +187,13 @@ Public Class DisplayTests
                                    End Function))
             Dim band = Enumerable.Range(0, length).Count(Function(i) Not UI.Near(along(UI.Snap(p), i), Color.White))
             Assert.InRange(band, length \ 3 - 3, length \ 3 + 3)
+            ' Rounded, in the gradient: a fill of 1 px still paints.
+            p.Style = ProgressBarStyle.Blocks
+            p.ColorStyle = ColorStyle.Default
+            p.Radius = 8
+            p.Maximum = 1000
+            p.Value = 3
+            Assert.True(UI.Near(along(UI.Snap(p), length \ 2), Color.White))
         End Using
     End Sub
 

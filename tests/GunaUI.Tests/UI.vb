@@ -93,6 +93,17 @@ Public Module UI
         Return b
     End Function
 
+    ''' <summary>
+    ''' What the screen shows where the control is, without painting it again.
+    ''' </summary>
+    Public Function OnScreen(c As Control) As Bitmap
+        Dim b As New Bitmap(c.Width, c.Height)
+        Using g = Graphics.FromImage(b)
+            g.CopyFromScreen(c.PointToScreen(Point.Empty), Point.Empty, c.Size)
+        End Using
+        Return b
+    End Function
+
     Public Function Near(a As Color, b As Color, Optional tolerance As Integer = 12) As Boolean
         Return Math.Abs(CInt(a.R) - b.R) <= tolerance AndAlso Math.Abs(CInt(a.G) - b.G) <= tolerance AndAlso Math.Abs(CInt(a.B) - b.B) <= tolerance
     End Function
