@@ -51,10 +51,6 @@ Namespace Example
         End Function
 
         ''' <summary>
-        ''' A small window made borderless by GunaResize, rounded by GunaElipse, dragged by its header
-        ''' (GunaDragControl), sized by a GunaResizeControl grip and shown by GunaAnimateWindow.
-        ''' </summary>
-        ''' <summary>
         ''' A modal dialog whose OK and Cancel are library buttons with a DialogResult.
         ''' </summary>
         Private Function AskInDialog() As DialogResult
@@ -68,6 +64,10 @@ Namespace Example
             End Using
         End Function
 
+        ''' <summary>
+        ''' A small window made borderless by GunaResize, rounded by GunaElipse, dragged by its header
+        ''' (GunaDragControl), sized by a GunaResizeControl grip and shown by GunaAnimateWindow.
+        ''' </summary>
         Private Sub ShowBorderless()
             Dim w As New Form With {.Size = New Size(300, 180), .StartPosition = FormStartPosition.CenterParent, .BackColor = Color.White}
             Dim header As New Panel With {.Dock = DockStyle.Top, .Height = 29, .BackColor = Color.FromArgb(100, 88, 255)}
@@ -78,8 +78,9 @@ Namespace Example
             Dim resize As New GunaResize With {.TargetForm = w}
             Dim round As New GunaElipse With {.TargetControl = w, .Radius = 8}
             Dim animate As New GunaAnimateWindow With {.TargetControl = w, .AnimationType = GunaAnimateWindow.AnimateWindowType.AW_BLEND, .Interval = 200}
+            ' AnimateWindow shows a window that is not yet visible: it starts as the window loads.
+            AddHandler w.Load, Sub() animate.Start()
             w.Show(Me)
-            animate.Start()
         End Sub
 
         Public Sub New()

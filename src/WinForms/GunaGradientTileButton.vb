@@ -35,7 +35,7 @@ Public Class GunaGradientTileButton
     End Sub
 
     ''' <summary>
-    ''' The value is only stored; nothing in this class reads it.
+    ''' OnClick hands it to the form, which closes a modal dialog with it.
     ''' </summary>
     Public Property DialogResult() As DialogResult Implements IButtonControl.DialogResult
         Get
