@@ -255,9 +255,10 @@ Namespace WinForms
 
         Private Function GenerateTrim(ByVal cr As Color, ByVal br As Rectangle, ByVal cs As Integer, ByVal bs As Integer) As Bitmap
             Dim bmp As Bitmap = New Bitmap(Width, Height)
-            Dim graph As Graphics = Graphics.FromImage(bmp)
-            graph.SmoothingMode = SmoothingMode.AntiAlias
-            PaintHelper.DrawRoundedBorder(graph, cr, br, cs, bs)
+            Using graph As Graphics = Graphics.FromImage(bmp)
+                graph.SmoothingMode = SmoothingMode.AntiAlias
+                PaintHelper.DrawRoundedBorder(graph, cr, br, cs, bs)
+            End Using
             Return bmp
         End Function
 
@@ -272,15 +273,15 @@ Namespace WinForms
             Else
                 If Focused And ContainsFocus And FocusedColor <> Color.Empty Then
 
-                    Dim TextureFocus As TextureBrush = New TextureBrush(GenerateTrim(FocusedColor, _
-                                                                                     New Rectangle(0, 0, Width, Height), _
-                                                                                     m_Radius, 3))
+                    Dim trim As Bitmap = GenerateTrim(FocusedColor, New Rectangle(0, 0, Width, Height), m_Radius, 3)
+                    Dim TextureFocus As TextureBrush = New TextureBrush(trim)
 
                     Try
                         TextureFocus.TranslateTransform(0, 0)
                         g.FillPath(TextureFocus, GraphPath)
                     Finally
                         If Not TextureFocus Is Nothing Then TextureFocus.Dispose()
+                        trim.Dispose()
                     End Try
 
                 End If

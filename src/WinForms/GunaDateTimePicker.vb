@@ -139,7 +139,7 @@ Public Class GunaDateTimePicker
 
     Private _textRenderingHint As TextRenderingHint = _
     TextRenderingHint.SystemDefault
-    <DefaultValue(5)>
+    <DefaultValue(TextRenderingHint.SystemDefault)>
     Public Property TextRenderingHint As TextRenderingHint
         Get
             Return _textRenderingHint
@@ -609,9 +609,10 @@ Public Class GunaDateTimePicker
 
     Private Function CreateBorderBitmap(ByVal color As Color, ByVal bounds As Rectangle, ByVal cornerRadius As Integer, ByVal thickness As Integer) As Bitmap
         Dim result = New Bitmap(Width, Height)
-        Dim g = Graphics.FromImage(result)
-        g.SmoothingMode = SmoothingMode.AntiAlias
-        PaintHelper.DrawRoundedBorder(g, color, bounds, cornerRadius, thickness)
+        Using g = Graphics.FromImage(result)
+            g.SmoothingMode = SmoothingMode.AntiAlias
+            PaintHelper.DrawRoundedBorder(g, color, bounds, cornerRadius, thickness)
+        End Using
         Return result
     End Function
 
@@ -648,7 +649,7 @@ Public Class GunaDateTimePicker
             If DateTimePicker1.Focused And Enabled And FocusedColor <> Color.Empty Then
                 ' The border is drawn into a full-size bitmap and filled through _path, so the 3
                 ' px focus ring is clipped to the rounded shape.
-                Using focusBrush As New TextureBrush(CreateBorderBitmap(FocusedColor, New Rectangle(0, 0, Width, Height), _radius, 3))
+                Using border = CreateBorderBitmap(FocusedColor, New Rectangle(0, 0, Width, Height), _radius, 3), focusBrush As New TextureBrush(border)
                     focusBrush.TranslateTransform(0, 0)
                     g.FillPath(focusBrush, _path)
                 End Using

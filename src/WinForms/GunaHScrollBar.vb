@@ -53,17 +53,19 @@ Public Class GunaHScrollBar
         If ScrollEvent IsNot Nothing Then
 
             If c_barOrientation = ScrollOrientation.HorizontalScroll Then
-                ' ShowUpDownButtons starts True and is only ever set to True, so horizontal Scroll
-                ' handlers receive only First or EndScroll, whatever type was passed in.
+                ' The first event after the bar is built or after an EndScroll is raised as First;
+                ' the ones after it keep their own type until the next EndScroll.
                 If c_event <> ScrollEventType.EndScroll AndAlso ShowUpDownButtons Then
                     c_event = ScrollEventType.First
+                    ShowUpDownButtons = False
                 ElseIf Not ShowUpDownButtons AndAlso c_event = ScrollEventType.EndScroll Then
                     ShowUpDownButtons = True
                 End If
             Else
                 If c_event <> ScrollEventType.EndScroll AndAlso ShowLeftRightButtons Then
                     c_event = ScrollEventType.First
-                ElseIf Not ShowUpDownButtons AndAlso c_event = ScrollEventType.EndScroll Then
+                    ShowLeftRightButtons = False
+                ElseIf Not ShowLeftRightButtons AndAlso c_event = ScrollEventType.EndScroll Then
                     ShowLeftRightButtons = True
                 End If
             End If

@@ -378,8 +378,9 @@ Namespace WinForms
             ' A static line is drawn when no animation is running or Animated is off. Its colour
             ' depends only on whether the inner box has focus.
             If Not animationController.IsAnimating() Or Not mAnimated Then
-                G.FillRectangle(If(TextBox1.Focused, New SolidBrush(FocusedLineColor), New SolidBrush(LineColor)), _
-                          New Rectangle(0, _center, Width, LineSize))
+                Using lineBrush As New SolidBrush(If(TextBox1.Focused, FocusedLineColor, LineColor))
+                    G.FillRectangle(lineBrush, New Rectangle(0, _center, Width, LineSize))
+                End Using
             Else
                 ' The highlight width scales with progress. With Width 160 and progress 0.5 it is
                 ' 80 px, centred at 80, so it spans x = 40 to 120 over the base line.

@@ -258,6 +258,7 @@ Public Class GunaNumeric
         Using penB As New Pen(_buttonColor, 1)
             G.DrawPath(penB, Path)
         End Using
+        G.Dispose()
         Return TS
     End Function
 
@@ -280,7 +281,9 @@ Public Class GunaNumeric
             G.FillPath(New SolidBrush(_baseColor), path)
             ' A border size of 0 is painted in the base colour at 1 pixel, so it blends in.
             PaintHelper.DrawRoundedBorder(G, If(borderThick = 0, _baseColor, colorBorder), New Rectangle(0, 0, Width, Height), _radius, Math.Max(1, BorderSize))
-            G.DrawImage(setTS(24, Height, 24), New Rectangle(Width - 24, 0, 24, Height))
+            Using buttons As Image = setTS(24, Height, 24)
+                G.DrawImage(buttons, New Rectangle(Width - 24, 0, 24, Height))
+            End Using
             G.DrawString(FontFamilyResources.GetString(4201), New Font(FontFamilyResources.GetString(1724), 12.0F), New SolidBrush(_buttonFore), New Point(Width - 12, 9), _textFormat)
             G.DrawString(FontFamilyResources.GetString(4204), New Font(FontFamilyResources.GetString(1724), 10.0F, FontStyle.Bold), New SolidBrush(_buttonFore), New Point(Width - 12, 22), _textFormat)
         Else

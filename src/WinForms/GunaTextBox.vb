@@ -482,13 +482,17 @@ Namespace WinForms
                 Dim _path = GraphicsHelper.RoundRect(rectRounded, Radius * 2)
 
                 If TextBox1._hasFocus Then
-                    g.FillPath(New SolidBrush(_focBase), _path)
+                    Using fill As New SolidBrush(_focBase)
+                        g.FillPath(fill, _path)
+                    End Using
                     ' Colors are written only when they differ, so a paint does not assign the
                     ' same property again on every pass.
                     If TextBox1.BackColor <> _focBase Then TextBox1.BackColor = _focBase
                     If TextBox1.ForeColor <> _focFore Then TextBox1.ForeColor = _focFore
                 Else
-                    g.FillPath(New SolidBrush(_baseColor), _path)
+                    Using fill As New SolidBrush(_baseColor)
+                        g.FillPath(fill, _path)
+                    End Using
                     If TextBox1.BackColor <> _baseColor Then TextBox1.BackColor = _baseColor
                     If TextBox1.ForeColor <> ForeColor Then TextBox1.ForeColor = ForeColor
 
@@ -503,11 +507,15 @@ Namespace WinForms
                 End If
             Else
                 If TextBox1._hasFocus Then
-                    g.FillRectangle(New SolidBrush(_focBase), ClientRectangle)
+                    Using fill As New SolidBrush(_focBase)
+                        g.FillRectangle(fill, ClientRectangle)
+                    End Using
                     If TextBox1.BackColor <> _focBase Then TextBox1.BackColor = _focBase
                     If TextBox1.ForeColor <> _focFore Then TextBox1.ForeColor = _focFore
                 Else
-                    g.FillRectangle(New SolidBrush(_baseColor), ClientRectangle)
+                    Using fill As New SolidBrush(_baseColor)
+                        g.FillRectangle(fill, ClientRectangle)
+                    End Using
                     If TextBox1.BackColor <> _baseColor Then TextBox1.BackColor = _baseColor
                     If TextBox1.ForeColor <> ForeColor Then TextBox1.ForeColor = ForeColor
 

@@ -312,8 +312,9 @@ Public Class GunaTrackBar : Inherits Control
         End Using
 
         g.SmoothingMode = SmoothingMode.AntiAlias
-        g.DrawEllipse(New Pen(active, 3.0F), x, y - 1, delta, delta)
-        If Not Enabled Then g.DrawEllipse(New Pen(PaintHelper.BorderColor, 3.0F), x, y - 1, delta, delta)
+        Using thumbPen As New Pen(If(Enabled, active, PaintHelper.BorderColor), 3.0F)
+            g.DrawEllipse(thumbPen, x, y - 1, delta, delta)
+        End Using
 
         If mMouseInControl AndAlso mPressed Then
             If Enabled Then

@@ -209,13 +209,14 @@ Public Class GunaVTrackBar : Inherits Control
 
         With g
             .SmoothingMode = SmoothingMode.AntiAlias
-            .DrawEllipse(New Pen(ActiveColor, 3), YPos - 1, yB, hT, hT)
-            If Enabled = False Then
-                .DrawEllipse(New Pen(PaintHelper.BorderColor, 3), YPos - 1, yB, hT, hT)
-            End If
+            Using thumbPen As New Pen(If(Enabled, ActiveColor, PaintHelper.BorderColor), 3)
+                .DrawEllipse(thumbPen, YPos - 1, yB, hT, hT)
+            End Using
             If m_HoverState AndAlso m_PressedState AndAlso Enabled Then
                 ' Pressed Draw
-                .FillEllipse(New SolidBrush(ActiveColor), YPos - 1, yB, hT, hT)
+                Using thumbBrush As New SolidBrush(ActiveColor)
+                    .FillEllipse(thumbBrush, YPos - 1, yB, hT, hT)
+                End Using
             End If
         End With
 
@@ -414,12 +415,12 @@ Public Class GunaVTrackBar : Inherits Control
             Case Keys.Home
                 ' Scroll to min value /start of bar
                 Me.Value = m_BarMin
-            Case Keys.Left, Keys.Down
-                ' Scroll down SmallChange #
+            Case Keys.Left, Keys.Up
+                ' Minimum is at the top: Up moves the thumb up by SmallChange
                 Call SetValue(Value - SmallChange)
                 Call OnScroll(ScrollEventType.SmallDecrement, Value)
-            Case Keys.Up, Keys.Right
-                ' Scroll up SmallChange #
+            Case Keys.Down, Keys.Right
+                ' Down moves the thumb down by SmallChange
                 Call SetValue(Value + SmallChange)
                 Call OnScroll(ScrollEventType.SmallIncrement, Value)
 

@@ -143,6 +143,10 @@ Public Class DisplayTests
                 Assert.Equal(Drawing.Text.TextRenderingHint.SingleBitPerPixel, g.TextRenderingHint)
             End Using
         Next
+        ' Reset in the designer's property grid gives the picker's default hint, SystemDefault.
+        Dim picker As New GunaDateTimePicker With {.TextRenderingHint = Drawing.Text.TextRenderingHint.ClearTypeGridFit}
+        ComponentModel.TypeDescriptor.GetProperties(picker)("TextRenderingHint").ResetValue(picker)
+        Assert.Equal(Drawing.Text.TextRenderingHint.SystemDefault, picker.TextRenderingHint)
     End Sub
 
     <Fact>

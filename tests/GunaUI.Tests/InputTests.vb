@@ -146,6 +146,11 @@ Public Class InputTests
             Assert.Equal(10, value())
             UI.Wheel(bar, -360)
             Assert.Equal(0, value())
+            ' Down (Right) moves the thumb toward Maximum, down (right) where it is drawn.
+            keyUp.Invoke(bar, {New KeyEventArgs(If(vertical, Keys.Down, Keys.Right))})
+            Assert.Equal(1, value())
+            keyUp.Invoke(bar, {New KeyEventArgs(If(vertical, Keys.Up, Keys.Left))})
+            Assert.Equal(0, value())
             Assert.Throws(Of Reflection.TargetInvocationException)(Sub() bar.GetType().GetProperty("Value").SetValue(bar, 101))
             Assert.Equal(0, value())
         End Using

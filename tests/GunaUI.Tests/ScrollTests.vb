@@ -22,9 +22,9 @@ Public Class ScrollTests
     <Fact>
     Public Sub GunaHScrollBar_DragClickKeysAndWheelMoveTheValue()
         Dim b As New GunaHScrollBar With {.Size = New Size(200, 10), .Radius = 0, .ThumbColor = Color.Red}
-        Dim changes As Integer = 0, scrolls As Integer = 0
+        Dim changes As Integer = 0, scrolls As New List(Of ScrollEventType)
         AddHandler b.ValueChanged, Sub() changes += 1
-        AddHandler b.Scroll, Sub() scrolls += 1
+        AddHandler b.Scroll, Sub(s, e) scrolls.Add(e.Type)
         Using f = UI.Show(b)
             ' The 30 px thumb travels 170 px: dragging its left edge to 85 is half the range.
             UI.Down(b, 15, 5)
@@ -33,8 +33,9 @@ Public Class ScrollTests
             UI.Move(b, 400, 5, MouseButtons.Left)
             Assert.Equal(100, b.Value)
             UI.Up(b, 400, 5)
+            Assert.Equal(New ScrollEventType() {ScrollEventType.First, ScrollEventType.ThumbTrack, ScrollEventType.EndScroll}, scrolls.ToArray())
             Assert.Equal(New Point(170, 199), ThumbSpan(b, False))
-            Assert.True(changes >= 2 AndAlso scrolls >= 2)
+            Assert.True(changes >= 2)
             UI.Down(b, 5, 5)
             UI.Up(b, 5, 5)
             Assert.Equal(90, b.Value)
@@ -128,6 +129,12 @@ Public Class ScrollTests
             g.FirstDisplayedScrollingRowIndex = 12
             g.GetType().GetMethod("OnScroll", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).Invoke(g, {New ScrollEventArgs(ScrollEventType.SmallIncrement, 12)})
             Assert.Equal(12, bar.Value)
+            ' A bar value on a hidden row at the top shows the first visible row after it.
+            For i = 0 To 3
+                g.Rows(i).Visible = False
+            Next
+            bar.Value = 2
+            Assert.Equal(4, g.FirstDisplayedScrollingRowIndex)
         End Using
     End Sub
 

@@ -124,10 +124,10 @@ Namespace [Lib].ScrollBar
                         End If
 
                         ' The grid cannot make a hidden row the first displayed row, so this walks
-                        ' back to a visible one. It does not go below row 0.
+                        ' back to a visible one. At row 0 it goes on to the first visible row after it.
                         While Not grid.Rows(calc).Visible
                             If calc < 1 Then
-                                calc = 0
+                                calc = grid.Rows.GetNextRow(calc, DataGridViewElementStates.Visible)
                             Else
                                 calc -= 1
                             End If
