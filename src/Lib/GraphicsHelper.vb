@@ -87,9 +87,10 @@ Public Class GraphicsHelper
 
         ' A system colour with size 1 or less uses the shared system brush. The Finally block
         ' skips disposing that brush, so it stays usable elsewhere. Every other case creates its
-        ' own SolidBrush.
+        ' own SolidBrush, which the Finally block disposes.
         If size > 1 Then
             br = New SolidBrush(c)
+            dispose = False
         ElseIf dispose Then
             br = System.Drawing.SystemBrushes.FromSystemColor(c)
         Else

@@ -246,7 +246,7 @@ Partial Friend Class PaintHelper
             End If
 
             Using p As Pen = New Pen(borderColor, thickness)
-                g.DrawPath(p, Guna.UI.Lib.GraphicsHelper.RoundRect(New Rectangle(y, x, w, h), offset))
+                g.DrawPath(p, Guna.UI.Lib.GraphicsHelper.RoundRect(New Rectangle(x, y, w, h), offset))
             End Using
         End If
     End Sub
@@ -271,7 +271,7 @@ Partial Friend Class PaintHelper
             End If
 
             Using p As Pen = New Pen(borderBrush, thickness)
-                g.DrawPath(p, Guna.UI.Lib.GraphicsHelper.RoundRect(New Rectangle(y, x, w, h), offset))
+                g.DrawPath(p, Guna.UI.Lib.GraphicsHelper.RoundRect(New Rectangle(x, y, w, h), offset))
             End Using
         End If
     End Sub

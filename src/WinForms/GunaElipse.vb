@@ -3,20 +3,29 @@ Namespace WinForms
     Public Class GunaElipse : Inherits System.ComponentModel.Component
 
         Private Declare Function CreateRoundRectRgn Lib "Gdi32.dll" (ByVal x1 As Integer, ByVal y1 As Integer, ByVal x2 As Integer, ByVal y2 As Integer, ByVal x3 As Integer, ByVal y3 As Integer) As IntPtr
+        Private Declare Function DeleteObject Lib "Gdi32.dll" (ByVal hObject As IntPtr) As Boolean
         Private Sub DropAnimation(ByVal f As Form, ByVal n As Integer)
             Try
                 f.FormBorderStyle = FormBorderStyle.None
                 ' The region is fixed to the size at this moment, so it must be rebuilt after
-                ' every resize.
-                f.Region = Region.FromHrgn(CreateRoundRectRgn(0, 0, f.Width, f.Height, n, n))
+                ' every resize. Region.FromHrgn copies the native region, which is then deleted,
+                ' and the region it replaces is disposed.
+                SetRoundRegion(f, n)
             Catch ex As Exception
             End Try
         End Sub
         Private Sub DropAnimation(ByVal f As Control, ByVal n As Integer)
             Try
-                f.Region = Region.FromHrgn(CreateRoundRectRgn(0, 0, f.Width, f.Height, n, n))
+                SetRoundRegion(f, n)
             Catch ex As Exception
             End Try
+        End Sub
+        Private Sub SetRoundRegion(ByVal f As Control, ByVal n As Integer)
+            Dim hRgn As IntPtr = CreateRoundRectRgn(0, 0, f.Width, f.Height, n, n)
+            Dim oldRegion As Region = f.Region
+            f.Region = Region.FromHrgn(hRgn)
+            DeleteObject(hRgn)
+            If oldRegion IsNot Nothing Then oldRegion.Dispose()
         End Sub
 
         ''' <summary>

@@ -77,16 +77,17 @@ Public Class GunaGradient2Panel : Inherits Panel
         Dim G = e.Graphics
         G.PixelOffsetMode = Drawing2D.PixelOffsetMode.Default
         If Radius = 0 Then
-            ' LinearGradientBrush needs a non-zero width and height, so a zero-height panel makes
-            ' this constructor throw.
-            Using grad As New Drawing2D.LinearGradientBrush(New Rectangle(ClientRectangle.X - 1, ClientRectangle.Y, ClientRectangle.Width + 2, ClientRectangle.Height), mBoundColor1, mBoundColor2, mGradientAngle)
+            ' LinearGradientBrush needs a non-zero width and height, so the brush is at least 1 px
+            ' tall even when the panel's height is zero.
+            Using grad As New Drawing2D.LinearGradientBrush(New Rectangle(ClientRectangle.X - 1, ClientRectangle.Y, ClientRectangle.Width + 2, Math.Max(1, ClientRectangle.Height)), mBoundColor1, mBoundColor2, mGradientAngle)
                 G.FillRectangle(grad, ClientRectangle)
             End Using
         Else
             ' Radius is doubled here, so Radius 5 passes 10.
+            If mPanelPath IsNot Nothing Then mPanelPath.Dispose()
             mPanelPath = Guna.UI.Lib.GraphicsHelper.RoundRect(New Rectangle(0, 0, Width - 1, Height - 1), Radius * 2)
             G.SmoothingMode = Drawing2D.SmoothingMode.AntiAlias
-            Using grad As New Drawing2D.LinearGradientBrush(New Rectangle(ClientRectangle.X - 1, ClientRectangle.Y, ClientRectangle.Width + 2, ClientRectangle.Height), mBoundColor1, mBoundColor2, mGradientAngle)
+            Using grad As New Drawing2D.LinearGradientBrush(New Rectangle(ClientRectangle.X - 1, ClientRectangle.Y, ClientRectangle.Width + 2, Math.Max(1, ClientRectangle.Height)), mBoundColor1, mBoundColor2, mGradientAngle)
                 G.FillPath(grad, mPanelPath)
                 ' Reusing the fill brush makes the border colors match the gradient.
                 PaintHelper.DrawGradientRoundedBorder(G, grad, New Rectangle(0, 0, Width, Height), mBorderRadius, 1)

@@ -25,8 +25,9 @@ Public Class GunaGradientPanel
         ' default 10 draws only 100 pixels. A Quality of zero or less makes the Bitmap constructor
         ' throw.
         Dim img As Bitmap = New Bitmap(Quality, Quality)
-        ' Only 100 sizes the bitmap to the panel, so only then does a resize change the result.
-        If Quality = 100 Then img = New Bitmap(Width, Height)
+        ' Only 100 sizes the bitmap to the panel (at least 1 px), so only then does a resize
+        ' change the result.
+        If Quality = 100 Then img = New Bitmap(Math.Max(1, Width), Math.Max(1, Height))
 
         For x = 0 To img.Width - 1
             ' Whole percentage: x stays below the width, so a width of 10 ends at 90, never 100.
@@ -46,7 +47,9 @@ Public Class GunaGradientPanel
         ' Stretch scales the small bitmap up to fill the panel.
         If BackgroundImageLayout <> ImageLayout.Stretch Then BackgroundImageLayout = ImageLayout.Stretch
 
+        Dim oldImage As Image = BackgroundImage
         BackgroundImage = img
+        If oldImage IsNot Nothing Then oldImage.Dispose()
     End Sub
 
     Private Color1 As Color = GraphicsHelper.ColorFromHex("#4777e1")

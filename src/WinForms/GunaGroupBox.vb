@@ -265,6 +265,7 @@ Namespace WinForms
             Using pn As New Pen(cLine, 1.0F)
                 g.DrawPath(pn, r)
             End Using
+            g.Dispose()
             Return img
         End Function
 
@@ -286,17 +287,25 @@ Namespace WinForms
                     ' covered.
                     PaintHelper.DrawRoundedBorder(e.Graphics, If(cBorderSize = 0, cColor, cBorder), New Rectangle(0, 0, Width, Height), cCurv, Math.Max(1, BorderSize))
                     If cTop > 0 Then
-                        .DrawImage(GetImage(Width, cTop, Posisition.Top), New Rectangle(0, 0, Width, cTop))
+                        Using band As Image = GetImage(Width, cTop, Posisition.Top)
+                            .DrawImage(band, New Rectangle(0, 0, Width, cTop))
+                        End Using
                     End If
                     If cLeft > 0 Then
-                        .DrawImage(GetImage(cLeft, Height, Posisition.Left), New Rectangle(0, 0, cLeft, Height))
+                        Using band As Image = GetImage(cLeft, Height, Posisition.Left)
+                            .DrawImage(band, New Rectangle(0, 0, cLeft, Height))
+                        End Using
                     End If
                     If cRight > 0 Then
-                        .DrawImage(GetImage(cRight, Height, Posisition.Right), New Rectangle(Width - cRight, 0, cRight, Height))
+                        Using band As Image = GetImage(cRight, Height, Posisition.Right)
+                            .DrawImage(band, New Rectangle(Width - cRight, 0, cRight, Height))
+                        End Using
 
                     End If
                     If cBottom > 0 Then
-                        .DrawImage(GetImage(Width, cBottom, Posisition.Bottom), New Rectangle(0, Height - cBottom, Width, cBottom))
+                        Using band As Image = GetImage(Width, cBottom, Posisition.Bottom)
+                            .DrawImage(band, New Rectangle(0, Height - cBottom, Width, cBottom))
+                        End Using
 
                     End If
 

@@ -3,7 +3,7 @@
  * Mono on Linux, where those DLLs do not exist. GunaUI.dll.config maps the DLL names here.
  *
  * CreateRoundRectRgn does the real work: Mono's Region.FromHrgn takes a libgdiplus region, so
- * the rounded rectangle is built as a libgdiplus path and region. The window manager's side of
+ * the rounded rectangle is built as a libgdiplus path and region, which DeleteObject frees. The window manager's side of
  * SendMessage, ReleaseCapture and AnimateWindow is not rebuilt: they return what Windows
  * returns on success and do nothing more.
  */
@@ -17,6 +17,7 @@ extern int GdipAddPathArc(GpPath *path, float x, float y, float width, float hei
 extern int GdipClosePathFigure(GpPath *path);
 extern int GdipCreateRegionPath(GpPath *path, GpRegion **region);
 extern int GdipDeletePath(GpPath *path);
+extern int GdipDeleteRegion(GpRegion *region);
 
 /* The rectangle runs from (x1, y1) up to, not including, (x2, y2); w and h are the width and
  * height of the ellipse that rounds each corner. */
@@ -46,6 +47,12 @@ void *CreateRoundRectRgn(int x1, int y1, int x2, int y2, int w, int h)
     GdipCreateRegionPath(path, &region);
     GdipDeletePath(path);
     return region;
+}
+
+/* The only objects made here are CreateRoundRectRgn's regions. */
+int DeleteObject(void *obj)
+{
+    return obj != 0 && GdipDeleteRegion(obj) == 0;
 }
 
 intptr_t SendMessage(void *hwnd, int msg, intptr_t wParam, intptr_t lParam)

@@ -18,6 +18,13 @@ Public Class ComponentTests
                 Assert.True(f.Region.IsVisible(size.Width \ 2, size.Height \ 2), "centre " & size.ToString())
                 Assert.True(f.Region.IsVisible(5, 5), "inside the corner " & size.ToString())
             Next
+            ' The region a resize replaces is released.
+            Dim old = f.Region
+            f.Size = New Size(220, 140)
+            UI.Pump()
+            Using g = f.CreateGraphics()
+                Assert.ThrowsAny(Of ArgumentException)(Sub() old.GetBounds(g))
+            End Using
         End Using
     End Sub
 

@@ -29,6 +29,9 @@ Public Class ContainerTests
             ' Colour 1 blends to 4 across, colour 3 to 2 down, and the two are averaged.
             Assert.True(UI.Near(shot.GetPixel(0, 0), GraphicsHelper.AddColor(Color.Red, Color.Black), 3), shot.GetPixel(0, 0).ToString())
             Assert.True(UI.Near(shot.GetPixel(99, 99), GraphicsHelper.AddColor(Color.FromArgb(3, 250, 0), Color.FromArgb(0, 0, 250)), 6), shot.GetPixel(99, 99).ToString())
+            ' Collapsed to no height, it makes its gradient 1 px tall.
+            p.Height = 0
+            Assert.Equal(1, p.BackgroundImage.Height)
         End Using
     End Sub
 
@@ -41,6 +44,12 @@ Public Class ContainerTests
             ' The gradient runs to the right edge, its border included, without starting over.
             Assert.True(redAt(5) < redAt(50) AndAlso redAt(50) < redAt(94) AndAlso redAt(94) <= redAt(99), redAt(5) & " " & redAt(50) & " " & redAt(94) & " " & redAt(99))
             Assert.True(UI.Near(shot.GetPixel(0, 0), Color.White, 30), shot.GetPixel(0, 0).ToString())
+            ' Square and collapsed to no height, it still paints.
+            p.Radius = 0
+            p.Height = 0
+            Using b As New Bitmap(100, 1), g = Graphics.FromImage(b)
+                p.GetType().GetMethod("OnPaintBackground", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).Invoke(p, {New PaintEventArgs(g, p.ClientRectangle)})
+            End Using
         End Using
     End Sub
 
