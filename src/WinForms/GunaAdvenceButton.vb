@@ -57,7 +57,7 @@ Namespace WinForms
         Public Sub PerformClick() Implements System.Windows.Forms.IButtonControl.PerformClick
             ' Goes through OnClick, so a programmatic click toggles or checks the button just as a
             ' mouse click does.
-            OnClick(EventArgs.Empty)
+            If Enabled Then OnClick(EventArgs.Empty)
         End Sub
 
         Dim _FocusedColor As Color = Color.Empty
@@ -661,11 +661,14 @@ Namespace WinForms
             g = Graphics.FromImage(bmp)
             g.SmoothingMode = SmoothingMode.HighQuality
             gp = Guna.UI.Lib.GraphicsHelper.RoundRect(rect, _Radius * 2)
-            g.FillPath(New SolidBrush(drawColor), gp)
+            Using brush As New SolidBrush(drawColor)
+                g.FillPath(brush, gp)
+            End Using
 
             Using pan As Pen = New Pen(drawColor, 1)
                 g.DrawPath(pan, gp)
             End Using
+            g.Dispose()
             Return bmp
         End Function
         ''' <summary>
@@ -694,6 +697,7 @@ Namespace WinForms
             Dim g As Graphics = Graphics.FromImage(bmp)
             g.SmoothingMode = SmoothingMode.AntiAlias
             PaintHelper.DrawRoundedBorder(g, fillcolor, rect, _Radius, border)
+            g.Dispose()
             Return bmp
         End Function
 
@@ -726,6 +730,7 @@ Namespace WinForms
                     If brush IsNot Nothing Then brush.Dispose()
                 End Try
             Next
+            If graph Is Nothing Then gcx.Dispose()
             Return tmp
         End Function
 
@@ -740,7 +745,7 @@ Namespace WinForms
                 If (Focused And Enabled) And _FocusedColor <> Color.Empty Then
                     ' The ring is drawn onto a full-size bitmap and applied as a texture through
                     ' FillEagles, so it is clipped to the rounded shape.
-                    Using txc As TextureBrush = New TextureBrush(clipImage(_FocusedColor, New Rectangle(0, 0, Width, Height), _Radius, 3))
+                    Using textureImage As Image = clipImage(_FocusedColor, New Rectangle(0, 0, Width, Height), _Radius, 3), txc As New TextureBrush(textureImage)
                         txc.TranslateTransform(0, 0)
                         g.FillPath(txc, FillEagles)
                     End Using
@@ -808,10 +813,26 @@ Namespace WinForms
                     End If
                 End If
             Else
-                If LineTop > 0 Then : g.DrawImageUnscaled(DrawLine(Width, LineTop, Posisition.Top, LineCColor), New Rectangle(0, 0, Width, LineTop)) : End If
-                If LineLeft > 0 Then : g.DrawImageUnscaled(DrawLine(LineLeft, Height, Posisition.Left, LineCColor), New Rectangle(0, 0, LineLeft, Height)) : End If
-                If LineRight > 0 Then : g.DrawImageUnscaled(DrawLine(LineRight, Height, Posisition.Right, LineCColor), New Rectangle(Width - LineRight, 0, LineRight, Height)) : End If
-                If LineBottom > 0 Then : g.DrawImageUnscaled(DrawLine(Width, LineBottom, Posisition.Bottom, LineCColor), New Rectangle(0, Height - LineBottom, Width, LineBottom)) : End If
+                If LineTop > 0 Then
+                    Using line As Image = DrawLine(Width, LineTop, Posisition.Top, LineCColor)
+                        g.DrawImageUnscaled(line, New Rectangle(0, 0, Width, LineTop))
+                    End Using
+                End If
+                If LineLeft > 0 Then
+                    Using line As Image = DrawLine(LineLeft, Height, Posisition.Left, LineCColor)
+                        g.DrawImageUnscaled(line, New Rectangle(0, 0, LineLeft, Height))
+                    End Using
+                End If
+                If LineRight > 0 Then
+                    Using line As Image = DrawLine(LineRight, Height, Posisition.Right, LineCColor)
+                        g.DrawImageUnscaled(line, New Rectangle(Width - LineRight, 0, LineRight, Height))
+                    End Using
+                End If
+                If LineBottom > 0 Then
+                    Using line As Image = DrawLine(Width, LineBottom, Posisition.Bottom, LineCColor)
+                        g.DrawImageUnscaled(line, New Rectangle(0, Height - LineBottom, Width, LineBottom))
+                    End Using
+                End If
                 FillFocus(g)
                 Dim newImage As Image = If(Checked, _CheckedImage, If(MouseState = UI.WinForms.MouseState.HOVER Or MouseState = UI.WinForms.MouseState.DOWN, If(_imageFocus IsNot Nothing, _imageFocus, Image), Image))
                 PaintButtons(g, ftColor, newImage)
@@ -820,7 +841,7 @@ Namespace WinForms
                         ' The ripple bitmap is applied as a texture through FillEagles, so it
                         ' stays inside the rounded corners. In the square branch it is drawn
                         ' straight onto the control instead.
-                        Using fillBrush As Drawing.TextureBrush = New TextureBrush(CType(Splash(Nothing), Bitmap))
+                        Using textureImage As Image = CType(Splash(Nothing), Bitmap), fillBrush As New TextureBrush(textureImage)
                             fillBrush.TranslateTransform(0, 0)
                             g.FillPath(fillBrush, FillEagles)
                         End Using

@@ -40,7 +40,7 @@ Namespace WinForms
         Public Sub PerformClick() Implements IButtonControl.PerformClick
             ' This goes through OnClick, so toggle and radio rules apply just as they do for a
             ' mouse click.
-            OnClick(EventArgs.Empty)
+            If Enabled Then OnClick(EventArgs.Empty)
         End Sub
 
 #End Region
@@ -704,10 +704,13 @@ Namespace WinForms
             Dim g = Graphics.FromImage(bmg)
             g.SmoothingMode = SmoothingMode.HighQuality
             Dim path = GraphicsHelper.RoundRect(stringRect, Radius * 2)
-            g.FillPath(New SolidBrush(lineColor), path)
+            Using brush = New SolidBrush(lineColor)
+                g.FillPath(brush, path)
+            End Using
             Using pen = New Pen(lineColor, 1.0F)
                 g.DrawPath(pen, path)
             End Using
+            g.Dispose()
             Return bmg
         End Function
 
@@ -735,6 +738,7 @@ Namespace WinForms
             Dim g As Graphics = Graphics.FromImage(bmp)
             g.SmoothingMode = SmoothingMode.AntiAlias
             PaintHelper.DrawRoundedBorder(g, borderClr, rect, cornerRadius, thickness)
+            g.Dispose()
             Return bmp
         End Function
 
@@ -759,6 +763,7 @@ Namespace WinForms
                     g.FillEllipse(rippleBrush, New Rectangle(CInt(source.X - rippleSize / 2), CInt(source.Y - rippleSize / 2), rippleSize, rippleSize))
                 End Using
             Next
+            If graph Is Nothing Then g.Dispose()
             Return bmp
         End Function
 
@@ -770,7 +775,7 @@ Namespace WinForms
             ElseIf Focused And Enabled And FocusedColor <> Color.Empty Then
                 ' The focus ring is drawn into a bitmap and used as a texture. Filling shapePath
                 ' with it keeps the ring inside the rounded corners.
-                Using focusBrush As New TextureBrush(CreateBorderBitmap(FocusedColor, New Rectangle(0, 0, Width, Height), intR, 3))
+                Using textureImage As Image = CreateBorderBitmap(FocusedColor, New Rectangle(0, 0, Width, Height), intR, 3), focusBrush As New TextureBrush(textureImage)
                     focusBrush.TranslateTransform(0.0F, 0.0F)
                     graph.FillPath(focusBrush, shapePath)
                 End Using
@@ -832,16 +837,24 @@ Namespace WinForms
                 End If
             Else
                 If intLineTop > 0 Then
-                    graph.DrawImage(DrawBorder(Width, intLineTop, Posisition.Top, lineClr), New Rectangle(0, 0, Width, intLineTop))
+                    Using strip As Image = DrawBorder(Width, intLineTop, Posisition.Top, lineClr)
+                        graph.DrawImage(strip, New Rectangle(0, 0, Width, intLineTop))
+                    End Using
                 End If
                 If intLineLeft > 0 Then
-                    graph.DrawImage(DrawBorder(intLineLeft, Height, Posisition.Left, lineClr), New Rectangle(0, 0, intLineLeft, Height))
+                    Using strip As Image = DrawBorder(intLineLeft, Height, Posisition.Left, lineClr)
+                        graph.DrawImage(strip, New Rectangle(0, 0, intLineLeft, Height))
+                    End Using
                 End If
                 If intLineRight > 0 Then
-                    graph.DrawImage(DrawBorder(intLineRight, Height, Posisition.Right, lineClr), New Rectangle(Width - intLineRight, 0, intLineRight, Height))
+                    Using strip As Image = DrawBorder(intLineRight, Height, Posisition.Right, lineClr)
+                        graph.DrawImage(strip, New Rectangle(Width - intLineRight, 0, intLineRight, Height))
+                    End Using
                 End If
                 If intLineBottom > 0 Then
-                    graph.DrawImage(DrawBorder(Width, intLineBottom, Posisition.Bottom, lineClr), New Rectangle(0, Height - intLineBottom, Width, intLineBottom))
+                    Using strip As Image = DrawBorder(Width, intLineBottom, Posisition.Bottom, lineClr)
+                        graph.DrawImage(strip, New Rectangle(0, Height - intLineBottom, Width, intLineBottom))
+                    End Using
                 End If
                 DrawFocus(graph)
                 DrawContent(graph, foreClr, If(Checked, imgChecked, If(MouseState = MouseState.HOVER Or MouseState = MouseState.DOWN, If(OnHoverImage IsNot Nothing, OnHoverImage, Image), Image)))
@@ -849,7 +862,7 @@ Namespace WinForms
                 ' clipped to shapePath so it stays inside the corners.
                 If Animated And OnPressedDepth <> 0 Then
                     If AnimationMngr.IsAnimating() Then
-                        Using rippleBrush As New TextureBrush(CType(DrawRipple(Nothing), Bitmap))
+                        Using textureImage As Image = CType(DrawRipple(Nothing), Bitmap), rippleBrush As New TextureBrush(textureImage)
                             rippleBrush.TranslateTransform(0.0F, 0.0F)
                             graph.FillPath(rippleBrush, shapePath)
                         End Using

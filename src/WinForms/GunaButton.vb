@@ -32,10 +32,10 @@ Namespace WinForms
     End Sub
 
     ''' <summary>
-    ''' This raises Click directly; the keyboard handler uses it.
+    ''' This raises Click directly while enabled; the keyboard handler uses it.
     ''' </summary>
     Public Sub PerformClick() Implements IButtonControl.PerformClick
-        OnClick(EventArgs.Empty)
+        If Enabled Then OnClick(EventArgs.Empty)
     End Sub
 
 #End Region
@@ -582,6 +582,7 @@ Namespace WinForms
         Dim g As Graphics = Graphics.FromImage(shapedimg)
         g.SmoothingMode = SmoothingMode.AntiAlias
         PaintHelper.DrawRoundedBorder(g, basecolor, r, radius, thickness)
+        g.Dispose()
         Return shapedimg
     End Function
 
@@ -608,6 +609,7 @@ Namespace WinForms
                 G2.FillEllipse(shaderClr, New Rectangle(CInt(p.X - t / 2), CInt(p.Y - t / 2), t, t))
             End Using
         Next
+        If g Is Nothing Then G2.Dispose()
         Return renderedimg
     End Function
 
@@ -624,7 +626,7 @@ Namespace WinForms
             End If
         Else
             If MyBase.Focused And Enabled And FocusedColor <> Color.Empty Then
-                Using b As New TextureBrush(ImageHelper(FocusedColor, New Rectangle(0, 0, Width, Height), _Radius, 3))
+                Using textureImage As Image = ImageHelper(FocusedColor, New Rectangle(0, 0, Width, Height), _Radius, 3), b As New TextureBrush(textureImage)
                     b.TranslateTransform(0, 0)
                     g.FillPath(b, p)
                 End Using
@@ -681,7 +683,7 @@ Namespace WinForms
                 If(OnHoverImage IsNot Nothing, OnHoverImage, Image), Image))
             If Animated And OnPressedDepth <> 0 Then
                 If AnimationManager.IsAnimating Then
-                    Using shadebrush As New TextureBrush(CType(PreRenderOnPress(), Bitmap))
+                    Using textureImage As Image = CType(PreRenderOnPress(), Bitmap), shadebrush As New TextureBrush(textureImage)
                         shadebrush.TranslateTransform(0, 0)
                         G.FillPath(shadebrush, p)
                     End Using

@@ -25,7 +25,7 @@ Namespace WinForms
         ''' </summary>
         Public Sub PerformClick() Implements IButtonControl.PerformClick
 
-            OnClick(EventArgs.Empty)
+            If Enabled Then OnClick(EventArgs.Empty)
 
         End Sub
 
@@ -479,6 +479,7 @@ Namespace WinForms
 
             Next
 
+            If grfxSource Is Nothing Then grfx.Dispose()
             Return bmpFinalPicture
         End Function
 
@@ -628,7 +629,7 @@ Namespace WinForms
                         If AnimationManager.IsAnimating() Then
                             ' The ripple bitmap is the size of the control and tiled from its
                             ' origin, so each ripple lines up with the point that was clicked.
-                            Using rippleBrush As New TextureBrush(CreateBlurImage())
+                            Using textureImage As Image = CreateBlurImage(), rippleBrush As New TextureBrush(textureImage)
                                 rippleBrush.TranslateTransform(0, 0)
                                 g.FillPath(rippleBrush, path)
                             End Using

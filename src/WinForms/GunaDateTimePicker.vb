@@ -634,6 +634,7 @@ Public Class GunaDateTimePicker
                 g.FillEllipse(rippleBrush, New Rectangle(CInt(source.X - rippleSize / 2), CInt(source.Y - rippleSize / 2), rippleSize, rippleSize))
             End Using
         Next
+        If target Is Nothing Then g.Dispose()
         Return result
     End Function
 
@@ -709,7 +710,7 @@ Public Class GunaDateTimePicker
                 If AnimationManager.IsAnimating() Then
                     ' Rounded controls draw the ripple only while a ripple is running, clipped to
                     ' the path. Square controls draw it directly on every animated paint.
-                    Using rippleBrush As New TextureBrush(CType(DrawRipple(Nothing), Bitmap))
+                    Using textureImage As Image = CType(DrawRipple(Nothing), Bitmap), rippleBrush As New TextureBrush(textureImage)
                         rippleBrush.TranslateTransform(0, 0)
                         g.FillPath(rippleBrush, _path)
                     End Using

@@ -55,7 +55,7 @@ Namespace WinForms
         ''' Goes through OnClick, so a programmatic click also takes focus.
         ''' </summary>
         Public Sub PerformClick() Implements IButtonControl.PerformClick
-            OnClick(EventArgs.Empty)
+            If Enabled Then OnClick(EventArgs.Empty)
         End Sub
 
 #End Region
@@ -626,6 +626,7 @@ Namespace WinForms
             Dim G As Graphics = Graphics.FromImage(bmp)
             G.SmoothingMode = SmoothingMode.AntiAlias
             PaintHelper.DrawRoundedBorder(G, clr, rect, offsetX, offsetY)
+            G.Dispose()
             Return bmp
         End Function
         ''' <summary>
@@ -653,6 +654,7 @@ Namespace WinForms
                 End Using
             Next
 
+            If G Is Nothing Then G2.Dispose()
             Return img
         End Function
 
@@ -670,7 +672,7 @@ Namespace WinForms
             Else
 
                 If Focused And Enabled And FocusedColor <> Color.Empty Then
-                    Using b As TextureBrush = New TextureBrush(DrawEffect(FocusedColor, New Rectangle(0, 0, Width, Height), Radius, 3))
+                    Using textureImage As Image = DrawEffect(FocusedColor, New Rectangle(0, 0, Width, Height), Radius, 3), b As New TextureBrush(textureImage)
                         b.TranslateTransform(0, 0)
                         G.FillPath(b, RoundPath)
                     End Using
@@ -821,7 +823,7 @@ Namespace WinForms
                 ' it stays inside the corners. This only happens while a press animation runs.
                 If Animated And _OnPressedDepth <> 0 Then
                     If AnimationManager.IsAnimating Then
-                        Using Brush As TextureBrush = New TextureBrush(DirectCast(DrawCircle(Nothing), Bitmap))
+                        Using textureImage As Image = DirectCast(DrawCircle(Nothing), Bitmap), Brush As New TextureBrush(textureImage)
                             Brush.TranslateTransform(0, 0)
                             G.FillPath(Brush, RoundPath)
                         End Using

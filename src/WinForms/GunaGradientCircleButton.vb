@@ -39,8 +39,8 @@ Namespace WinForms
         End Sub
 
         Public Sub PerformClick() Implements IButtonControl.PerformClick
-            ' Raises Click directly, without checking Enabled or the mouse state.
-            Me.OnClick(EventArgs.Empty)
+            ' Raises Click directly while enabled, without checking the mouse state.
+            If Enabled Then Me.OnClick(EventArgs.Empty)
         End Sub
 
 #End Region
@@ -602,7 +602,7 @@ Namespace WinForms
 
                     ' A depth of 0 turns the ripple off.
                     If (OnPressedDepth <> 0) AndAlso (_animationColorManager.IsAnimating()) Then
-                        Using bg As TextureBrush = New TextureBrush(DirectCast(PrepareRipple(Nothing), Bitmap))
+                        Using textureImage As Image = DirectCast(PrepareRipple(Nothing), Bitmap), bg As New TextureBrush(textureImage)
                             bg.TranslateTransform(0, 0)
                             G.FillPath(bg, _path)
                         End Using
@@ -642,6 +642,7 @@ Namespace WinForms
                 End Using
             Next
 
+            If g Is Nothing Then rippleGraphics.Dispose()
             Return rippleImage
         End Function
 

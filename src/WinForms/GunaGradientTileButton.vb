@@ -50,7 +50,7 @@ Public Class GunaGradientTileButton
     End Sub
 
     Public Sub PerformClick() Implements IButtonControl.PerformClick
-        Me.OnClick(EventArgs.Empty)
+        If Enabled Then Me.OnClick(EventArgs.Empty)
     End Sub
 
     Private mode As LinearGradientMode = LinearGradientMode.Horizontal
@@ -596,6 +596,7 @@ Public Class GunaGradientTileButton
         G.SmoothingMode = SmoothingMode.AntiAlias
         PaintHelper.DrawRoundedBorder(G, ctrlColor, bound, edgeRadius, borderSize)
 
+        G.Dispose()
         Return control
     End Function
     ''' <summary>
@@ -631,6 +632,7 @@ Public Class GunaGradientTileButton
             End Using
         Next
 
+        If nonAnimated Then bitmapGraph.Dispose()
         Return ctrl
     End Function
 
@@ -647,7 +649,7 @@ Public Class GunaGradientTileButton
             End If
         Else
             If Focused And Enabled And Not FocusedColor = Color.Empty Then
-                Using p As New TextureBrush(GetControlBitmap(FocusedColor, New Rectangle(0, 0, Width, Height), _radius, 3))
+                Using textureImage As Image = GetControlBitmap(FocusedColor, New Rectangle(0, 0, Width, Height), _radius, 3), p As New TextureBrush(textureImage)
                     p.TranslateTransform(0, 0)
                     G.FillPath(p, gradientPath)
                 End Using
@@ -707,7 +709,7 @@ Public Class GunaGradientTileButton
                 ' bitmap per paint.
                 If AnimationManager.IsAnimating() Then
 
-                    Using p As New TextureBrush(CType(DrawRipple(Nothing), Bitmap))
+                    Using textureImage As Image = CType(DrawRipple(Nothing), Bitmap), p As New TextureBrush(textureImage)
                         p.TranslateTransform(0, 0)
                         G.FillPath(p, gradientPath)
                     End Using

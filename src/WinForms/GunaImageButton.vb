@@ -32,7 +32,7 @@ Public Class GunaImageButton
     ''' Routes through OnClick, so keyboard and code clicks also take focus before Click is raised.
     ''' </summary>
     Public Sub PerformClick() Implements IButtonControl.PerformClick
-        Me.OnClick(EventArgs.Empty)
+        If Enabled Then Me.OnClick(EventArgs.Empty)
     End Sub
 
     ''' <summary>

@@ -73,7 +73,7 @@ Public Class GunaTileButton
     ''' Runs the same OnClick path as the mouse, so it also takes focus.
     ''' </summary>
     Public Sub PerformClick() Implements IButtonControl.PerformClick
-        OnClick(EventArgs.Empty)
+        If Enabled Then OnClick(EventArgs.Empty)
     End Sub
     ''' <summary>
     ''' Gets or sets a value that determines the rounding of the control's corners.
@@ -529,6 +529,7 @@ Public Class GunaTileButton
         PaintHelper.DrawRoundedBorder(g, focusedColor, r, _
                              radius1, penSize)
 
+        g.Dispose()
         Return bm
     End Function
     ''' <summary>
@@ -555,6 +556,7 @@ Public Class GunaTileButton
                 If (_rippleBrush IsNot Nothing) Then _rippleBrush.Dispose()
             End Try
         Next
+        If g Is Nothing Then _canvas.Dispose()
         Return _image
     End Function
 
@@ -568,12 +570,14 @@ Public Class GunaTileButton
             If Focused And Enabled And FocusedColor <> Color.Empty Then
                 ' The 3px outline is drawn into a control-sized bitmap and then filled through the
                 ' rounded path, which clips it to the corners.
-                Dim filliedBrush As TextureBrush = New TextureBrush(GetFocusedBuffer(FocusedColor, New Rectangle(0, 0, Width, Height), m_Radius, 3))
+                Dim textureImage As Image = GetFocusedBuffer(FocusedColor, New Rectangle(0, 0, Width, Height), m_Radius, 3)
+                Dim filliedBrush As TextureBrush = New TextureBrush(textureImage)
                 Try
                     filliedBrush.TranslateTransform(0, 0)
                     gr.FillPath(filliedBrush, graphicPath)
                 Finally
                     If filliedBrush IsNot Nothing Then filliedBrush.Dispose()
+                    textureImage.Dispose()
                 End Try
             End If
         End If
@@ -632,12 +636,14 @@ Public Class GunaTileButton
                 ' Rounded tiles route the ripple through a texture filled into graphicPath, so the
                 ' circle never spills past the corners.
                 If AnimationManager.IsAnimating() Then
-                    Dim textureBrush As TextureBrush = New TextureBrush(CType(DrawRippleButton(Nothing), Bitmap))
+                    Dim textureImage As Image = CType(DrawRippleButton(Nothing), Bitmap)
+                    Dim textureBrush As TextureBrush = New TextureBrush(textureImage)
                     Try
                         textureBrush.TranslateTransform(0, 0)
                         graph.FillPath(textureBrush, graphicPath)
                     Finally
                         If textureBrush IsNot Nothing Then textureBrush.Dispose()
+                        textureImage.Dispose()
                     End Try
                 End If
             End If

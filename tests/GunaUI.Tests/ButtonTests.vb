@@ -82,12 +82,17 @@ Public Class ButtonTests
         End Using
     End Sub
     <Fact>
-    Public Sub DialogResult_OfEachButtonClosesTheModalDialog()
+    Public Sub DialogResult_OfEachButtonClosesTheModalDialogAndADisabledOneIsNotClicked()
         Dim makers As New List(Of Func(Of IButtonControl)) From {
             Function() New GunaButton(), Function() New GunaAdvenceButton(), Function() New GunaTileButton(),
             Function() New GunaAdvenceTileButton(), Function() New GunaGradientButton(), Function() New GunaGradientTileButton(),
             Function() New GunaCircleButton(), Function() New GunaGradientCircleButton(), Function() New GunaImageButton()}
         For Each make In makers
+            Dim off = make(), clicks As Integer = 0
+            AddHandler CType(off, Control).Click, Sub() clicks += 1
+            CType(off, Control).Enabled = False
+            off.PerformClick()
+            Assert.Equal(0, clicks)
             Dim b = make()
             b.DialogResult = DialogResult.OK
             Using d As New Form
