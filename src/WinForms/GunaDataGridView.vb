@@ -19,7 +19,7 @@ Namespace WinForms
         ''' </summary>
         Private _Theme As GunaDataGridViewPresetThemes = GunaDataGridViewPresetThemes.Light
 
-        <DefaultValue(True)>
+        <DefaultValue(GunaDataGridViewPresetThemes.Guna)>
         <DisplayName("Theme")>
         <Description("Lets you choose and apply a preset theme from the current list of preset themes.")>
         <Category("Guna Properties")>

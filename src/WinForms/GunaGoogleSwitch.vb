@@ -125,7 +125,9 @@ Public Class GunaGoogleSwitch
         Using p As GraphicsPath = GraphicsHelper.RoundRect(New Rectangle(2, 3, W - 1, S - 1), 10)
             Using b As New SolidBrush(If(Checked = True, checked_on_color, checked_off_color))
                 g.FillPath(b, p)
-                g.DrawPath(New Pen(Color.FromArgb(150, If(Checked = True, checked_on_color, checked_off_color)), 1.0F), p)
+                Using outline As New Pen(Color.FromArgb(150, If(Checked = True, checked_on_color, checked_off_color)), 1.0F)
+                    g.DrawPath(outline, p)
+                End Using
                 ' The disabled overlay.
                 If Not Me.Enabled Then
                     PaintHelper.FillAndOutlinePath(g, p)

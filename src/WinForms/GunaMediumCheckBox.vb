@@ -170,7 +170,9 @@ Public Class GunaMediumCheckBox
         If Me.Checked Then
             ' The 18x18 check bitmap is scaled into a 17x17 square at (checkboxsize,
             ' checkboxsize).
-            g.DrawImage(DrawCheckMark(Me.FillColor), New Rectangle(Me.checkboxsize, Me.checkboxsize, 17, 17))
+            Using checkMark As Bitmap = DrawCheckMark(Me.FillColor)
+                g.DrawImage(checkMark, New Rectangle(Me.checkboxsize, Me.checkboxsize, 17, 17))
+            End Using
         Else
             Using sb As New SolidBrush(Me.BaseColor)
                 ' With checkboxsize = 1 this covers (3,3) to (16,16), leaving a 2-pixel ring of
@@ -202,6 +204,7 @@ Public Class GunaMediumCheckBox
         Using checkPen As New Pen(c, 2)
             gfx.DrawLines(checkPen, Me.checkpoints)
         End Using
+        gfx.Dispose()
 
         Return bmp
     End Function

@@ -98,13 +98,14 @@ Namespace WinForms
 
         Private Function GetControlScreenshot() As Bitmap
             Dim bmp As New Bitmap(Width, Height)
-            Dim g As Graphics = Graphics.FromImage(bmp)
-            If Image Is Nothing Then
-                ' With no image the rounded shape is filled with BaseColor so it stays visible.
-                g.FillRectangle(New System.Drawing.SolidBrush(_baseColor), ClientRectangle)
-                Return bmp
-            End If
-            g.DrawImage(Image, GetImgaeRectangle(SizeMode))
+            Using g As Graphics = Graphics.FromImage(bmp)
+                If Image Is Nothing Then
+                    ' With no image the rounded shape is filled with BaseColor so it stays visible.
+                    g.FillRectangle(New System.Drawing.SolidBrush(_baseColor), ClientRectangle)
+                    Return bmp
+                End If
+                g.DrawImage(Image, GetImgaeRectangle(SizeMode))
+            End Using
             Return bmp
         End Function
 
@@ -152,7 +153,7 @@ Namespace WinForms
                 e.Graphics.SmoothingMode = SmoothingMode.AntiAlias
                 ' The brush tiles from the client origin, so the off-screen bitmap lines up
                 ' one-to-one with the path.
-                Using brush As TextureBrush = New TextureBrush(GetControlScreenshot())
+                Using screenshot As Bitmap = GetControlScreenshot(), brush As New TextureBrush(screenshot)
                     brush.ScaleTransform(1, 1)
                     ' Width - 1 and Height - 1 keep the antialiased outline inside the client
                     ' area.

@@ -361,8 +361,9 @@ Namespace WinForms
                         target = New Rectangle(xProgress, 0, targetSize, Height)
                     Else
                         ' Fill length is scaled over the Minimum..Maximum span. For example, Width
-                        ' 200, Minimum 0, Maximum 100 and Value 25 give 50 px.
-                        targetSize = CInt(Width * CSng(Value - Minimum) / (Maximum - Minimum))
+                        ' 200, Minimum 0, Maximum 100 and Value 25 give 50 px. An empty span, where
+                        ' Value can only be Maximum, fills it all.
+                        targetSize = If(Maximum = Minimum, Width, CInt(Width * CSng(Value - Minimum) / (Maximum - Minimum)))
                         target = New Rectangle(0, 0, targetSize, Height)
                     End If
                     If _ColorStyle = UI.WinForms.ColorStyle.Default Then
@@ -386,7 +387,7 @@ Namespace WinForms
                         ' travels upward.
                         target = New Rectangle(0, Height - targetSize - xProgress, Width, targetSize)
                     Else
-                        targetSize = CInt(Height * CSng(Value - Minimum) / (Maximum - Minimum))
+                        targetSize = If(Maximum = Minimum, Height, CInt(Height * CSng(Value - Minimum) / (Maximum - Minimum)))
                         target = New Rectangle(0, Height - targetSize, Width, targetSize)
                     End If
                     If _ColorStyle = UI.WinForms.ColorStyle.Default Then
@@ -425,7 +426,9 @@ Namespace WinForms
             G.SmoothingMode = SmoothingMode.HighQuality
             'Draw base (background)
             Dim BaseRoundPath As GraphicsPath = GraphicsHelper.RoundRect(New Rectangle(0, 0, Width - 1, Height - 1), Radius * 2)
-            Texture.FillPath(New SolidBrush(IdleColor), BaseRoundPath)
+            Using idleBrush As New SolidBrush(IdleColor)
+                Texture.FillPath(idleBrush, BaseRoundPath)
+            End Using
             ' The outline is painted in IdleColor first so the rounded edge of the base is filled
             ' out before the progress is laid over it.
             PaintHelper.DrawRoundedBorder(Texture, IdleColor, New Rectangle(0, 0, Width, Height), Radius, 1)
@@ -439,7 +442,7 @@ Namespace WinForms
                         targetSize = CInt(Width / 3)
                         target = New Rectangle(xProgress, 0, targetSize, Height)
                     Else
-                        targetSize = CInt(Width * CSng(Value - Minimum) / (Maximum - Minimum))
+                        targetSize = If(Maximum = Minimum, Width, CInt(Width * CSng(Value - Minimum) / (Maximum - Minimum)))
                         ' The target is shrunk by 1 px so the rounded path stays inside the
                         ' bitmap.
                         target = New Rectangle(0, 0, targetSize - 1, Height - 1)
@@ -461,7 +464,7 @@ Namespace WinForms
                         targetSize = CInt(Height / 3)
                         target = New Rectangle(0, Height - targetSize - xProgress, Width, targetSize)
                     Else
-                        targetSize = CInt(Height * CSng(Value - Minimum) / (Maximum - Minimum))
+                        targetSize = If(Maximum = Minimum, Height, CInt(Height * CSng(Value - Minimum) / (Maximum - Minimum)))
                         target = New Rectangle(0, Height - targetSize, Width - 1, targetSize - 1)
                     End If
                     If _ColorStyle = UI.WinForms.ColorStyle.Default Then
@@ -487,6 +490,9 @@ Namespace WinForms
             If Not Enabled Then
                 PaintHelper.FillAndOutlinePath(G, BaseRoundPath)
             End If
+            BaseRoundPath.Dispose()
+            Texture.Dispose()
+            Maintex.Dispose()
         End Sub
 
         ''' <summary>

@@ -131,7 +131,10 @@ Partial Public Class GunaRadioButton
 
     Private Sub AdjustAuto()
         If AutoSize = True Then
-            Dim textSz As SizeF = CreateGraphics().MeasureString(Text, Font)
+            Dim textSz As SizeF
+            Using measure As Graphics = CreateGraphics()
+                textSz = measure.MeasureString(Text, Font)
+            End Using
             ' Width is the text width plus 26 for the circle and its gap, height the text height
             ' plus 2, neither under 20. Text 40 × 15 gives a 66 × 20 control.
             Width = CInt(Math.Max(20.0F, textSz.Width + 26.0F))
@@ -173,6 +176,7 @@ Partial Public Class GunaRadioButton
                 End Using
             End If
         End Using
+        g.Dispose()
 
         Return bmp
 
@@ -194,7 +198,9 @@ Partial Public Class GunaRadioButton
                      .LineAlignment = StringAlignment.Center
                      })
 
-        g.DrawImage(DrawCircle(), rect)
+        Using circle As Image = DrawCircle()
+            g.DrawImage(circle, rect)
+        End Using
         MyBase.OnPaint(e)
 
     End Sub

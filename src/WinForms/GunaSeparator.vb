@@ -75,7 +75,9 @@ Public Class GunaSeparator : Inherits Control
             x = CInt(Math.Truncate(Width / 2.0) - CInt(Math.Truncate(Thickness / 2.0)))
             line = New Rectangle(x, y, Thickness, Height)
         End If
-        G.FillRectangle(New SolidBrush(m_LineColor), line)
+        Using lineBrush As New SolidBrush(m_LineColor)
+            G.FillRectangle(lineBrush, line)
+        End Using
         MyBase.OnPaint(e)
     End Sub
 

@@ -34,7 +34,7 @@ Namespace WinForms
                 Return _baseDepth
             End Get
             Set(value As Integer)
-                _baseDepth = value
+                _baseDepth = Math.Max(0, Math.Min(255, value))
                 Call Me.Invalidate()
             End Set
         End Property
@@ -74,10 +74,12 @@ Namespace WinForms
                 Next
             End If
 
-            ' BaseDepth is the tint's alpha, so it must stay within 0-255 or FromArgb throws. For
-            ' example, 128 blends about half of BaseColor over the copied background.
+            ' BaseDepth is the tint's alpha, which its setter holds within 0-255. For example, 128
+            ' blends about half of BaseColor over the copied background.
             If _baseDepth > 0 Then
-                Call g.FillRectangle(New SolidBrush(Color.FromArgb(_baseDepth, _baseColor)), ClientRectangle)
+                Using tint As New SolidBrush(Color.FromArgb(_baseDepth, _baseColor))
+                    Call g.FillRectangle(tint, ClientRectangle)
+                End Using
             End If
         End Sub
 

@@ -198,6 +198,11 @@ Public Class DisplayTests
             p.Maximum = 1000
             p.Value = 3
             Assert.True(UI.Near(along(UI.Snap(p), length \ 2), Color.White))
+            ' A range of one value holds Value at it: the bar is full, rounded or flat.
+            p.Minimum = 1000
+            Assert.False(UI.Near(along(UI.Snap(p), length \ 2), Color.White))
+            p.Radius = 0
+            Assert.False(UI.Near(along(UI.Snap(p), length \ 2), Color.White))
         End Using
     End Sub
 
