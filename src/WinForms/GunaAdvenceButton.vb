@@ -668,6 +668,7 @@ Namespace WinForms
             Using pan As Pen = New Pen(drawColor, 1)
                 g.DrawPath(pan, gp)
             End Using
+            gp.Dispose()
             g.Dispose()
             Return bmp
         End Function
