@@ -92,10 +92,10 @@ Public Class DisplayTests
             Assert.False(shadow.ShowInTaskbar)
             Assert.Equal(FormBorderStyle.None, shadow.FormBorderStyle)
             Assert.True(shadow.Visible)
-            Assert.True(shadow.Bounds.Contains(f.Bounds) AndAlso shadow.Bounds <> f.Bounds)
+            ' The window manager places windows in its own time: the shadow is given until it has.
+            Assert.True(UI.WaitFor(Function() shadow.Bounds.Contains(f.Bounds) AndAlso shadow.Bounds <> f.Bounds))
             f.Bounds = New Rectangle(50, 60, 300, 200)
-            UI.Pump()
-            Assert.True(shadow.Bounds.Contains(f.Bounds) AndAlso shadow.Width < 330)
+            Assert.True(UI.WaitFor(Function() shadow.Bounds.Contains(f.Bounds) AndAlso shadow.Width < 330))
             f.Hide()
             Assert.False(shadow.Visible)
             f.Show()
