@@ -9,7 +9,7 @@ Namespace WinForms
 
     ''' <summary>
     ''' Owner-drawn drop-down list. The closed box is painted in OnPaint and the list rows in
-    ''' OnDrawItem, and the two share one text offset, m_CueBanner.
+    ''' OnDrawItem, and the two share one text offset, m_TextLeft.
     ''' </summary>
     <ToolboxBitmap(GetType(System.Windows.Forms.ComboBox))>
     Public Class GunaComboBox
@@ -31,7 +31,7 @@ Namespace WinForms
         ''' Left X of the text drawn in the closed box. OnPaint sets it and OnDrawItem reuses it, so
         ''' row text lines up with the box text. It stays 0 until text has been painted once.
         ''' </summary>
-        Private m_CueBanner As Integer = 0
+        Private m_TextLeft As Integer = 0
 
         ''' <summary>
         ''' Rebuilt in OnPaint when Radius &gt; 0. PaintFocused fills through it, so it must run
@@ -193,7 +193,7 @@ Namespace WinForms
                     PaintHelper.DrawCenteredText(e.Graphics, _
                                  GetItemText(Items(e.Index)) _
                                  , e.Font, m_OnHoverItemForeColor, _
-                                 New Rectangle(m_CueBanner, _
+                                 New Rectangle(m_TextLeft, _
                                                e.Bounds.Y, _
                                                e.Bounds.Width, _
                                                e.Bounds.Height), _
@@ -210,7 +210,7 @@ Namespace WinForms
                                  GetItemText(Items(e.Index)), _
                                  e.Font, _
                                  ForeColor, _
-                                 New Rectangle(m_CueBanner, _
+                                 New Rectangle(m_TextLeft, _
                                                e.Bounds.Y, _
                                                e.Bounds.Width, _
                                                e.Bounds.Height), _
@@ -314,28 +314,26 @@ Namespace WinForms
 
             End If
 
-            Dim doubleHeight As Integer = 0
-            Dim singleYcord As Integer = 0
+            Dim cornerIndent As Integer = 0
 
             If m_Radius > 0 Then
                 ' The text moves right with the corner. For example, Radius 9 gives 3, so the text
                 ' starts at x = 6 + 3 = 9.
-                doubleHeight = CInt(m_Radius / 3.0)
-                singleYcord = CInt(m_Radius / 3.0)
+                cornerIndent = CInt(m_Radius / 3.0)
             End If
 
             Try
-                ' With empty Text nothing is drawn here and m_CueBanner keeps its previous value.
+                ' With empty Text nothing is drawn here and m_TextLeft keeps its previous value.
                 If Text <> String.Empty Then
 
-                    Dim triangleY As Double = (Height - 1) / 2
-                    Dim triangleSize As SizeF = graph.MeasureString(Text, Font)
+                    Dim middleY As Double = (Height - 1) / 2
+                    Dim textSize As SizeF = graph.MeasureString(Text, Font)
                     ' This is the Y of the text's top edge: the vertical centre minus half the
                     ' text height. For example, Height 26 and text height 19 give 12.5 - 9.5 = 3.
-                    Dim triangleX As Integer = CInt(triangleY - (triangleSize.Height / 2))
-                    m_CueBanner = 6 + doubleHeight
+                    Dim textTop As Integer = CInt(middleY - (textSize.Height / 2))
+                    m_TextLeft = 6 + cornerIndent
 
-                    graph.DrawString(Text, Font, New SolidBrush(ForeColor), New Point(m_CueBanner, triangleX))
+                    graph.DrawString(Text, Font, New SolidBrush(ForeColor), New Point(m_TextLeft, textTop))
 
                 End If
             Catch ex As Exception

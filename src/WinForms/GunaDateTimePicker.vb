@@ -287,8 +287,7 @@ Public Class GunaDateTimePicker
     Protected Overrides Sub OnMouseMove(e As MouseEventArgs)
         ' Stored for OnClick, which only gets EventArgs and needs the pointer position to hit-test
         ' the check box.
-        _mouseX = _
-        e.Location.X
+        _mouseX = e.Location.X
         MyBase.OnMouseMove(e)
     End Sub
 
@@ -481,13 +480,8 @@ Public Class GunaDateTimePicker
             ' Returns the earlier of the culture calendar's limit and the picker's limit,
             ' comparing years only. A calendar ending in year 9999 against a picker limit in year
             ' 9998 yields the picker limit.
-            Dim maxSupported As DateTime = _
-            CultureInfo.CurrentCulture.Calendar.MaxSupportedDateTime
-            Dim maxSupportedYear As Integer = _
-            maxSupported.Year
-            Dim pickerMax As DateTime = _
-            DateTimePicker.MaxDateTime
-            If maxSupportedYear > pickerMax.Year Then
+            Dim maxSupported As DateTime = CultureInfo.CurrentCulture.Calendar.MaxSupportedDateTime
+            If maxSupported.Year > DateTimePicker.MaxDateTime.Year Then
                 Return DateTimePicker.MaxDateTime
             End If
 
@@ -507,8 +501,7 @@ Public Class GunaDateTimePicker
 
     Public Shared ReadOnly Property MinimumDateTime As DateTime
         Get
-            Dim minSupported As DateTime = _
-            CultureInfo.CurrentCulture.Calendar.MinSupportedDateTime
+            Dim minSupported As DateTime = CultureInfo.CurrentCulture.Calendar.MinSupportedDateTime
             ' Floors the minimum at 1 January 1753, comparing years only.
             If minSupported.Year < 1753 Then
                 Return New DateTime(1753, 1, 1)

@@ -24,8 +24,8 @@ Public Class GunaHScrollBar
         Height = 10
         SetupBarVariables()
         BackColor = Color.Transparent
-        timerContinuesScroll.Interval = 20
-        AddHandler timerContinuesScroll.Tick, AddressOf ContinuesScrollTimer
+        timerContinuousScroll.Interval = 20
+        AddHandler timerContinuousScroll.Tick, AddressOf ContinuousScrollTimer_Tick
         SetupBarVariables()
     End Sub
 
@@ -40,63 +40,63 @@ Public Class GunaHScrollBar
     <Browsable(False), EditorBrowsable(EditorBrowsableState.Never)>
     Public Overloads Property ForeColor As Color
 
-    Private ShowLeftRightButtons As Boolean = True
-    Private ShowUpDownButtons As Boolean = True
+    Private firstVerticalScroll As Boolean = True
+    Private firstHorizontalScroll As Boolean = True
     Private barOrientation As ScrollOrientation = ScrollOrientation.VerticalScroll
 
-    Private Sub OnScroll(c_event As ScrollEventType, c_oldValue As Integer, c_newValue As Integer, c_barOrientation As ScrollOrientation)
-        If c_oldValue <> c_newValue Then
+    Private Sub OnScroll(eventType As ScrollEventType, oldValue As Integer, newValue As Integer, scrollOrientation As ScrollOrientation)
+        If oldValue <> newValue Then
             RaiseEvent ValueChanged(Me, EventArgs.Empty)
         End If
         ' ScrollEvent is the backing field Visual Basic generates for the Scroll event; it is
         ' Nothing while no handler is attached.
         If ScrollEvent IsNot Nothing Then
 
-            If c_barOrientation = ScrollOrientation.HorizontalScroll Then
+            If scrollOrientation = ScrollOrientation.HorizontalScroll Then
                 ' The first event after the bar is built or after an EndScroll is raised as First;
                 ' the ones after it keep their own type until the next EndScroll.
-                If c_event <> ScrollEventType.EndScroll AndAlso ShowUpDownButtons Then
-                    c_event = ScrollEventType.First
-                    ShowUpDownButtons = False
-                ElseIf Not ShowUpDownButtons AndAlso c_event = ScrollEventType.EndScroll Then
-                    ShowUpDownButtons = True
+                If eventType <> ScrollEventType.EndScroll AndAlso firstHorizontalScroll Then
+                    eventType = ScrollEventType.First
+                    firstHorizontalScroll = False
+                ElseIf Not firstHorizontalScroll AndAlso eventType = ScrollEventType.EndScroll Then
+                    firstHorizontalScroll = True
                 End If
             Else
-                If c_event <> ScrollEventType.EndScroll AndAlso ShowLeftRightButtons Then
-                    c_event = ScrollEventType.First
-                    ShowLeftRightButtons = False
-                ElseIf Not ShowLeftRightButtons AndAlso c_event = ScrollEventType.EndScroll Then
-                    ShowLeftRightButtons = True
+                If eventType <> ScrollEventType.EndScroll AndAlso firstVerticalScroll Then
+                    eventType = ScrollEventType.First
+                    firstVerticalScroll = False
+                ElseIf Not firstVerticalScroll AndAlso eventType = ScrollEventType.EndScroll Then
+                    firstVerticalScroll = True
                 End If
             End If
 
-            RaiseEvent Scroll(Me, New ScrollEventArgs(c_event, c_oldValue, c_newValue, c_barOrientation))
+            RaiseEvent Scroll(Me, New ScrollEventArgs(eventType, oldValue, newValue, scrollOrientation))
         End If
     End Sub
-    Private MouseWheelBarPartitionsField As Integer = 10
+    Private _mouseWheelBarPartitions As Integer = 10
     <DefaultValue(10)>
     Public Property MouseWheelBarPartitions As Integer
         Get
-            Return MouseWheelBarPartitionsField
+            Return _mouseWheelBarPartitions
         End Get
         Set(ByVal value As Integer)
             ' Zero or negative would divide by zero in the wheel step, so it throws instead.
             If value > 0 Then
-                MouseWheelBarPartitionsField = value
+                _mouseWheelBarPartitions = value
             Else
                 Throw New ArgumentOutOfRangeException("MouseWheelBarPartitions", "Scroll parts must be > 0")
             End If
         End Set
     End Property
 
-    Private Scrollbar_Size As Integer = 10
+    Private _scrollbarSize As Integer = 10
     <DefaultValue(10)>
     Public Property ScrollbarSize As Integer
         Get
-            Return Scrollbar_Size
+            Return _scrollbarSize
         End Get
         Set(value As Integer)
-            Scrollbar_Size = value
+            _scrollbarSize = value
             Invalidate()
         End Set
     End Property
@@ -127,7 +127,7 @@ Public Class GunaHScrollBar
             End If
             SetupBarVariables()
             If (barValue < value) Then
-                lastMouseEntryWasInBar = True
+                suppressWheelHighlight = True
                 Me.Value = value
                 Return
             End If
@@ -160,7 +160,7 @@ Public Class GunaHScrollBar
             If (barValue > value) Then
                 ' Setting the flag keeps this clamping assignment from flashing the wheel
                 ' highlight.
-                lastMouseEntryWasInBar = True
+                suppressWheelHighlight = True
                 Me.Value = barMaximum
                 Return
             End If
@@ -244,10 +244,10 @@ Public Class GunaHScrollBar
             ' an accepted value is never below Minimum, which is at least 0.
             OnScroll(ScrollEventType.ThumbPosition, -1, value, barOrientation)
 
-            ' Only the Minimum and Maximum setters raise lastMouseEntryWasInBar. Wheel and
+            ' Only the Minimum and Maximum setters raise suppressWheelHighlight. Wheel and
             ' keyboard changes therefore start the one-second highlight, and the flag is cleared
             ' again after one suppressed pass.
-            If Not lastMouseEntryWasInBar AndAlso HighlightOnWheel Then
+            If Not suppressWheelHighlight AndAlso HighlightOnWheel Then
                 If Not isHovered Then
                     isHovered = True
                 End If
@@ -264,7 +264,7 @@ Public Class GunaHScrollBar
                     hoverTimer.Enabled = True
                 End If
             Else
-                lastMouseEntryWasInBar = False
+                suppressWheelHighlight = False
             End If
             Invalidate()
         End Set
@@ -384,7 +384,6 @@ Public Class GunaHScrollBar
     End Property
 
     Protected Overridable Sub OnPaintForeground(e As PaintEventArgs)
-        Dim scrollColor As Color = _scrollIdleColor
         Dim thumbPaintColor As Color
         ' Hover and pressed colours are used only while the control has focus. Otherwise the thumb
         ' is always drawn in ThumbColor.
@@ -395,7 +394,7 @@ Public Class GunaHScrollBar
         Else
             thumbPaintColor = ThumbColor
         End If
-        DrawScrollBar(e.Graphics, scrollColor, thumbPaintColor)
+        DrawScrollBar(e.Graphics, _scrollIdleColor, thumbPaintColor)
     End Sub
 
     Private Sub DrawScrollBar(g As Graphics, trackColor As Color, barColor As Color)
@@ -405,17 +404,17 @@ Public Class GunaHScrollBar
             ' A radius of 0 draws plain rectangles with no anti-aliasing.
             If barOrientation = ScrollOrientation.VerticalScroll Then
                 ' The vertical track is centred horizontally and ends at barEnd.
-                FillVerticalPart(g, barBrush, New Rectangle(CInt(Width / 2 - Scrollbar_Size / 2), 0, Scrollbar_Size, barEnd), trackColor)
+                FillVerticalPart(g, barBrush, New Rectangle(CInt(Width / 2 - _scrollbarSize / 2), 0, _scrollbarSize, barEnd), trackColor)
             ElseIf _thumbRadius <> 0 Then
                 g.SmoothingMode = SmoothingMode.HighQuality
                 ' The track is centred vertically at Height/2 minus half of ScrollbarSize. For
                 ' example, Height 20 and size 10 put it at y = 5. The width and height are reduced
                 ' by 1 so that the outline stays inside the control.
-                Dim path = GraphicsHelper.RoundRect(New Rectangle(0, CInt(Me.Height / 2 - Scrollbar_Size / 2), Me.Width - 1, Scrollbar_Size - 1), _thumbRadius * 2)
+                Dim path = GraphicsHelper.RoundRect(New Rectangle(0, CInt(Me.Height / 2 - _scrollbarSize / 2), Me.Width - 1, _scrollbarSize - 1), _thumbRadius * 2)
                 g.FillPath(barBrush, path)
                 PaintHelper.DrawAlphaPathOutline(g, path, 100, trackColor, 1)
             Else
-                g.FillRectangle(barBrush, New Rectangle(0, CInt(Height / 2 - Scrollbar_Size / 2), Width, Scrollbar_Size))
+                g.FillRectangle(barBrush, New Rectangle(0, CInt(Height / 2 - _scrollbarSize / 2), Width, _scrollbarSize))
             End If
         Finally
             If barBrush IsNot Nothing Then
@@ -427,14 +426,14 @@ Public Class GunaHScrollBar
         Dim thumbBrush As New SolidBrush(barColor)
         Try
             If barOrientation = ScrollOrientation.VerticalScroll Then
-                FillVerticalPart(g, thumbBrush, New Rectangle(CInt(Width / 2 - Scrollbar_Size / 2), thumbRect.Y, Scrollbar_Size, thumbRect.Height), barColor)
+                FillVerticalPart(g, thumbBrush, New Rectangle(CInt(Width / 2 - _scrollbarSize / 2), thumbRect.Y, _scrollbarSize, thumbRect.Height), barColor)
             ElseIf _thumbRadius <> 0 Then
-                Dim path = GraphicsHelper.RoundRect(New Rectangle(thumbRect.X, CInt(Me.Height / 2 - Scrollbar_Size / 2), thumbRect.Width - 1, Scrollbar_Size - 1), _thumbRadius * 2)
+                Dim path = GraphicsHelper.RoundRect(New Rectangle(thumbRect.X, CInt(Me.Height / 2 - _scrollbarSize / 2), thumbRect.Width - 1, _scrollbarSize - 1), _thumbRadius * 2)
                 g.FillPath(thumbBrush, path)
                 PaintHelper.DrawAlphaPathOutline(g, path, 100, barColor, 1)
             Else
                 g.FillRectangle(thumbBrush,
-                                    New Rectangle(thumbRect.X, CInt(Height / 2 - Scrollbar_Size / 2), thumbRect.Width, Scrollbar_Size))
+                                    New Rectangle(thumbRect.X, CInt(Height / 2 - _scrollbarSize / 2), thumbRect.Width, _scrollbarSize))
             End If
         Finally
             If thumbBrush IsNot Nothing Then
@@ -527,9 +526,9 @@ Public Class GunaHScrollBar
             ' A click before the thumb pages toward Minimum and a click after it pages toward
             ' Maximum. The position is kept so that paging stops when the thumb reaches it.
             If mouseDownPosition < (If(barOrientation = ScrollOrientation.VerticalScroll, thumbRect.Top, thumbRect.Left)) Then
-                upButtonPressed = True
+                trackBeforeThumbPressed = True
             Else
-                downButtonPressed = True
+                trackAfterThumbPressed = True
             End If
 
             ' The first page happens immediately. The hold timer then repeats it while the button
@@ -554,11 +553,11 @@ Public Class GunaHScrollBar
                 ' The old value of -1 makes OnScroll raise ValueChanged at the end of every drag,
                 ' even when the drag left the value where it started.
                 OnScroll(ScrollEventType.EndScroll, -1, barValue, barOrientation)
-            ElseIf upButtonPressed Then
-                upButtonPressed = False
+            ElseIf trackBeforeThumbPressed Then
+                trackBeforeThumbPressed = False
                 StopTimer()
-            ElseIf downButtonPressed Then
-                downButtonPressed = False
+            ElseIf trackAfterThumbPressed Then
+                trackAfterThumbPressed = False
                 StopTimer()
             End If
             Invalidate()
@@ -575,52 +574,52 @@ Public Class GunaHScrollBar
         Invalidate()
         MyBase.OnMouseLeave(e)
         ' Leaving the control stops auto-repeat paging even while the button is held.
-        ContinuesScrollStop()
+        ContinuousScrollStop()
     End Sub
     Protected Overrides Sub OnMouseMove(e As MouseEventArgs)
         MyBase.OnMouseMove(e)
 
         If e.Button = Windows.Forms.MouseButtons.Left Then
             If scrollbarDragging Then
-                Dim scrollThumbLastPosition As Integer = Me.barValue
-                Dim scrollThumbDragPosition As Integer = If(barOrientation <> ScrollOrientation.VerticalScroll, e.Location.X, e.Location.Y)
+                Dim lastValue As Integer = Me.barValue
+                Dim dragPosition As Integer = If(barOrientation <> ScrollOrientation.VerticalScroll, e.Location.X, e.Location.Y)
 
-                Dim thumbPosition As Integer = If(barOrientation = ScrollOrientation.VerticalScroll, visibleLength, visibleWidth)
+                Dim thumbLength As Integer = If(barOrientation = ScrollOrientation.VerticalScroll, thumbHeight, thumbWidth)
                 ' Past either end, allowing for the grab offset, the thumb pins to its limit and
                 ' the value becomes exactly Minimum or Maximum.
-                If scrollThumbDragPosition <= thumbTopLimit + thumbMousePosition Then
+                If dragPosition <= thumbTopLimit + thumbMousePosition Then
                     SetupThumbPosition(thumbTopLimit)
                     barValue = Minimum
                     Invalidate()
-                ElseIf scrollThumbDragPosition >= thumbBottomLimit + thumbMousePosition Then
+                ElseIf dragPosition >= thumbBottomLimit + thumbMousePosition Then
                     SetupThumbPosition(thumbBottomLimit)
                     barValue = Maximum
                     Invalidate()
                 Else
-                    SetupThumbPosition(scrollThumbDragPosition - thumbMousePosition)
-                    Dim thumbSizePos, thumbPos As Integer
-                    thumbSizePos = barEnd - thumbPosition
+                    SetupThumbPosition(dragPosition - thumbMousePosition)
+                    Dim thumbTravel, thumbPos As Integer
+                    thumbTravel = barEnd - thumbLength
                     If barOrientation = ScrollOrientation.VerticalScroll Then
                         thumbPos = thumbRect.Top
                     Else
                         thumbPos = thumbRect.Left
                     End If
-                    Dim thumbPercent As Single = If(thumbSizePos = 0, 0F, thumbPos / CSng(thumbSizePos))
+                    Dim thumbPercent As Single = If(thumbTravel = 0, 0F, thumbPos / CSng(thumbTravel))
                     ' The value is set on the field, bypassing the Value setter, so dragging never
                     ' starts the wheel highlight.
                     barValue = CInt(thumbPercent * (Maximum - Minimum) + Minimum)
                 End If
 
                 ' ThumbTrack is raised only when the drag actually changed the value.
-                If scrollThumbLastPosition <> barValue Then
-                    OnScroll(ScrollEventType.ThumbTrack, scrollThumbLastPosition, barValue, barOrientation)
+                If lastValue <> barValue Then
+                    OnScroll(ScrollEventType.ThumbTrack, lastValue, barValue, barOrientation)
                     Me.Invalidate()
                 End If
             End If
         Else
             ' Moving outside the client area without the left button stops any auto-repeat paging.
             If Not ClientRectangle.Contains(e.Location) Then
-                ContinuesScrollStop()
+                ContinuousScrollStop()
                 Return
             End If
             If e.Button = Windows.Forms.MouseButtons.None Then
@@ -659,27 +658,27 @@ Public Class GunaHScrollBar
         SetupBarVariables()
     End Sub
     Protected Overrides Function ProcessDialogKey(keyData As Keys) As Boolean
-        Dim KeyUpDown As Keys = Keys.Up
-        Dim KeyDownUp As Keys = Keys.Down
+        Dim decreaseKey As Keys = Keys.Up
+        Dim increaseKey As Keys = Keys.Down
         If barOrientation = ScrollOrientation.HorizontalScroll Then
             ' A horizontal bar steps with Left and Right in place of Up and Down.
-            KeyUpDown = Keys.Left
-            KeyDownUp = Keys.Right
+            decreaseKey = Keys.Left
+            increaseKey = Keys.Right
         End If
-        If keyData = KeyUpDown Then
+        If keyData = decreaseKey Then
             ' Arrow steps go through the Value setter, so a step that would pass a limit is
             ' dropped. For example, at 98 with SmallChange 5, Right does nothing.
             Me.Value -= Me.SmallChange
             ' Returning True consumes the key so that it does not move focus to another control.
             Return True
         End If
-        If keyData = KeyDownUp Then
+        If keyData = increaseKey Then
             Me.Value += Me.SmallChange
             Return True
         End If
         If keyData = Keys.PageUp Then
             ' Paging clamps at the limits, unlike the arrow steps.
-            Me.Value = GetChangeBySrollEvent(False, True)
+            Me.Value = GetChangeByScrollEvent(False, True)
             Return True
         End If
         If keyData = Keys.PageDown Then
@@ -707,8 +706,8 @@ Public Class GunaHScrollBar
         Invalidate()
     End Sub
 
-    Private visibleWidth As Integer = 6
-    Private visibleLength As Integer
+    Private thumbWidth As Integer = 6
+    Private thumbHeight As Integer
     Private barEnd, thumbBottomLimit, thumbTopLimit As Integer
     ''' <summary>
     ''' How far above the bottom the vertical track ends (GunaVScrollBar.OffsetY).
@@ -716,12 +715,12 @@ Public Class GunaHScrollBar
     Protected barEndOffset As Integer
     Private barRect As Rectangle
     Private thumbRect As Rectangle
-    Private upButtonPressed As Boolean
-    Private downButtonPressed As Boolean
-    Private lastMouseEntryWasInBar As Boolean
+    Private trackBeforeThumbPressed As Boolean
+    Private trackAfterThumbPressed As Boolean
+    Private suppressWheelHighlight As Boolean
     Private thumbMousePosition As Integer
 
-    Private timerContinuesScroll As New Timer()
+    Private timerContinuousScroll As New Timer()
     Private isUpdating As Boolean
 
     Protected Sub SetupBarVariables()
@@ -729,12 +728,12 @@ Public Class GunaHScrollBar
         If Not isUpdating Then
 
             If barOrientation = ScrollOrientation.VerticalScroll Then
-                visibleWidth = If(Me.Width > 0, Me.Width, 10)
-                visibleLength = CalculateThumbSize()
+                thumbWidth = If(Me.Width > 0, Me.Width, 10)
+                thumbHeight = CalculateThumbSize()
                 barRect = ClientRectangle
                 barRect.Inflate(-1, -1)
                 'Thumb Parameters
-                thumbRect = New Rectangle(ClientRectangle.Left, ClientRectangle.Top, visibleWidth, visibleLength)
+                thumbRect = New Rectangle(ClientRectangle.Left, ClientRectangle.Top, thumbWidth, thumbHeight)
                 thumbMousePosition = CInt(thumbRect.Height / 2)
                 barEnd = ClientRectangle.Bottom - barEndOffset
                 thumbBottomLimit = barEnd - thumbRect.Height
@@ -742,12 +741,12 @@ Public Class GunaHScrollBar
             Else
                 ' For a horizontal bar the thumb is as tall as the control (10 if the height is 0)
                 ' and its width comes from CalculateThumbSize.
-                visibleLength = If(Me.Height > 0, Me.Height, 10)
-                visibleWidth = CalculateThumbSize()
+                thumbHeight = If(Me.Height > 0, Me.Height, 10)
+                thumbWidth = CalculateThumbSize()
                 barRect = ClientRectangle
                 barRect.Inflate(-1, -1)
                 'Thumb Parameters
-                thumbRect = New Rectangle(ClientRectangle.Left, ClientRectangle.Top, visibleWidth, visibleLength)
+                thumbRect = New Rectangle(ClientRectangle.Left, ClientRectangle.Top, thumbWidth, thumbHeight)
                 thumbMousePosition = CInt(thumbRect.Width / 2)
                 barEnd = ClientRectangle.Right
                 ' The thumb's left edge can travel from the left edge to Right minus the thumb
@@ -762,18 +761,18 @@ Public Class GunaHScrollBar
 
     End Sub
 
-    Private Sub ContinuesScrollStop()
-        upButtonPressed = False
-        downButtonPressed = False
+    Private Sub ContinuousScrollStop()
+        trackBeforeThumbPressed = False
+        trackAfterThumbPressed = False
         StopTimer()
         Me.Invalidate()
     End Sub
 
-    Private Sub ContinuesScrollTimer(sender As Object, e As EventArgs)
+    Private Sub ContinuousScrollTimer_Tick(sender As Object, e As EventArgs)
         PerformScrollAndUpdate(True)
     End Sub
 
-    Private Function GetChangeBySrollEvent(smallOrLarge As Boolean, decrease As Boolean) As Integer
+    Private Function GetChangeByScrollEvent(smallOrLarge As Boolean, decrease As Boolean) As Integer
         Dim result As Integer
 
         If (decrease = True) Then
@@ -795,18 +794,18 @@ Public Class GunaHScrollBar
     End Function
     Private Function GetThumbPosition() As Integer
         Dim retVal As Integer
-        If visibleLength = 0 OrElse visibleWidth = 0 Then
+        If thumbHeight = 0 OrElse thumbWidth = 0 Then
             retVal = 0
         Else
-            Dim thumbPixel As Integer
+            Dim thumbLength As Integer
             If barOrientation = ScrollOrientation.VerticalScroll Then
-                thumbPixel = visibleLength
+                thumbLength = thumbHeight
             Else
-                thumbPixel = visibleWidth
+                thumbLength = thumbWidth
             End If
 
             ' The thumb's left (top) edge travels over the bar less the thumb's own length.
-            Dim pixelRange As Integer = barEnd - thumbPixel
+            Dim pixelRange As Integer = barEnd - thumbLength
             Dim totalValues As Integer = (Maximum - Minimum)
             ' A zero range maps to the start instead of dividing by zero.
             Dim thumbPercent As Single = If(totalValues = 0, 0.0F, (CSng(barValue) - CSng(Minimum)) / totalValues)
@@ -852,30 +851,30 @@ Public Class GunaHScrollBar
     ''' held click therefore pages once, pauses, and then pages rapidly.
     ''' </summary>
     Private Sub StartHoldTimer()
-        If (Not (timerContinuesScroll.Enabled)) Then
-            timerContinuesScroll.Interval = 600
-            timerContinuesScroll.Enabled = True
+        If (Not (timerContinuousScroll.Enabled)) Then
+            timerContinuousScroll.Interval = 600
+            timerContinuousScroll.Enabled = True
             Return
         End If
-        timerContinuesScroll.Interval = 10
+        timerContinuousScroll.Interval = 10
     End Sub
 
     Private Sub StopTimer()
-        timerContinuesScroll.Enabled = False
+        timerContinuousScroll.Enabled = False
     End Sub
 
     ''' <summary>
     ''' Only the coordinate along the bar's axis is changed; the thumb's size stays as it is.
     ''' </summary>
-    Private Sub SetupThumbPosition(c_start As Integer)
+    Private Sub SetupThumbPosition(position As Integer)
         If (barOrientation = ScrollOrientation.VerticalScroll) Then
-            thumbRect.Y = c_start
+            thumbRect.Y = position
             Return
         End If
-        thumbRect.X = c_start
+        thumbRect.X = position
     End Sub
 
-    Private Sub PerformScrollAndUpdate(c_keepTimer As Boolean)
+    Private Sub PerformScrollAndUpdate(keepTimer As Boolean)
         Dim lastValue As Integer = barValue
         Dim eventType As ScrollEventType = ScrollEventType.First
         Dim thumbMin, thumbLength As Integer
@@ -889,9 +888,9 @@ Public Class GunaHScrollBar
 
         ' Paging continues only while the clicked point is still past the thumb's far edge, so
         ' auto-repeat stops once the thumb has reached the pointer.
-        If downButtonPressed AndAlso ((thumbMin + thumbLength) < mouseDownPosition) Then
+        If trackAfterThumbPressed AndAlso ((thumbMin + thumbLength) < mouseDownPosition) Then
             eventType = ScrollEventType.LargeIncrement
-            barValue = GetChangeBySrollEvent(False, False)
+            barValue = GetChangeByScrollEvent(False, False)
             If barValue = Maximum Then
                 SetupThumbPosition(thumbBottomLimit)
                 eventType = ScrollEventType.Last
@@ -899,10 +898,10 @@ Public Class GunaHScrollBar
                 SetupThumbPosition(Math.Min(thumbBottomLimit, GetThumbPosition()))
             End If
 
-        ElseIf upButtonPressed AndAlso thumbMin > mouseDownPosition Then
+        ElseIf trackBeforeThumbPressed AndAlso thumbMin > mouseDownPosition Then
 
             eventType = ScrollEventType.LargeDecrement
-            barValue = GetChangeBySrollEvent(False, True)
+            barValue = GetChangeByScrollEvent(False, True)
             If barValue = Minimum Then
                 SetupThumbPosition(thumbTopLimit)
                 eventType = ScrollEventType.First
@@ -916,7 +915,7 @@ Public Class GunaHScrollBar
         If lastValue <> barValue Then
             OnScroll(eventType, lastValue, barValue, barOrientation)
             Invalidate()
-            If c_keepTimer Then
+            If keepTimer Then
                 StartHoldTimer()
             End If
         End If

@@ -105,7 +105,7 @@ Namespace WinForms
             End Get
         End Property
         Public Overloads Sub Focus()
-            Dim f = TextBox1.Focus
+            TextBox1.Focus()
         End Sub
         Public Overloads Sub [Select]()
             TextBox1.Select()
@@ -321,9 +321,8 @@ Namespace WinForms
                 Height = TextBox1.Height + 10
             End If
             TextBox1.Top = 5
-            Dim textOffsetX As Integer = Me.TextOffsetX
-            TextBox1.Left = textOffsetX
-            TextBox1.Width = Width - textOffsetX * 2
+            TextBox1.Left = TextOffsetX
+            TextBox1.Width = Width - TextOffsetX * 2
         End Sub
 
         Protected Overrides Sub OnClick(e As EventArgs)
@@ -332,7 +331,7 @@ Namespace WinForms
         End Sub
         Protected Overrides Sub OnDoubleClick(e As EventArgs)
             ' A double click focuses the inner box and selects all of its text.
-            Dim f = TextBox1.Focus()
+            TextBox1.Focus()
             TextBox1.SelectAll()
             MyBase.OnDoubleClick(e)
         End Sub
@@ -373,24 +372,24 @@ Namespace WinForms
             Dim G As Graphics = e.Graphics
             ' This is the top of the line band. With Height 30 and LineSize 3 the line covers y =
             ' 27 to 29.
-            Dim _center = Height - LineSize
+            Dim lineTop = Height - LineSize
 
             ' A static line is drawn when no animation is running or Animated is off. Its colour
             ' depends only on whether the inner box has focus.
             If Not animationController.IsAnimating() Or Not mAnimated Then
                 Using lineBrush As New SolidBrush(If(TextBox1.Focused, FocusedLineColor, LineColor))
-                    G.FillRectangle(lineBrush, New Rectangle(0, _center, Width, LineSize))
+                    G.FillRectangle(lineBrush, New Rectangle(0, lineTop, Width, LineSize))
                 End Using
             Else
                 ' The highlight width scales with progress. With Width 160 and progress 0.5 it is
                 ' 80 px, centred at 80, so it spans x = 40 to 120 over the base line.
-                Dim animationHeight = CInt(Width * animationController.GetProgress())
-                Dim animationCenter = CInt(animationHeight / 2)
-                Dim midle = CInt(Width / 2)
+                Dim highlightWidth = CInt(Width * animationController.GetProgress())
+                Dim highlightHalf = CInt(highlightWidth / 2)
+                Dim middle = CInt(Width / 2)
                 G.FillRectangle(New SolidBrush(LineColor), _
-                          New Rectangle(0, _center, Width, LineSize))
+                          New Rectangle(0, lineTop, Width, LineSize))
                 G.FillRectangle(New SolidBrush(FocusedLineColor), _
-                          New Rectangle(midle - animationCenter, _center, animationHeight, LineSize))
+                          New Rectangle(middle - highlightHalf, lineTop, highlightWidth, LineSize))
             End If
             MyBase.OnPaint(e)
         End Sub

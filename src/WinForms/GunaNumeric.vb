@@ -20,7 +20,7 @@ Public Class GunaNumeric
         Font = New Font(FontFamilyResources.GetString(1724), 10.0F)
         BackColor = Color.Transparent
         _min = 0
-        constlong = 9999999
+        _max = 9999999
     End Sub
 
 #Region " Property "
@@ -56,61 +56,61 @@ Public Class GunaNumeric
         None
     End Enum
 
-    Private borderThick As Integer = 1
+    Private _borderSize As Integer = 1
     <DefaultValue(1)>
     Property BorderSize As Integer
         Get
-            Return borderThick
+            Return _borderSize
         End Get
         Set(ByVal value As Integer)
             ' Caps thickness at 3 pixels; there is no lower bound here.
-            borderThick = Math.Min(3, value)
+            _borderSize = Math.Min(3, value)
             Invalidate()
         End Set
     End Property
 
-    Private colorBorder As Color = Color.DarkGray
+    Private _borderColor As Color = Color.DarkGray
     Property BorderColor() As Color
         Get
-            Return colorBorder
+            Return _borderColor
         End Get
         Set(ByVal value As Color)
-            colorBorder = value
+            _borderColor = value
             Invalidate()
         End Set
     End Property
 
-    Private num As Long
+    Private _value As Long
     <DefaultValue(0)>
     Property Value() As Long
         Get
-            Return num
+            Return _value
         End Get
         Set(ByVal newValue As Long)
             ' Out-of-range values are dropped silently and the old value stays, but ValueChanged
             ' is still raised either way.
-            If newValue <= constlong And newValue >= _min Then
-                num = newValue
+            If newValue <= _max And newValue >= _min Then
+                _value = newValue
             End If
             RaiseEvent ValueChanged(Me, EventArgs.Empty)
             Invalidate()
         End Set
     End Property
 
-    Private constlong As Long
+    Private _max As Long
     <DefaultValue(9999999)>
     Property Maximum As Long
         Get
-            Return constlong
+            Return _max
         End Get
         Set(ByVal value As Long)
             ' A new maximum is taken only if it is strictly above Minimum; the value is then
             ' clamped down to it without raising ValueChanged.
             If value > _min Then
-                constlong = value
+                _max = value
             End If
-            If num > constlong Then
-                num = constlong
+            If _value > _max Then
+                _value = _max
             End If
             Invalidate()
         End Set
@@ -125,11 +125,11 @@ Public Class GunaNumeric
         Set(ByVal value As Long)
             ' A new minimum is taken only if it is strictly below Maximum, and the value is raised
             ' to it if needed.
-            If value < constlong Then
+            If value < _max Then
                 _min = value
             End If
-            If num < _min Then
-                num = Minimum
+            If _value < _min Then
+                _value = Minimum
             End If
             Invalidate()
         End Set
@@ -151,7 +151,7 @@ Public Class GunaNumeric
         End If
     End Sub
 
-    Private CState As Boolean
+    Private isTyping As Boolean
     Protected Overrides Sub OnMouseDown(e As MouseEventArgs)
         MyBase.OnMouseDown(e)
         ' The button strip spans 18 pixels, from Width-21 to Width-3. Any click outside it toggles
@@ -160,7 +160,7 @@ Public Class GunaNumeric
             ' 15 is half of the fixed 30-pixel height, so the upper half steps up and the lower
             ' half steps down.
             If mY < 15 Then
-                If Value + 1 <= constlong Then
+                If Value + 1 <= _max Then
                     Value += 1
                 End If
             Else
@@ -169,7 +169,7 @@ Public Class GunaNumeric
                 End If
             End If
         Else
-            CState = Not CState
+            isTyping = Not isTyping
             Focus()
         End If
         Invalidate()
@@ -178,21 +178,21 @@ Public Class GunaNumeric
     Protected Overrides Sub OnKeyPress(e As KeyPressEventArgs)
         MyBase.OnKeyPress(e)
 
-        Dim before As Long = num
+        Dim before As Long = _value
         Try
 
-            If CState Then
+            If isTyping Then
                 ' Appends the typed character to the decimal text of the value, so 42 followed by
                 ' '7' gives 427. A non-digit or a result beyond Long makes Parse throw, and the
                 ' catch leaves the value unchanged.
-                num = Long.Parse(num & e.KeyChar)
+                _value = Long.Parse(_value & e.KeyChar)
             End If
             ' Only the upper bound is enforced here. A typed digit that changes the value raises
             ' ValueChanged.
-            If num > constlong Then
-                num = constlong
+            If _value > _max Then
+                _value = _max
             End If
-            If num <> before Then RaiseEvent ValueChanged(Me, EventArgs.Empty)
+            If _value <> before Then RaiseEvent ValueChanged(Me, EventArgs.Empty)
             Invalidate()
         Catch ex As Exception
         End Try
@@ -246,20 +246,20 @@ Public Class GunaNumeric
         End Set
     End Property
 
-    Private Function setTS(ByVal imageWidth As Integer, ByVal imageHeight As Integer, ByVal posisitions As Integer) As Image
-        Dim TS As New Bitmap(imageWidth, imageHeight)
+    Private Function CreateButtonStrip(ByVal imageWidth As Integer, ByVal imageHeight As Integer, ByVal position As Integer) As Image
+        Dim strip As New Bitmap(imageWidth, imageHeight)
         ' The rectangle is shifted left so only its right 24 pixels fall inside the bitmap. With
         ' Width 100 it starts at x=-76, giving rounded right corners and a square left edge.
-        Dim rects As New Rectangle(-Me.Width + imageWidth, 0, Me.Width - 1, Me.Height - 1)
-        Dim G As Graphics = Graphics.FromImage(TS)
+        Dim stripRect As New Rectangle(-Me.Width + imageWidth, 0, Me.Width - 1, Me.Height - 1)
+        Dim G As Graphics = Graphics.FromImage(strip)
         G.SmoothingMode = SmoothingMode.HighQuality
-        Dim Path As GraphicsPath = GraphicsHelper.RoundRect(rects, Radius * 2)
+        Dim Path As GraphicsPath = GraphicsHelper.RoundRect(stripRect, Radius * 2)
         G.FillPath(New SolidBrush(_buttonColor), Path)
         Using penB As New Pen(_buttonColor, 1)
             G.DrawPath(penB, Path)
         End Using
         G.Dispose()
-        Return TS
+        Return strip
     End Function
 
     Protected Overrides Sub OnPaint(e As PaintEventArgs)
@@ -280,8 +280,8 @@ Public Class GunaNumeric
             path = GraphicsHelper.RoundRect(New Rectangle(0, 0, Width - 1, Height - 1), Radius * 2)
             G.FillPath(New SolidBrush(_baseColor), path)
             ' A border size of 0 is painted in the base colour at 1 pixel, so it blends in.
-            PaintHelper.DrawRoundedBorder(G, If(borderThick = 0, _baseColor, colorBorder), New Rectangle(0, 0, Width, Height), _radius, Math.Max(1, BorderSize))
-            Using buttons As Image = setTS(24, Height, 24)
+            PaintHelper.DrawRoundedBorder(G, If(_borderSize = 0, _baseColor, _borderColor), New Rectangle(0, 0, Width, Height), _radius, Math.Max(1, BorderSize))
+            Using buttons As Image = CreateButtonStrip(24, Height, 24)
                 G.DrawImage(buttons, New Rectangle(Width - 24, 0, 24, Height))
             End Using
             G.DrawString(FontFamilyResources.GetString(4201), New Font(FontFamilyResources.GetString(1724), 12.0F), New SolidBrush(_buttonFore), New Point(Width - 12, 9), _textFormat)
@@ -290,7 +290,7 @@ Public Class GunaNumeric
             G.SmoothingMode = SmoothingMode.HighQuality
             G.PixelOffsetMode = PixelOffsetMode.HighQuality
             G.FillRectangle(New SolidBrush(_baseColor), imgRect)
-            PaintHelper.DrawBrushBorder(G, New SolidBrush(colorBorder), ClientRectangle, borderThick)
+            PaintHelper.DrawBrushBorder(G, New SolidBrush(_borderColor), ClientRectangle, _borderSize)
             G.FillRectangle(New SolidBrush(_buttonColor), New Rectangle(Width - 24, 0, 24, currentHeight))
             G.DrawString(FontFamilyResources.GetString(4201), New Font(FontFamilyResources.GetString(1724), 12.0F), New SolidBrush(_buttonFore), New Point(Width - 12, 9), _textFormat)
             G.DrawString(FontFamilyResources.GetString(4204), New Font(FontFamilyResources.GetString(1724), 10.0F, FontStyle.Bold), New SolidBrush(_buttonFore), New Point(Width - 12, 22), _textFormat)

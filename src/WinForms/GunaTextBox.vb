@@ -101,9 +101,9 @@ Namespace WinForms
             Width = 160
             Font = PaintHelper.DefaultFont
             TextBox1.BackColor = _baseColor
-            _FocusBrd = PaintHelper.AccentColors.PrimaryAccent
-            _focBase = Color.White
-            _focFore = ForeColor
+            _focusedBorderColor = PaintHelper.AccentColors.PrimaryAccent
+            _focusedBaseColor = Color.White
+            _focusedForeColor = ForeColor
         End Sub
 
         ''' <summary>
@@ -124,7 +124,7 @@ Namespace WinForms
         ''' This shadows Control.Focus. The result of focusing the inner box is discarded.
         ''' </summary>
         Public Overloads Sub Focus()
-            Dim result = TextBox1.Focus()
+            TextBox1.Focus()
         End Sub
 
         Public Overloads Sub [Select]()
@@ -211,25 +211,25 @@ Namespace WinForms
             End Set
         End Property
 
-        Private _FocusBrd As Color
+        Private _focusedBorderColor As Color
         Public Property FocusedBorderColor As Color
             Get
-                Return _FocusBrd
+                Return _focusedBorderColor
             End Get
             Set(value As Color)
-                _FocusBrd = value
+                _focusedBorderColor = value
                 Invalidate()
             End Set
         End Property
 
-        Private _txtOffsetX As Integer
+        Private _textOffsetX As Integer
         <DefaultValue(0)>
         Public Property TextOffsetX As Integer
             Get
-                Return _txtOffsetX
+                Return _textOffsetX
             End Get
             Set(value As Integer)
-                _txtOffsetX = value
+                _textOffsetX = value
                 prepareTextBox()
                 Invalidate()
             End Set
@@ -364,24 +364,24 @@ Namespace WinForms
             End Set
         End Property
 
-        Private _focBase As Color
+        Private _focusedBaseColor As Color
         Public Property FocusedBaseColor As Color
             Get
-                Return _focBase
+                Return _focusedBaseColor
             End Get
             Set(value As Color)
-                _focBase = value
+                _focusedBaseColor = value
                 Invalidate()
             End Set
         End Property
 
-        Private _focFore As Color
+        Private _focusedForeColor As Color
         Public Property FocusedForeColor As Color
             Get
-                Return _focFore
+                Return _focusedForeColor
             End Get
             Set(value As Color)
-                _focFore = value
+                _focusedForeColor = value
                 Invalidate()
             End Set
         End Property
@@ -390,7 +390,7 @@ Namespace WinForms
             ' The control is never shorter than the inner box plus 10. An inner height of 20
             ' forces Height to at least 30.
             If Height < TextBox1.Height + 10 Then
-                Height = CInt(TextBox1.Height + 10)
+                Height = TextBox1.Height + 10
             End If
 
             ' The same margin applies on both sides, so TextOffsetX also narrows the box from the
@@ -404,14 +404,14 @@ Namespace WinForms
             ' A multiline box is stretched to fill the height minus the top and bottom margins.
             If TextBox1.Multiline Then
                 TextBox1.Top = topMargin
-                TextBox1.Height = CInt(Height - (topMargin * 2))
+                TextBox1.Height = Height - topMargin * 2
             Else
                 ' This centres a single-line box vertically. With Height 30 and an inner height of
                 ' 20, Top is 15 - 10 = 5. With Height 31, CInt(15.5) rounds to 16, so Top is 6.
-                TextBox1.Top = 0 + CInt(Height / 2.0) - CInt(TextBox1.Height / 2.0)
+                TextBox1.Top = CInt(Height / 2.0) - CInt(TextBox1.Height / 2.0)
             End If
 
-            TextBox1.Width = CInt(Width - (sideMargin * 2))
+            TextBox1.Width = Width - sideMargin * 2
         End Sub
 
         Protected Overrides Sub OnClick(e As EventArgs)
@@ -420,7 +420,7 @@ Namespace WinForms
         End Sub
 
         Protected Overrides Sub OnDoubleClick(e As EventArgs)
-            Dim result = TextBox1.Focus
+            TextBox1.Focus()
             TextBox1.SelectAll()
             MyBase.OnDoubleClick(e)
         End Sub
@@ -482,13 +482,13 @@ Namespace WinForms
                 Dim _path = GraphicsHelper.RoundRect(rectRounded, Radius * 2)
 
                 If TextBox1._hasFocus Then
-                    Using fill As New SolidBrush(_focBase)
+                    Using fill As New SolidBrush(_focusedBaseColor)
                         g.FillPath(fill, _path)
                     End Using
                     ' Colors are written only when they differ, so a paint does not assign the
                     ' same property again on every pass.
-                    If TextBox1.BackColor <> _focBase Then TextBox1.BackColor = _focBase
-                    If TextBox1.ForeColor <> _focFore Then TextBox1.ForeColor = _focFore
+                    If TextBox1.BackColor <> _focusedBaseColor Then TextBox1.BackColor = _focusedBaseColor
+                    If TextBox1.ForeColor <> _focusedForeColor Then TextBox1.ForeColor = _focusedForeColor
                 Else
                     Using fill As New SolidBrush(_baseColor)
                         g.FillPath(fill, _path)
@@ -507,11 +507,11 @@ Namespace WinForms
                 End If
             Else
                 If TextBox1._hasFocus Then
-                    Using fill As New SolidBrush(_focBase)
+                    Using fill As New SolidBrush(_focusedBaseColor)
                         g.FillRectangle(fill, ClientRectangle)
                     End Using
-                    If TextBox1.BackColor <> _focBase Then TextBox1.BackColor = _focBase
-                    If TextBox1.ForeColor <> _focFore Then TextBox1.ForeColor = _focFore
+                    If TextBox1.BackColor <> _focusedBaseColor Then TextBox1.BackColor = _focusedBaseColor
+                    If TextBox1.ForeColor <> _focusedForeColor Then TextBox1.ForeColor = _focusedForeColor
                 Else
                     Using fill As New SolidBrush(_baseColor)
                         g.FillRectangle(fill, ClientRectangle)

@@ -263,22 +263,22 @@ Public Class GunaTrackBar : Inherits Control
     End Property
 
     Protected Overridable Sub OnPaintForeground(e As PaintEventArgs)
-        Dim col1, col3 As Color
+        Dim activeColor, idleColor As Color
 
         ' Hover and pressed colours apply only while the pointer is inside the control and the
         ' control is enabled. The unfilled track always uses the idle colour.
         If mMouseInControl AndAlso Not mPressed AndAlso Enabled Then
-            col1 = TrackHoverColor
-            col3 = mTrackIdleColor
+            activeColor = TrackHoverColor
+            idleColor = mTrackIdleColor
         ElseIf mMouseInControl AndAlso mPressed AndAlso Enabled Then
-            col1 = TrackPressedColor
-            col3 = mTrackIdleColor
+            activeColor = TrackPressedColor
+            idleColor = mTrackIdleColor
         Else
-            col1 = TrackColor
-            col3 = mTrackIdleColor
+            activeColor = TrackColor
+            idleColor = mTrackIdleColor
         End If
 
-        DrawTrackBar(e.Graphics, col1, col3)
+        DrawTrackBar(e.Graphics, activeColor, idleColor)
 
         If mDisplayFocus AndAlso mHasFocus Then
             ControlPaint.DrawFocusRectangle(e.Graphics, ClientRectangle)
@@ -289,12 +289,12 @@ Public Class GunaTrackBar : Inherits Control
         ' The thumb's left edge maps the value onto Width - 19 pixels. For example, with Width
         ' 100, range 0..100 and value 50, this gives 50 * 81 / 100 = 40.5, which is stored as 40
         ' because the Integer conversion rounds half to even.
-        Dim xTo As Integer = (mValue - mMinimum) * (Width - 19) / (mMaximum - mMinimum)
+        Dim thumbLeft As Integer = (mValue - mMinimum) * (Width - 19) / (mMaximum - mMinimum)
         ' The thumb is 17 pixels across and centred vertically. With Height 23, 11.5 - 8 = 3.5,
         ' which rounds to 4.
-        Dim delta As Integer = 17, cursorY As Integer = (Height / 2) - (delta \ 2)
+        Dim thumbSize As Integer = 17, thumbTop As Integer = (Height / 2) - (thumbSize \ 2)
 
-        Dim x As Integer = xTo, y As Integer = cursorY
+        Dim x As Integer = thumbLeft, y As Integer = thumbTop
         ' Keeping x at 1 or more keeps the filled part of the track at a positive width when the
         ' value is at the minimum.
         x = Math.Max(1, x)
@@ -307,18 +307,18 @@ Public Class GunaTrackBar : Inherits Control
         Using br As New SolidBrush(inactive)
             ' The unfilled part of the track starts just past the thumb and runs to the right
             ' edge.
-            g.FillRectangle(br, New Rectangle(x + delta, Height / 2 - 2, Width - (x + delta), 3))
-            If Not Enabled Then g.FillRectangle(New SolidBrush(PaintHelper.BorderColor), New Rectangle(x + delta, Height / 2 - 2, Width - (x + delta), 3))
+            g.FillRectangle(br, New Rectangle(x + thumbSize, Height / 2 - 2, Width - (x + thumbSize), 3))
+            If Not Enabled Then g.FillRectangle(New SolidBrush(PaintHelper.BorderColor), New Rectangle(x + thumbSize, Height / 2 - 2, Width - (x + thumbSize), 3))
         End Using
 
         g.SmoothingMode = SmoothingMode.AntiAlias
         Using thumbPen As New Pen(If(Enabled, active, PaintHelper.BorderColor), 3.0F)
-            g.DrawEllipse(thumbPen, x, y - 1, delta, delta)
+            g.DrawEllipse(thumbPen, x, y - 1, thumbSize, thumbSize)
         End Using
 
         If mMouseInControl AndAlso mPressed Then
             If Enabled Then
-                g.FillEllipse(New SolidBrush(active), x, y - 1, delta, delta)
+                g.FillEllipse(New SolidBrush(active), x, y - 1, thumbSize, thumbSize)
             End If
         End If
     End Sub

@@ -12,7 +12,7 @@ Namespace WinForms
 <DefaultEvent("Scroll"), ToolboxBitmap(GetType(TrackBar))>
 Public Class GunaVTrackBar : Inherits Control
 
-#Region " Contructors "
+#Region " Constructors "
 
     Sub New(ByVal min As Integer, ByVal max As Integer, ByVal value As Integer)
         MyBase.New()
@@ -85,7 +85,7 @@ Public Class GunaVTrackBar : Inherits Control
     Private m_Focused As Boolean
 
     Private m_TrackHoverColor As Color = MarkerVesper.Invoke()
-    Private m_TrackIdleColor1 As Color = StaticHolder125.Invoke()
+    Private m_TrackIdleColor As Color = StaticHolder125.Invoke()
     Private m_TrackColor As Color = SingletonHolder124.Invoke()
     Private m_TrackPressedColor As Color = SingletonHolder066.Invoke()
 
@@ -105,10 +105,10 @@ Public Class GunaVTrackBar : Inherits Control
 
     Public Property TrackIdleColor As Color
         Get
-            Return m_TrackIdleColor1
+            Return m_TrackIdleColor
         End Get
         Set(ByVal value As Color)
-            m_TrackIdleColor1 = value
+            m_TrackIdleColor = value
             Invalidate()
         End Set
     End Property
@@ -147,21 +147,21 @@ Public Class GunaVTrackBar : Inherits Control
 
     Protected Overridable Sub OnPaintForeground(ByVal e As PaintEventArgs)
 
-        Dim color1 As Color
-        Dim color2 As Color
+        Dim activeColor As Color
+        Dim idleColor As Color
 
         ' The pressed color needs hover too. Keyboard input sets both flags, so a held key shows
         ' the pressed color. When disabled, drawing falls to TrackColor and Draw_Track paints
         ' BorderColor over it.
         If (m_HoverState AndAlso Not m_PressedState) AndAlso Enabled Then
-            color1 = Me.TrackHoverColor : color2 = m_TrackIdleColor1
+            activeColor = Me.TrackHoverColor : idleColor = m_TrackIdleColor
         ElseIf (m_HoverState AndAlso m_PressedState) AndAlso Enabled Then
-            color1 = Me.TrackPressedColor : color2 = m_TrackIdleColor1
+            activeColor = Me.TrackPressedColor : idleColor = m_TrackIdleColor
         Else ' Normal State
-            color1 = Me.TrackColor : color2 = m_TrackIdleColor1
+            activeColor = Me.TrackColor : idleColor = m_TrackIdleColor
         End If
 
-        Draw_Track(e.Graphics, color1, color2)
+        Draw_Track(e.Graphics, activeColor, idleColor)
 
         If m_DisplayFocus AndAlso m_Focused Then _
         ControlPaint.DrawFocusRectangle(e.Graphics, ClientRectangle)
@@ -173,36 +173,36 @@ Public Class GunaVTrackBar : Inherits Control
     Private Sub Draw_Track(ByVal g As Graphics, ByVal ActiveColor As Color, ByVal IdleColor As Color)
 
         'Sliding Calibration
-        Dim Passed As Integer = m_Value - m_BarMin
-        Dim RangeWidth As Integer = m_BarMax - m_BarMin
-        ' Maps Value onto Height - 19 pixels of thumb travel. RangeWidth is never zero because
+        Dim valueOffset As Integer = m_Value - m_BarMin
+        Dim range As Integer = m_BarMax - m_BarMin
+        ' Maps Value onto Height - 19 pixels of thumb travel. The range is never zero because
         ' Minimum always stays below Maximum. Example: Height 200, range 0-100, Value 50 gives 50
         ' * 181 / 100 = 90.5, which CInt rounds to 90.
-        Dim ValueUnit As Integer = CInt(Passed * (Me.Height - 19) / RangeWidth)
+        Dim thumbOffset As Integer = CInt(valueOffset * (Me.Height - 19) / range)
 
         'Layouts & Others
-        Dim hT As Integer = 17
+        Dim thumbSize As Integer = 17
         ' Left edge of the thumb circle. With Width 100, CInt(17 / 2) rounds 8.5 to 8, giving 50 -
         ' 8 = 42.
-        Dim YPos As Integer = CInt(Me.Width / 2 - CInt(hT / 2))
-        Dim yB As Integer = ValueUnit
+        Dim thumbLeft As Integer = CInt(Me.Width / 2 - CInt(thumbSize / 2))
+        Dim thumbTop As Integer = thumbOffset
         ' Keeps the upper track segment at least one pixel tall and the thumb off the top edge, so
         ' Value = Minimum draws the thumb at y 1.
-        yB = Math.Max(1, yB)
+        thumbTop = Math.Max(1, thumbTop)
 
-        Using IdleBrush As New SolidBrush(ActiveColor)
+        Using upperBrush As New SolidBrush(ActiveColor)
             ' The segment above the thumb uses the active color and the one below uses the idle
             ' color, so Value grows downward from the top.
-            g.FillRectangle(IdleBrush, New Rectangle(CInt(Me.Width / 2 - 2), 0, 3, yB))
+            g.FillRectangle(upperBrush, New Rectangle(CInt(Me.Width / 2 - 2), 0, 3, thumbTop))
             If Enabled = False Then
-                g.FillRectangle(New SolidBrush(PaintHelper.BorderColor), New Rectangle(CInt(Me.Width / 2 - 2), 0, 3, yB))
+                g.FillRectangle(New SolidBrush(PaintHelper.BorderColor), New Rectangle(CInt(Me.Width / 2 - 2), 0, 3, thumbTop))
             End If
         End Using
 
-        Using ActiveBrush As New SolidBrush(IdleColor)
-            g.FillRectangle(ActiveBrush, New Rectangle(CInt(Me.Width / 2 - 2), yB + hT, 3, Me.Height - (yB + hT)))
+        Using lowerBrush As New SolidBrush(IdleColor)
+            g.FillRectangle(lowerBrush, New Rectangle(CInt(Me.Width / 2 - 2), thumbTop + thumbSize, 3, Me.Height - (thumbTop + thumbSize)))
             If Enabled = False Then
-                g.FillRectangle(New SolidBrush(PaintHelper.BorderColor), New Rectangle(CInt(Me.Width / 2 - 2), yB + hT, 3, Me.Height - (yB + hT)))
+                g.FillRectangle(New SolidBrush(PaintHelper.BorderColor), New Rectangle(CInt(Me.Width / 2 - 2), thumbTop + thumbSize, 3, Me.Height - (thumbTop + thumbSize)))
             End If
         End Using
 
@@ -210,12 +210,12 @@ Public Class GunaVTrackBar : Inherits Control
         With g
             .SmoothingMode = SmoothingMode.AntiAlias
             Using thumbPen As New Pen(If(Enabled, ActiveColor, PaintHelper.BorderColor), 3)
-                .DrawEllipse(thumbPen, YPos - 1, yB, hT, hT)
+                .DrawEllipse(thumbPen, thumbLeft - 1, thumbTop, thumbSize, thumbSize)
             End Using
             If m_HoverState AndAlso m_PressedState AndAlso Enabled Then
                 ' Pressed Draw
                 Using thumbBrush As New SolidBrush(ActiveColor)
-                    .FillEllipse(thumbBrush, YPos - 1, yB, hT, hT)
+                    .FillEllipse(thumbBrush, thumbLeft - 1, thumbTop, thumbSize, thumbSize)
                 End Using
             End If
         End With
@@ -493,7 +493,7 @@ Public Class GunaVTrackBar : Inherits Control
         ' Set value on mouse move
         If CanFocus And e.Button = MouseButtons.Left Then
 
-            Dim sType As ScrollEventType = ScrollEventType.ThumbPosition
+            Dim eventType As ScrollEventType = ScrollEventType.ThumbPosition
             Dim pointerPos As Integer = e.Location.Y
             Dim unit As Single
             Dim thumbRange As Single = m_BarMax - m_BarMin
@@ -508,13 +508,13 @@ Public Class GunaVTrackBar : Inherits Control
 
             If m_Value <= m_BarMin Then
                 m_Value = m_BarMin
-                sType = ScrollEventType.First
+                eventType = ScrollEventType.First
             ElseIf m_Value >= m_BarMax Then
                 m_Value = m_BarMax
-                sType = ScrollEventType.Last
+                eventType = ScrollEventType.Last
             End If
 
-            OnScroll(sType, m_Value)
+            OnScroll(eventType, m_Value)
             OnValueChanged()
             Invalidate()
 
@@ -549,13 +549,13 @@ Public Class GunaVTrackBar : Inherits Control
         MyBase.OnMouseWheel(e)
 
         ' Increase MouseWheelBar Value
-        Dim add As Integer =
+        Dim wheelStep As Integer =
         CInt((e.Delta / 120) * (m_BarMax - m_BarMin) _
         / MouseWheelBarPartitions)
         ' One wheel notch (Delta 120) moves range / MouseWheelBarPartitions: range 100 with 10
         ' partitions gives 10. Range 5 with 10 partitions gives 0.5, which CInt rounds to 0, so
         ' the wheel does nothing.
-        SetValue(Value + add)
+        SetValue(Value + wheelStep)
 
     End Sub
 

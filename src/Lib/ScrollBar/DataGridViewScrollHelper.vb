@@ -60,24 +60,24 @@ Namespace [Lib].ScrollBar
                 Next
 
 
-                AddHandler grid.RowsAdded, AddressOf dataGridView_RowsAdded1
+                AddHandler grid.RowsAdded, AddressOf dataGridView_RowsAdded
 
                 ' UserDeletedRow fires only for rows the user deletes.
-                AddHandler grid.UserDeletedRow, AddressOf dataGridView_RowsRemoved1
+                AddHandler grid.UserDeletedRow, AddressOf dataGridView_UserDeletedRow
 
-                AddHandler grid.Scroll, AddressOf dataGridView_MouseWheel1
+                AddHandler grid.Scroll, AddressOf dataGridView_Scroll
                 AddHandler grid.DataSourceChanged, AddressOf dataGridView_DataSourceChanged
 
-                AddHandler customScrollBar.Scroll, AddressOf vScrollBar_Scroll
+                AddHandler customScrollBar.Scroll, AddressOf customScrollBar_Scroll
                 ' Syncs the bar once at construction so it matches the grid before any event
                 ' arrives.
                 RefreshScrollBar()
             End Sub
 
-            Private Sub dataGridView_MouseWheel1(ByVal o As Object, ByVal e As EventArgs)
-                ' Set so the Scroll handler ignores events raised while the wheel refresh rewrites
+            Private Sub dataGridView_Scroll(ByVal o As Object, ByVal e As EventArgs)
+                ' Set so the Scroll handler ignores events raised while this refresh rewrites
                 ' Value.
-                isMouseScroll = True
+                isGridScroll = True
                 If customScrollBar IsNot Nothing Then
                     Try
                         RefreshScrollBar()
@@ -85,55 +85,55 @@ Namespace [Lib].ScrollBar
                     End Try
                 End If
 
-                isMouseScroll = False
+                isGridScroll = False
             End Sub
 
-            Private Sub dataGridView_RowsRemoved1(ByVal o As Object, ByVal e As DataGridViewRowEventArgs)
+            Private Sub dataGridView_UserDeletedRow(ByVal o As Object, ByVal e As DataGridViewRowEventArgs)
                 RefreshScrollBar()
             End Sub
 
-            Private Sub dataGridView_RowsAdded1(ByVal o As Object, ByVal e As DataGridViewRowsAddedEventArgs)
+            Private Sub dataGridView_RowsAdded(ByVal o As Object, ByVal e As DataGridViewRowsAddedEventArgs)
                 RefreshScrollBar()
             End Sub
 
-            Private Sub vScrollBar_Scroll(ByVal o As Object, ByVal e As ScrollEventArgs)
+            Private Sub customScrollBar_Scroll(ByVal o As Object, ByVal e As ScrollEventArgs)
                 ' The counter is above zero while RefreshScrollBar writes the bar's properties,
-                ' and the flag is set during wheel refreshes. Any Scroll event raised then does
+                ' and the flag is set while a grid scroll refreshes it. Any Scroll event raised then does
                 ' not move the grid back.
-                If Not isMouseScroll AndAlso Not disableScrollUpdate > 0 Then
+                If Not isGridScroll AndAlso Not disableScrollUpdate > 0 Then
                     Try
-                        Dim calc As Integer
+                        Dim rowIndex As Integer
                         If customScrollBar.Value >= 0 Then
                             If customScrollBar.Value < grid.Rows.Count Then
                                 ' The bar value is the row index: value 0 gives row 0.
-                                calc = customScrollBar.Value
+                                rowIndex = customScrollBar.Value
 
                                 ' Clamps to the last row.
-                                If calc >= grid.Rows.Count Then
-                                    calc = grid.Rows.Count - 1
+                                If rowIndex >= grid.Rows.Count Then
+                                    rowIndex = grid.Rows.Count - 1
                                 Else
-                                    calc = customScrollBar.Value
+                                    rowIndex = customScrollBar.Value
                                 End If
 
                             Else
                                 ' Covers values at or above Rows.Count.
-                                calc = customScrollBar.Value - 1
+                                rowIndex = customScrollBar.Value - 1
                             End If
                         Else
-                            calc = customScrollBar.Value - 1
+                            rowIndex = customScrollBar.Value - 1
                         End If
 
                         ' The grid cannot make a hidden row the first displayed row, so this walks
                         ' back to a visible one. At row 0 it goes on to the first visible row after it.
-                        While Not grid.Rows(calc).Visible
-                            If calc < 1 Then
-                                calc = grid.Rows.GetNextRow(calc, DataGridViewElementStates.Visible)
+                        While Not grid.Rows(rowIndex).Visible
+                            If rowIndex < 1 Then
+                                rowIndex = grid.Rows.GetNextRow(rowIndex, DataGridViewElementStates.Visible)
                             Else
-                                calc -= 1
+                                rowIndex -= 1
                             End If
                         End While
 
-                        grid.FirstDisplayedScrollingRowIndex = calc
+                        grid.FirstDisplayedScrollingRowIndex = rowIndex
                     Catch ex As Exception
                         ' Any failure during the mapping or assignment falls back to scrolling to
                         ' the first row.
@@ -182,13 +182,13 @@ Namespace [Lib].ScrollBar
                         Catch ex As Exception
                         End Try
 
-                        Dim dataGridColumnCount As Integer = VisibleRowCount()
+                        Dim rowsShown As Integer = DisplayedRowCount()
                         customScrollBar.Maximum = grid.RowCount
                         customScrollBar.Minimum = 0
                         customScrollBar.SmallChange = 1
                         ' One page is the number of displayed rows minus one, and never less than
                         ' 1. For example, 12 displayed rows give 11.
-                        customScrollBar.LargeChange = Math.Max(1, dataGridColumnCount - 1)
+                        customScrollBar.LargeChange = Math.Max(1, rowsShown - 1)
                         customScrollBar.Value = grid.FirstDisplayedScrollingRowIndex
                         ' Shows the custom bar only when the grid's own vertical bar is visible.
                         customScrollBar.Visible = vertScrollBar.Visible
@@ -199,12 +199,12 @@ Namespace [Lib].ScrollBar
                 End If
             End Sub
 
-            Private Function VisibleRowCount() As Integer
+            Private Function DisplayedRowCount() As Integer
                 Return grid.DisplayedRowCount(True)
             End Function
 
 
-            Private Function HorizontalRowCount() As Integer
+            Private Function DisplayedColumnCount() As Integer
                 Return grid.DisplayedColumnCount(True)
             End Function
 
@@ -218,7 +218,7 @@ Namespace [Lib].ScrollBar
                 Return result
             End Function
 
-            Private Function HasHoizontalScrollBar() As Boolean
+            Private Function HasHorizontalScrollBar() As Boolean
                 Dim result As Boolean = False
                 Dim displayed As Integer = grid.DisplayedColumnCount(True)
                 Dim total As Integer = grid.ColumnCount
@@ -237,7 +237,7 @@ Namespace [Lib].ScrollBar
             End Sub
 
             Private setScrollBarSizeAndLocation As Boolean = True
-            Private isMouseScroll As Boolean = False
+            Private isGridScroll As Boolean = False
             Private customScrollBar As Guna.UI.WinForms.GunaVScrollBar
             Private grid As DataGridView
             Private disableScrollUpdate As Integer
@@ -268,26 +268,26 @@ Namespace [Lib].ScrollBar
                 Next
 
 
-                AddHandler grid.RowsAdded, AddressOf dataGridView_RowsAdded1
+                AddHandler grid.RowsAdded, AddressOf dataGridView_RowsAdded
 
-                AddHandler grid.UserDeletedRow, AddressOf dataGridView_RowsRemoved1
+                AddHandler grid.UserDeletedRow, AddressOf dataGridView_UserDeletedRow
 
                 AddHandler grid.DataSourceChanged, AddressOf dataGridView_DataSourceChanged
 
-                AddHandler customScrollBar.Scroll, AddressOf vScrollBar_Scroll
+                AddHandler customScrollBar.Scroll, AddressOf customScrollBar_Scroll
                 RefreshScrollBar()
             End Sub
 
 
-            Private Sub dataGridView_RowsRemoved1(ByVal o As Object, ByVal e As DataGridViewRowEventArgs)
+            Private Sub dataGridView_UserDeletedRow(ByVal o As Object, ByVal e As DataGridViewRowEventArgs)
                 RefreshScrollBar()
             End Sub
 
-            Private Sub dataGridView_RowsAdded1(ByVal o As Object, ByVal e As DataGridViewRowsAddedEventArgs)
+            Private Sub dataGridView_RowsAdded(ByVal o As Object, ByVal e As DataGridViewRowsAddedEventArgs)
                 RefreshScrollBar()
             End Sub
 
-            Private Sub vScrollBar_Scroll(ByVal o As Object, ByVal e As ScrollEventArgs)
+            Private Sub customScrollBar_Scroll(ByVal o As Object, ByVal e As ScrollEventArgs)
                 If Not disableScrollUpdate > 0 Then
                     Try
                         ' The range is copied from the built-in bar, so the same value is valid
@@ -333,7 +333,6 @@ Namespace [Lib].ScrollBar
                         Catch ex As Exception
                         End Try
 
-                        Dim numberOfFullyDisplayedColumns As Integer = HorizontalRowCount()
                         ' Maximum and Minimum are set before Value, so the copied value falls
                         ' inside the new range.
                         customScrollBar.Maximum = Me.horzScrollBar.Maximum
@@ -349,11 +348,11 @@ Namespace [Lib].ScrollBar
                 End If
             End Sub
 
-            Private Function VisibleRowCount() As Integer
+            Private Function DisplayedRowCount() As Integer
                 Return grid.DisplayedRowCount(True)
             End Function
 
-            Private Function HorizontalRowCount() As Integer
+            Private Function DisplayedColumnCount() As Integer
                 Return grid.DisplayedColumnCount(True)
             End Function
 
@@ -365,7 +364,7 @@ Namespace [Lib].ScrollBar
                 Return result
             End Function
 
-            Private Function HasHoizontalScrollBar() As Boolean
+            Private Function HasHorizontalScrollBar() As Boolean
                 Dim result As Boolean = False
                 Dim displayed As Integer = grid.DisplayedColumnCount(True)
                 Dim total As Integer = grid.ColumnCount

@@ -2,14 +2,14 @@ Imports System.Windows.Forms
 
 Namespace [Lib].ScrollBar
     Public Class ListViewScrollHelper
-        Private hideVerticalScrollBarHelper As ScrollSynchronizer
+        Private synchronizer As ScrollSynchronizer
 
         Public Sub New(listView As ListView, gunaVScrollBar As Guna.UI.WinForms.GunaVScrollBar, autoSizeAndLocationOfScrollBar As Boolean)
-            hideVerticalScrollBarHelper = New ScrollSynchronizer(listView, gunaVScrollBar, autoSizeAndLocationOfScrollBar)
+            synchronizer = New ScrollSynchronizer(listView, gunaVScrollBar, autoSizeAndLocationOfScrollBar)
         End Sub
 
         Public Sub UpdateScrollBar()
-            hideVerticalScrollBarHelper.RefreshScrollBar()
+            synchronizer.RefreshScrollBar()
         End Sub
 
         Friend Class ScrollSynchronizer

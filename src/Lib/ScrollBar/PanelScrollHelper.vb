@@ -39,10 +39,10 @@ Public Class PanelScrollHelper
         Dim panel As Panel
         Dim autoSizeAndLocation As Boolean = True
         ''' <summary>
-        ''' While True, panel_Scroll does not write the bar's value back to the panel, so during a
+        ''' While True, scrollBar_Scroll does not write the bar's value back to the panel, so during a
         ''' wheel scroll the bar follows the panel and not the reverse.
         ''' </summary>
-        Dim isFireValueChanged As Boolean = False
+        Dim isWheelScroll As Boolean = False
 
         Public Sub New(panel As Panel, gunaVScrollBar As Guna.UI.WinForms.GunaVScrollBar, Optional autoSizeAndLocation As Boolean = True)
             Me.panel = panel
@@ -53,7 +53,7 @@ Public Class PanelScrollHelper
             ' AutoScroll makes the panel compute VerticalScroll and HorizontalScroll, which the
             ' custom bar only mirrors.
             panel.AutoScroll = True
-            AddHandler gunaVScrollBar.Scroll, AddressOf panel_Scroll
+            AddHandler gunaVScrollBar.Scroll, AddressOf scrollBar_Scroll
             AddHandler panel.MouseWheel, AddressOf panel_MouseWheel
             AddHandler panel.VisibleChanged, AddressOf panel_VisibleChanged
             ' Adding or removing children changes the panel's scroll range, so the bar is
@@ -77,7 +77,7 @@ Public Class PanelScrollHelper
         End Sub
 
         Private Sub panel_MouseWheel(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs)
-            isFireValueChanged = True
+            isWheelScroll = True
             If (gunaVScrollBar IsNot Nothing) Then
                 Try
                     gunaVScrollBar.Value = panel.VerticalScroll.Value
@@ -85,11 +85,11 @@ Public Class PanelScrollHelper
                 Catch ex As Exception
                 End Try
             End If
-            isFireValueChanged = False
+            isWheelScroll = False
         End Sub
 
-        Private Sub panel_Scroll(ByVal sender As Object, ByVal e As System.Windows.Forms.ScrollEventArgs)
-            If Not isFireValueChanged Then
+        Private Sub scrollBar_Scroll(ByVal sender As Object, ByVal e As System.Windows.Forms.ScrollEventArgs)
+            If Not isWheelScroll Then
                 panel.VerticalScroll.Value = gunaVScrollBar.Value
             End If
         End Sub
@@ -147,7 +147,7 @@ Public Class PanelScrollHelper
 
             panel.AutoSizeMode = AutoSizeMode.GrowAndShrink
             panel.AutoScroll = True
-            AddHandler gunaHScrollBar.Scroll, AddressOf panel_Scroll
+            AddHandler gunaHScrollBar.Scroll, AddressOf scrollBar_Scroll
             AddHandler panel.ControlAdded, AddressOf panel_ControlAdded
             AddHandler panel.ControlRemoved, AddressOf panel_ControlRemoved
             AddHandler panel.VisibleChanged, AddressOf panel_VisibleChanged
@@ -167,7 +167,7 @@ Public Class PanelScrollHelper
             updateScrollBar()
         End Sub
 
-        Private Sub panel_Scroll(ByVal sender As Object, ByVal e As System.Windows.Forms.ScrollEventArgs)
+        Private Sub scrollBar_Scroll(ByVal sender As Object, ByVal e As System.Windows.Forms.ScrollEventArgs)
             panel.HorizontalScroll.Value = gunaHScrollBar.Value
         End Sub
 
