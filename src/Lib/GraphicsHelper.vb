@@ -10,36 +10,36 @@ Public Class GraphicsHelper
 
 #Region "Drawing Methods"
     ''' <summary>
-    ''' _ShadowDepth is the alpha at the outer edge and must be 0-255. The gradient fades to
-    ''' transparent toward the inside of bounds. _ShadowSize must be above zero, because a gradient
+    ''' shadowDepth is the alpha at the outer edge and must be 0-255. The gradient fades to
+    ''' transparent toward the inside of bounds. shadowSize must be above zero, because a gradient
     ''' brush cannot use an empty rectangle.
     ''' </summary>
-    Public Shared Sub DrawLineShadow(ByVal graphics As Graphics, ByVal bounds As Rectangle, ByVal _ShadowColor As Color, ByVal _ShadowDepth As Integer, ByVal _ShadowSize As Integer, ByVal _ShadowAlign As WinForms.VerHorAlign)
+    Public Shared Sub DrawLineShadow(ByVal graphics As Graphics, ByVal bounds As Rectangle, ByVal shadowColor As Color, ByVal shadowDepth As Integer, ByVal shadowSize As Integer, ByVal shadowAlign As WinForms.VerHorAlign)
         ' An unset colour (Color.Empty) falls back to gray.
-        If _ShadowColor = Nothing Then _ShadowColor = Color.Gray
-        Select Case _ShadowAlign
+        If shadowColor = Nothing Then shadowColor = Color.Gray
+        Select Case shadowAlign
             Case WinForms.VerHorAlign.HoriziontalTop
                 Dim r As Rectangle
-                r = New Rectangle(bounds.X, bounds.Y, bounds.Width, _ShadowSize)
-                Using linearBrush As New LinearGradientBrush(r, Color.FromArgb(_ShadowDepth, _ShadowColor), Color.Transparent, LinearGradientMode.Vertical)
+                r = New Rectangle(bounds.X, bounds.Y, bounds.Width, shadowSize)
+                Using linearBrush As New LinearGradientBrush(r, Color.FromArgb(shadowDepth, shadowColor), Color.Transparent, LinearGradientMode.Vertical)
                     graphics.FillRectangle(linearBrush, r)
                 End Using
             Case WinForms.VerHorAlign.HorizontalBottom
                 Dim r As Rectangle
-                r = New Rectangle(bounds.X, bounds.Y + (bounds.Height - _ShadowSize), bounds.Width, _ShadowSize)
-                Using linearBrush As New LinearGradientBrush(r, Color.Transparent, Color.FromArgb(_ShadowDepth, _ShadowColor), LinearGradientMode.Vertical)
+                r = New Rectangle(bounds.X, bounds.Y + (bounds.Height - shadowSize), bounds.Width, shadowSize)
+                Using linearBrush As New LinearGradientBrush(r, Color.Transparent, Color.FromArgb(shadowDepth, shadowColor), LinearGradientMode.Vertical)
                     graphics.FillRectangle(linearBrush, r)
                 End Using
             Case WinForms.VerHorAlign.VerticalLeft
                 Dim r As Rectangle
-                r = New Rectangle(bounds.X, bounds.Y, _ShadowSize, bounds.Height)
-                Using linearBrush As New LinearGradientBrush(r, Color.FromArgb(_ShadowDepth, _ShadowColor), Color.Transparent, LinearGradientMode.Horizontal)
+                r = New Rectangle(bounds.X, bounds.Y, shadowSize, bounds.Height)
+                Using linearBrush As New LinearGradientBrush(r, Color.FromArgb(shadowDepth, shadowColor), Color.Transparent, LinearGradientMode.Horizontal)
                     graphics.FillRectangle(linearBrush, r)
                 End Using
             Case WinForms.VerHorAlign.VerticalRight
                 Dim r As Rectangle
-                r = New Rectangle(bounds.X + (bounds.Width - _ShadowSize), bounds.Y, _ShadowSize, bounds.Height)
-                Using linearBrush As New LinearGradientBrush(r, Color.Transparent, Color.FromArgb(_ShadowDepth, _ShadowColor), LinearGradientMode.Horizontal)
+                r = New Rectangle(bounds.X + (bounds.Width - shadowSize), bounds.Y, shadowSize, bounds.Height)
+                Using linearBrush As New LinearGradientBrush(r, Color.Transparent, Color.FromArgb(shadowDepth, shadowColor), LinearGradientMode.Horizontal)
                     graphics.FillRectangle(linearBrush, r)
                 End Using
         End Select
@@ -52,8 +52,8 @@ Public Class GraphicsHelper
     Public Shared Sub DrawBorder(ByVal graphics As Graphics, ByVal bounds As Rectangle, ByVal color As Color, ByVal width As Integer, ByVal style As DashStyle)
         ' The pen is centred on the outline, so only half its width falls inside bounds. Doubling
         ' it keeps about width pixels inside. For example, width 3 gives a 6-pixel pen.
-        Dim number As Integer = width * 2
-        Dim pen As New Pen(color, number)
+        Dim penWidth As Integer = width * 2
+        Dim pen As New Pen(color, penWidth)
         With graphics
             pen.DashStyle = style
             .DrawRectangle(pen, New Rectangle(bounds.X, bounds.Y, bounds.Width, bounds.Height))

@@ -3,25 +3,25 @@ Namespace Global.Singletons
     ''' Default colours read by field initialisers; the values are those of the twin controls
     ''' (GunaTrackBar's track colours, the sibling switches' off and thumb colours).
     ''' </summary>
-    Friend NotInheritable Class MarkerVesper
+    Friend NotInheritable Class DefaultTrackHoverColor
         Public Shared Function Invoke() As Color
             Return Color.FromArgb(200, 200, 200)
         End Function
     End Class
 
-    Friend NotInheritable Class StaticHolder125
+    Friend NotInheritable Class DefaultTrackIdleColor
         Public Shared Function Invoke() As Color
             Return Color.FromArgb(200, 200, 200)
         End Function
     End Class
 
-    Friend NotInheritable Class SingletonHolder124
+    Friend NotInheritable Class DefaultTrackColor
         Public Shared Function Invoke() As Color
             Return Color.SlateBlue
         End Function
     End Class
 
-    Friend NotInheritable Class SingletonHolder066
+    Friend NotInheritable Class DefaultTrackPressedColor
         Public Shared Function Invoke() As Color
             Return Color.FromArgb(200, 200, 200)
         End Function
@@ -31,13 +31,13 @@ Namespace Global.Singletons
         End Function
     End Class
 
-    Friend NotInheritable Class Holder16
+    Friend NotInheritable Class DefaultSwitchOffColor
         Public Shared Function Value() As Color
             Return Color.Gray
         End Function
     End Class
 
-    Friend NotInheritable Class Holder45
+    Friend NotInheritable Class DefaultSwitchFillColor
         Public Shared Function Value() As Color
             Return Color.WhiteSmoke
         End Function
@@ -46,7 +46,7 @@ Namespace Global.Singletons
     ''' <summary>
     ''' GunaComboBox's default colours.
     ''' </summary>
-    Friend NotInheritable Class C
+    Friend NotInheritable Class ComboBoxColors
         Public Shared ReadOnly GrayActive As Color = Color.Gainsboro
         Public Shared ReadOnly White As Color = Color.White
         Public Shared ReadOnly Gray As Color = Color.Gray
@@ -74,7 +74,7 @@ Namespace Global.Singletons
 End Namespace
 
 Namespace Global.Singletons
-    Friend NotInheritable Class StaticHolder0722
+    Friend NotInheritable Class ToolStripRendererHelper
         ''' <summary>
         ''' Makes the renderer paint the strip.
         ''' </summary>

@@ -22,7 +22,7 @@ Namespace WinForms
         Private _DialogResult_ As DialogResult = System.Windows.Forms.DialogResult.None
 
         Public Sub New()
-            _img = Resources2.Cat_Profile_20px
+            _img = Resources.Cat_Profile_20px
             ' SupportsTransparentBackColor must be set before Radius or UseTransfarantBackground
             ' assign Color.Transparent. WinForms rejects a transparent BackColor on controls
             ' without this style.

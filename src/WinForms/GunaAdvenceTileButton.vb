@@ -509,7 +509,7 @@ Namespace WinForms
         Private Radius2 As Integer = 2
 
         Public Sub New()
-            stImg = Resources2.Cat_Profile_52px
+            stImg = Resources.Cat_Profile_52px
             SetStyle(ControlStyles.UserPaint Or ControlStyles.SupportsTransparentBackColor, True)
             DoubleBuffered = True
             Font = PaintHelper.HeaderFont

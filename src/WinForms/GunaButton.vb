@@ -395,7 +395,7 @@ Namespace WinForms
         MyBase.ForeColor = Color.White
         Size = New Size(160, 42)
         ' New buttons start with a built-in image; setting Image to Nothing removes it.
-        _Image = Resources2.Cat_Profile_20px
+        _Image = Resources.Cat_Profile_20px
         ControlInitializer.Initialize()
     End Sub
 

@@ -18,14 +18,14 @@ Namespace WinForms
 #Region "Declarations"
 
         Private m_TextRenderingHint As DrawingTextRenderingHint = DrawingTextRenderingHint.SystemDefault
-        Private m_BorderColor As Color = C.GrayActive
+        Private m_BorderColor As Color = ComboBoxColors.GrayActive
         Private m_BaseColor As Color
         Private m_Radius As Integer = 0
         Private m_BorderSize As Integer = 2
         Private m_StartIndex As Integer = -1
 
         Private m_OnHoverItemBaseColor As Color
-        Private m_OnHoverItemForeColor As Color = C.White
+        Private m_OnHoverItemForeColor As Color = ComboBoxColors.White
         Private m_FocusedColor As Color = Color.Empty
         ''' <summary>
         ''' Left X of the text drawn in the closed box. OnPaint sets it and OnDrawItem reuses it, so
@@ -58,10 +58,10 @@ Namespace WinForms
             ' an inner text box that refuses the transparent colour below.
             DropDownStyle = Windows.Forms.ComboBoxStyle.DropDownList
             BackColor = Color.Transparent
-            m_BaseColor = C.White
+            m_BaseColor = ComboBoxColors.White
             m_OnHoverItemBaseColor = PaintHelper.AccentColors.PrimaryAccent
-            m_OnHoverItemForeColor = C.White
-            ForeColor = C.Gray
+            m_OnHoverItemForeColor = ComboBoxColors.White
+            ForeColor = ComboBoxColors.Gray
             Font = New Font(GunaGlobalFonts.SegoeUI.Families(0), 10)
         End Sub
 

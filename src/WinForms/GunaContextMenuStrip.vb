@@ -39,7 +39,7 @@ Namespace WinForms
             ControlInitializer.EnsureInitialized()
 
             '//Setting the Renderer Style.
-            StaticHolder0722.AttachRenderer(Me, RenderStyle)
+            ToolStripRendererHelper.AttachRenderer(Me, RenderStyle)
 
         End Sub
 

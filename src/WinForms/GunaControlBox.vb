@@ -55,18 +55,18 @@ Namespace WinForms
                     Case FormControlBoxType.CloseBox
                         ' The close icon is recoloured from Color.Empty, while the others are
                         ' recoloured from Color.White.
-                        imgOnHoverClose = GraphicsHelper.ImageReplaceColor(Singletons.Resources2.boxclose3_10px, Color.Empty, _onHoverIconColor)
-                        imgClose = GraphicsHelper.ImageReplaceColor(Singletons.Resources2.boxclose3_10px, Color.Empty, IconColor)
+                        imgOnHoverClose = GraphicsHelper.ImageReplaceColor(Singletons.Resources.boxclose3_10px, Color.Empty, _onHoverIconColor)
+                        imgClose = GraphicsHelper.ImageReplaceColor(Singletons.Resources.boxclose3_10px, Color.Empty, IconColor)
                         Exit Select
                     Case FormControlBoxType.MaximizeBox
-                        imgOnHoverNormalize = GraphicsHelper.ImageReplaceColor(Singletons.Resources2.boxnormal, Color.White, _onHoverIconColor)
-                        imgNormalize = GraphicsHelper.ImageReplaceColor(Singletons.Resources2.boxnormal, Color.White, IconColor)
-                        imgOnHoverMaximize = GraphicsHelper.ImageReplaceColor(Singletons.Resources2.boxmaximize, Color.White, _onHoverIconColor)
-                        imgMaximize = GraphicsHelper.ImageReplaceColor(Singletons.Resources2.boxmaximize, Color.White, IconColor)
+                        imgOnHoverNormalize = GraphicsHelper.ImageReplaceColor(Singletons.Resources.boxnormal, Color.White, _onHoverIconColor)
+                        imgNormalize = GraphicsHelper.ImageReplaceColor(Singletons.Resources.boxnormal, Color.White, IconColor)
+                        imgOnHoverMaximize = GraphicsHelper.ImageReplaceColor(Singletons.Resources.boxmaximize, Color.White, _onHoverIconColor)
+                        imgMaximize = GraphicsHelper.ImageReplaceColor(Singletons.Resources.boxmaximize, Color.White, IconColor)
                         Exit Select
                     Case FormControlBoxType.MinimizeBox
-                        imgOnHoverMinimize = GraphicsHelper.ImageReplaceColor(Singletons.Resources2.boxminimize, Color.White, _onHoverIconColor)
-                        imgMinimize = GraphicsHelper.ImageReplaceColor(Singletons.Resources2.boxminimize, Color.White, IconColor)
+                        imgOnHoverMinimize = GraphicsHelper.ImageReplaceColor(Singletons.Resources.boxminimize, Color.White, _onHoverIconColor)
+                        imgMinimize = GraphicsHelper.ImageReplaceColor(Singletons.Resources.boxminimize, Color.White, IconColor)
                         Exit Select
                 End Select
             End If

@@ -28,7 +28,7 @@ Public Class GunaDateTimePicker
             Return MyBase.ForeColor
         End Get
         Set(value As Color)
-            _image = GraphicsHelper.ImageReplaceColor(Resources2.Calendar_13px, value)
+            _image = GraphicsHelper.ImageReplaceColor(Resources.Calendar_13px, value)
             MyBase.ForeColor = value
         End Set
     End Property
@@ -161,7 +161,7 @@ Public Class GunaDateTimePicker
         End Get
         Set(value As Color)
             ' The hover glyph exists only after this setter has run at least once.
-            _onHoverImage = GraphicsHelper.ImageReplaceColor(Resources2.Calendar_13px, value)
+            _onHoverImage = GraphicsHelper.ImageReplaceColor(Resources.Calendar_13px, value)
             _onHoverForeColor = value
             Invalidate()
         End Set

@@ -30,12 +30,12 @@ Public Class GunaDragControl
         Set(ByVal value As Control)
             _TargetControl = value
             If _TargetControl IsNot Nothing Then
-                AddHandler _TargetControl.MouseDown, AddressOf TargetControl_MDown
+                AddHandler _TargetControl.MouseDown, AddressOf TargetControl_MouseDown
             End If
         End Set
     End Property
 
-    Private Sub TargetControl_MDown(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs)
+    Private Sub TargetControl_MouseDown(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs)
         If e.Button = Windows.Forms.MouseButtons.Left Then
             ' The control holds mouse capture after MouseDown; capture is released first so the
             ' form's move loop receives the drag.

@@ -2,28 +2,28 @@ Namespace WinForms
 
     Public Class GunaElipse : Inherits System.ComponentModel.Component
 
-        Private Declare Function CreateRoundRectRgn Lib "Gdi32.dll" (ByVal x1 As Integer, ByVal y1 As Integer, ByVal x2 As Integer, ByVal y2 As Integer, ByVal x3 As Integer, ByVal y3 As Integer) As IntPtr
+        Private Declare Function CreateRoundRectRgn Lib "Gdi32.dll" (ByVal left As Integer, ByVal top As Integer, ByVal right As Integer, ByVal bottom As Integer, ByVal ellipseWidth As Integer, ByVal ellipseHeight As Integer) As IntPtr
         Private Declare Function DeleteObject Lib "Gdi32.dll" (ByVal hObject As IntPtr) As Boolean
-        Private Sub DropAnimation(ByVal f As Form, ByVal n As Integer)
+        Private Sub RoundCorners(ByVal target As Form, ByVal diameter As Integer)
             Try
-                f.FormBorderStyle = FormBorderStyle.None
+                target.FormBorderStyle = FormBorderStyle.None
                 ' The region is fixed to the size at this moment, so it must be rebuilt after
                 ' every resize. Region.FromHrgn copies the native region, which is then deleted,
                 ' and the region it replaces is disposed.
-                SetRoundRegion(f, n)
+                SetRoundRegion(target, diameter)
             Catch ex As Exception
             End Try
         End Sub
-        Private Sub DropAnimation(ByVal f As Control, ByVal n As Integer)
+        Private Sub RoundCorners(ByVal target As Control, ByVal diameter As Integer)
             Try
-                SetRoundRegion(f, n)
+                SetRoundRegion(target, diameter)
             Catch ex As Exception
             End Try
         End Sub
-        Private Sub SetRoundRegion(ByVal f As Control, ByVal n As Integer)
-            Dim hRgn As IntPtr = CreateRoundRectRgn(0, 0, f.Width, f.Height, n, n)
-            Dim oldRegion As Region = f.Region
-            f.Region = Region.FromHrgn(hRgn)
+        Private Sub SetRoundRegion(ByVal target As Control, ByVal diameter As Integer)
+            Dim hRgn As IntPtr = CreateRoundRectRgn(0, 0, target.Width, target.Height, diameter, diameter)
+            Dim oldRegion As Region = target.Region
+            target.Region = Region.FromHrgn(hRgn)
             DeleteObject(hRgn)
             If oldRegion IsNot Nothing Then oldRegion.Dispose()
         End Sub
@@ -45,30 +45,30 @@ Namespace WinForms
                 If _targetControl IsNot Nothing Then
                     ' CreateRoundRectRgn takes the corner ellipse's width and height, so the
                     ' radius is turned into a diameter: Radius 4 gives 9.
-                    DropAnimation(_targetControl, Radius * 2 + 1)
+                    RoundCorners(_targetControl, Radius * 2 + 1)
                 End If
             Catch ex As Exception
             End Try
         End Sub
         Public Sub ApplyElipse(ByVal Radius As Integer)
             If _targetControl IsNot Nothing Then
-                DropAnimation(_targetControl, Radius)
+                RoundCorners(_targetControl, Radius)
             End If
         End Sub
         Public Sub ApplyElipse(ByVal control As Windows.Forms.Control)
             If control IsNot Nothing Then
-                DropAnimation(control, Radius)
+                RoundCorners(control, Radius)
             End If
         End Sub
         Public Sub ApplyElipse(ByVal control As Windows.Forms.Control, ByVal Radius As Integer)
             If control IsNot Nothing Then
-                DropAnimation(control, Radius)
+                RoundCorners(control, Radius)
             End If
         End Sub
 
         Private Sub TargetControl_Resize(ByVal sender As Object, ByVal e As System.EventArgs)
             ' Reapplies the region because the previous one keeps the old size.
-            DropAnimation(_targetControl, Radius * 2 + 1)
+            RoundCorners(_targetControl, Radius * 2 + 1)
             RaiseEvent TargetControlResized(sender, e)
         End Sub
 

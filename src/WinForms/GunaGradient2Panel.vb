@@ -27,13 +27,13 @@ Public Class GunaGradient2Panel : Inherits Panel
         End Set
     End Property
 
-    Private mBoundColor1, mBoundColor2 As Color
+    Private mGradientColor1, mGradientColor2 As Color
     Public Property GradientColor1 As Color
         Get
-            Return mBoundColor1
+            Return mGradientColor1
         End Get
         Set(ByVal value As Color)
-            mBoundColor1 = value
+            mGradientColor1 = value
             Invalidate()
         End Set
     End Property
@@ -54,10 +54,10 @@ Public Class GunaGradient2Panel : Inherits Panel
 
     Public Property GradientColor2 As Color
         Get
-            Return mBoundColor2
+            Return mGradientColor2
         End Get
         Set(ByVal value As Color)
-            mBoundColor2 = value
+            mGradientColor2 = value
             Invalidate()
         End Set
     End Property
@@ -79,7 +79,7 @@ Public Class GunaGradient2Panel : Inherits Panel
         If Radius = 0 Then
             ' LinearGradientBrush needs a non-zero width and height, so the brush is at least 1 px
             ' tall even when the panel's height is zero.
-            Using grad As New Drawing2D.LinearGradientBrush(New Rectangle(ClientRectangle.X - 1, ClientRectangle.Y, ClientRectangle.Width + 2, Math.Max(1, ClientRectangle.Height)), mBoundColor1, mBoundColor2, mGradientAngle)
+            Using grad As New Drawing2D.LinearGradientBrush(New Rectangle(ClientRectangle.X - 1, ClientRectangle.Y, ClientRectangle.Width + 2, Math.Max(1, ClientRectangle.Height)), mGradientColor1, mGradientColor2, mGradientAngle)
                 G.FillRectangle(grad, ClientRectangle)
             End Using
         Else
@@ -87,7 +87,7 @@ Public Class GunaGradient2Panel : Inherits Panel
             If mPanelPath IsNot Nothing Then mPanelPath.Dispose()
             mPanelPath = Guna.UI.Lib.GraphicsHelper.RoundRect(New Rectangle(0, 0, Width - 1, Height - 1), Radius * 2)
             G.SmoothingMode = Drawing2D.SmoothingMode.AntiAlias
-            Using grad As New Drawing2D.LinearGradientBrush(New Rectangle(ClientRectangle.X - 1, ClientRectangle.Y, ClientRectangle.Width + 2, Math.Max(1, ClientRectangle.Height)), mBoundColor1, mBoundColor2, mGradientAngle)
+            Using grad As New Drawing2D.LinearGradientBrush(New Rectangle(ClientRectangle.X - 1, ClientRectangle.Y, ClientRectangle.Width + 2, Math.Max(1, ClientRectangle.Height)), mGradientColor1, mGradientColor2, mGradientAngle)
                 G.FillPath(grad, mPanelPath)
                 ' Reusing the fill brush makes the border colors match the gradient.
                 PaintHelper.DrawGradientRoundedBorder(G, grad, New Rectangle(0, 0, Width, Height), mBorderRadius, 1)

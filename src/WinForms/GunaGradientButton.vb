@@ -23,7 +23,7 @@ Namespace WinForms
             ' The animation managers must exist before any mouse or paint event uses them.
             AnimationsInitialize()
             ' Assigned to the field so no repaint is requested during construction.
-            _Image = Resources2.Cat_Profile_20px
+            _Image = Resources.Cat_Profile_20px
             Font = PaintHelper.DefaultFont
             ForeColor = Color.White
             Size = New Size(160, 42)

@@ -31,15 +31,15 @@ Public Class GunaGradientPanel
 
         For x = 0 To img.Width - 1
             ' Whole percentage: x stays below the width, so a width of 10 ends at 90, never 100.
-            Dim bar1 As Double = Math.Round((x / img.Width) * 100, 0)
+            Dim percent As Double = Math.Round((x / img.Width) * 100, 0)
 
-            Dim col1 As Color = GraphicsHelper.GetColorScale(bar1.ToString(), GradientColor1, GradientColor4)
+            Dim columnColor As Color = GraphicsHelper.GetColorScale(percent.ToString(), GradientColor1, GradientColor4)
 
             For y = 0 To img.Height - 1
-                bar1 = Math.Round((y / img.Height) * 100, 0)
-                Dim col2 = GraphicsHelper.GetColorScale(bar1.ToString(), GradientColor3, GradientColor2)
+                percent = Math.Round((y / img.Height) * 100, 0)
+                Dim rowColor = GraphicsHelper.GetColorScale(percent.ToString(), GradientColor3, GradientColor2)
                 ' Adds the color 1 to 4 blend across and the color 3 to 2 blend down.
-                img.SetPixel(x, y, GraphicsHelper.AddColor(col1, col2))
+                img.SetPixel(x, y, GraphicsHelper.AddColor(columnColor, rowColor))
             Next
 
         Next

@@ -27,7 +27,7 @@ Public Class GunaGradientTileButton
         SetStyle(ControlStyles.UserPaint Or ControlStyles.SupportsTransparentBackColor, True)
         DoubleBuffered = True
         InitializeAnimation()
-        Image = Resources2.Cat_Profile_52px
+        Image = Resources.Cat_Profile_52px
         Font = PaintHelper.HeaderFont
         ForeColor = Color.White
         Size = New Size(160, 160)

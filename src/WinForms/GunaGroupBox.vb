@@ -15,7 +15,7 @@ Namespace WinForms
         Private cTop As Integer = 30
         Private cBottom As Integer
         Private cTransparent As Boolean = False
-        Private cCurv As Integer = 0
+        Private cRadius As Integer = 0
         Private cColor As Color
         Private cBorderSize As Integer = 0
         Private cTextLocation As New Point(10, 8)
@@ -92,10 +92,10 @@ Namespace WinForms
         <DefaultValue(0)>
         Property Radius() As Integer
             Get
-                Return cCurv
+                Return cRadius
             End Get
             Set(ByVal v As Integer)
-                cCurv = v
+                cRadius = v
                 ' Outside the rounded path nothing is filled, so a solid back colour would show in
                 ' the corners. Forcing transparency lets the parent show there instead.
                 If v > 0 And BackColor <> Color.Transparent Then
@@ -198,23 +198,23 @@ Namespace WinForms
                         ' Keeps the back colour transparent so the base background pass shows the
                         ' parent under the copied siblings.
                         BackColor = Color.Transparent
-                        Dim pevent As Integer = Parent.Controls.GetChildIndex(Me)
+                        Dim ownIndex As Integer = Parent.Controls.GetChildIndex(Me)
                         ' Siblings with a higher index sit further back in the z-order, so this
                         ' walks from the bottom-most sibling up to the one just behind this
                         ' control. Painting them back to front into this background makes the
                         ' control look see-through.
-                        For A As Integer = Parent.Controls.Count - 1 To pevent + 1 Step -1
-                            Dim pb As Control = Parent.Controls(A)
-                            Dim brush As Rectangle = pb.Bounds
-                            If brush.IntersectsWith(Bounds) AndAlso pb.Visible = True Then
-                                Dim bmp As New Bitmap(pb.Width, pb.Height, e.Graphics)
-                                CType(pb, Control).DrawToBitmap(bmp, pb.ClientRectangle)
+                        For index As Integer = Parent.Controls.Count - 1 To ownIndex + 1 Step -1
+                            Dim sibling As Control = Parent.Controls(index)
+                            Dim siblingBounds As Rectangle = sibling.Bounds
+                            If siblingBounds.IntersectsWith(Bounds) AndAlso sibling.Visible = True Then
+                                Dim bmp As New Bitmap(sibling.Width, sibling.Height, e.Graphics)
+                                sibling.DrawToBitmap(bmp, sibling.ClientRectangle)
                                 ' Moves the origin to the sibling's offset from this control, then
                                 ' the next translate undoes it. For example, a sibling at Left 50
                                 ' inside a box at Left 30 is drawn at x = 20.
-                                .TranslateTransform(pb.Left - Left, pb.Top - Top)
+                                .TranslateTransform(sibling.Left - Left, sibling.Top - Top)
                                 .DrawImage(bmp, Point.Empty)
-                                .TranslateTransform(Left - pb.Left, Top - pb.Top)
+                                .TranslateTransform(Left - sibling.Left, Top - sibling.Top)
                                 bmp.Dispose()
                             End If
                         Next
@@ -233,25 +233,25 @@ Namespace WinForms
         Private Function GetImage(ByVal width As Integer, ByVal height As Integer, ByVal Location As Posisition) As Image
 
             Dim img As New Bitmap(width, height)
-            Dim rectimg As Rectangle
+            Dim shapeRect As Rectangle
             Select Case Location
                 Case Posisition.Top
-                    rectimg = New Rectangle(0, 0, Me.Width - 1, Me.Height - 1)
+                    shapeRect = New Rectangle(0, 0, Me.Width - 1, Me.Height - 1)
                     Exit Select
                 Case Posisition.Left
-                    rectimg = New Rectangle(0, 0, Me.Width - 1, Me.Height - 1)
+                    shapeRect = New Rectangle(0, 0, Me.Width - 1, Me.Height - 1)
                     Exit Select
                 Case Posisition.Right
                     ' The whole rounded shape is shifted so that this strip bitmap holds only its
                     ' right-hand slice. For example, with Width 260 and LineRight 20, the shape
                     ' starts at x = -240, so columns 0 to 19 show its right 20 px with their
                     ' rounded corners.
-                    rectimg = New Rectangle(-Me.Width + cRight, 0, Me.Width - 1, Me.Height - 1)
+                    shapeRect = New Rectangle(-Me.Width + cRight, 0, Me.Width - 1, Me.Height - 1)
                     Exit Select
                 Case Posisition.Bottom
                     ' Same idea vertically. With Height 240 and LineBottom 30, the shape starts at
                     ' y = -210, so the strip holds its bottom 30 px.
-                    rectimg = New Rectangle(0, -(Me.Height - cBottom), Me.Width - 1, Me.Height - 1)
+                    shapeRect = New Rectangle(0, -(Me.Height - cBottom), Me.Width - 1, Me.Height - 1)
                     Exit Select
             End Select
 
@@ -260,7 +260,7 @@ Namespace WinForms
             ' The band is the rounded outline filled in the line colour and then clipped by the
             ' bitmap size. This makes each band follow the corner curve instead of spilling past
             ' it.
-            Dim r As GraphicsPath = Guna.UI.Lib.GraphicsHelper.RoundRect(rectimg, Radius * 2)
+            Dim r As GraphicsPath = Guna.UI.Lib.GraphicsHelper.RoundRect(shapeRect, Radius * 2)
             g.FillPath(New SolidBrush(cLine), r)
             Using pn As New Pen(cLine, 1.0F)
                 g.DrawPath(pn, r)
@@ -273,19 +273,19 @@ Namespace WinForms
             With e.Graphics
                 ' Square corners use the plain fill and the helper-drawn bands. Rounded corners
                 ' need the path fill and the clipped band images.
-                If cCurv = 0 Then
+                If cRadius = 0 Then
                     .SmoothingMode = SmoothingMode.HighSpeed
                     .FillRectangle(New SolidBrush(cColor), ClientRectangle)
                     PaintHelper.DrawUniformBorder(e.Graphics, cBorder, ClientRectangle, cBorderSize)
                     PaintHelper.DrawBorders(e.Graphics, cLine, ClientRectangle, cTop, cLeft, cRight, cBottom)
                 Else
                     .SmoothingMode = SmoothingMode.HighQuality
-                    Dim recRad = Guna.UI.Lib.GraphicsHelper.RoundRect(New Rectangle(0, 0, Width - 1, Height - 1), Radius * 2)
-                    .FillPath(New SolidBrush(cColor), recRad)
+                    Dim roundedPath = Guna.UI.Lib.GraphicsHelper.RoundRect(New Rectangle(0, 0, Width - 1, Height - 1), Radius * 2)
+                    .FillPath(New SolidBrush(cColor), roundedPath)
                     ' With no border size set, the stroke uses the fill colour so the rounded edge
                     ' blends in. The width is at least 1 so the anti-aliased edge is always
                     ' covered.
-                    PaintHelper.DrawRoundedBorder(e.Graphics, If(cBorderSize = 0, cColor, cBorder), New Rectangle(0, 0, Width, Height), cCurv, Math.Max(1, BorderSize))
+                    PaintHelper.DrawRoundedBorder(e.Graphics, If(cBorderSize = 0, cColor, cBorder), New Rectangle(0, 0, Width, Height), cRadius, Math.Max(1, BorderSize))
                     If cTop > 0 Then
                         Using band As Image = GetImage(Width, cTop, Posisition.Top)
                             .DrawImage(band, New Rectangle(0, 0, Width, cTop))

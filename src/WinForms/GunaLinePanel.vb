@@ -9,29 +9,29 @@ Namespace WinForms
         Public Shadows Property LineStyle As BorderStyle
 
 
-        Private cproperty_color As Color
+        Private _lineColor As Color
         ''' <summary>
         ''' Each line setter repaints at once, so a change shows without waiting for another
         ''' invalidation.
         ''' </summary>
         Public Property LineColor As Color
             Get
-                Return cproperty_color
+                Return _lineColor
             End Get
             Set(value As Color)
-                cproperty_color = value
+                _lineColor = value
                 Invalidate()
             End Set
         End Property
 
-        Private _btm As Integer
+        Private _bottom As Integer
         <DefaultValue(0)>
         Public Property LineBottom As Integer
             Get
-                Return _btm
+                Return _bottom
             End Get
             Set(value As Integer)
-                _btm = value
+                _bottom = value
                 Invalidate()
             End Set
         End Property
@@ -75,7 +75,7 @@ Namespace WinForms
         Sub New()
             Me.LineStyle = BorderStyle.None
             DoubleBuffered = True
-            LineColor = SingletonHolder066.GetColor()
+            LineColor = DefaultTrackPressedColor.GetColor()
             Size = New Size(200, 200)
             SetStyle(ControlStyles.SupportsTransparentBackColor, True)
         End Sub
@@ -94,12 +94,12 @@ Namespace WinForms
             MyBase.OnPaint(e)
             Try
                 ' With all four thicknesses at zero, only the base panel painting is shown.
-                If (_top = 0) And (_left = 0) And (_right = 0) And (_btm = 0) Then
+                If (_top = 0) And (_left = 0) And (_right = 0) And (_bottom = 0) Then
                 Else
                     Dim g As Graphics = e.Graphics()
                     ' HighSpeed turns off antialiasing, so the lines keep hard edges.
                     g.SmoothingMode = SmoothingMode.HighSpeed
-                    PaintHelper.DrawBorders(g, cproperty_color, ClientRectangle, _top, _left, _right, _btm)
+                    PaintHelper.DrawBorders(g, _lineColor, ClientRectangle, _top, _left, _right, _bottom)
                 End If
             Catch ex As Exception
             End Try

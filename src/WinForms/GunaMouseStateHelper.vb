@@ -92,25 +92,25 @@ Namespace WinForms
                 ' This only works because SupportsTransparentBackColor is set in the constructor;
                 ' without that style, a transparent BackColor throws.
                 BackColor = Color.Transparent
-                Dim Index As Integer = Parent.Controls.GetChildIndex(Me)
+                Dim ownIndex As Integer = Parent.Controls.GetChildIndex(Me)
                 ' Controls further back in the z-order have higher indices, so this walks from the
                 ' backmost sibling up to the one just behind this control and paints them back to
                 ' front.
-                For i = Parent.Controls.Count - 1 To Index + 1 Step -1
-                    Dim C As Control = Parent.Controls(i)
-                    Dim B As Rectangle = C.Bounds
-                    If B.IntersectsWith(Bounds) AndAlso C.Visible Then
+                For i = Parent.Controls.Count - 1 To ownIndex + 1 Step -1
+                    Dim sibling As Control = Parent.Controls(i)
+                    Dim siblingBounds As Rectangle = sibling.Bounds
+                    If siblingBounds.IntersectsWith(Bounds) AndAlso sibling.Visible Then
                         ' The bitmap covers the whole sibling, not just the overlap, and takes its
                         ' resolution from G.
-                        Dim foreBmp As Bitmap = New Bitmap(C.Width, C.Height, G)
-                        C.DrawToBitmap(foreBmp, C.ClientRectangle)
+                        Dim foreBmp As Bitmap = New Bitmap(sibling.Width, sibling.Height, G)
+                        sibling.DrawToBitmap(foreBmp, sibling.ClientRectangle)
 
                         ' This shifts the origin to where the sibling sits relative to this
                         ' control. The next translate undoes it, so later siblings start from the
                         ' same origin.
-                        G.TranslateTransform(C.Left - Left, C.Top - Top)
+                        G.TranslateTransform(sibling.Left - Left, sibling.Top - Top)
                         G.DrawImage(foreBmp, Point.Empty)
-                        G.TranslateTransform(Left - C.Left, Top - C.Top)
+                        G.TranslateTransform(Left - sibling.Left, Top - sibling.Top)
                         foreBmp.Dispose()
                     End If
                 Next

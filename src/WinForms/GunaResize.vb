@@ -7,52 +7,52 @@ Namespace WinForms
         Inherits Component
 
         Private components As IContainer
-        Private TargetControl As Form
-        Private m As Message()
-        Private HTLocation As Point
-        Private a_Left As Boolean
-        Private a_Right As Boolean
-        Private a_Top As Boolean
-        Private a_Bottom As Boolean
+        Private _targetForm As Form
+        Private resizeMessages As Message()
+        Private pointerLocation As Point
+        Private atLeft As Boolean
+        Private atRight As Boolean
+        Private atTop As Boolean
+        Private atBottom As Boolean
         Private area As Integer
-        Private prevarea As Integer
-        Private GunaPanel1 As New GunaPanel
+        Private previousArea As Integer
+        Private messagePanel As New GunaPanel
         Sub New()
             ' Nine slots: index 0 is used for dragging the whole window, and indexes 1 to 8 match
-            ' the area codes from WhatResizingType.
-            m = New Message(8) {}
+            ' the area codes from GetResizeArea.
+            resizeMessages = New Message(8) {}
             InitializeComponent()
         End Sub
         Property TargetForm() As Form
             Get
-                Return TargetControl
+                Return _targetForm
             End Get
-            Set(ByVal _target As Form)
-                If _target IsNot Nothing Then
-                    _target.FormBorderStyle = FormBorderStyle.None
-                    AddHandler _target.MouseDown, AddressOf form_MouseDown
-                    AddHandler _target.Resize, AddressOf form_Resize
-                    AddHandler _target.MouseMove, AddressOf form_MouseMove
+            Set(ByVal value As Form)
+                If value IsNot Nothing Then
+                    value.FormBorderStyle = FormBorderStyle.None
+                    AddHandler value.MouseDown, AddressOf form_MouseDown
+                    AddHandler value.Resize, AddressOf form_Resize
+                    AddHandler value.MouseMove, AddressOf form_MouseMove
 
                     ' Reading Handle creates the window, so the messages are built only at run
                     ' time; in the designer the array stays empty.
                     If Not Me.DesignMode Then
-                        m(0) = Message.Create(_target.Handle, &HA1, New IntPtr(2), IntPtr.Zero)
+                        resizeMessages(0) = Message.Create(value.Handle, GunaDragControl.WM_NCLBUTTONDOWN, New IntPtr(GunaDragControl.HT_CAPTION), IntPtr.Zero)
 
-                        For ii As Integer = 1 To 8
+                        For i As Integer = 1 To 8
                             ' The word parameter is 9 + area, so area 1 sends 10 and area 8 sends
-                            ' 17; the area codes in WhatResizingType must keep this order.
-                            m(ii) = Message.Create(_target.Handle, &HA1, New IntPtr(9 + ii), IntPtr.Zero)
+                            ' 17; the area codes in GetResizeArea must keep this order.
+                            resizeMessages(i) = Message.Create(value.Handle, GunaDragControl.WM_NCLBUTTONDOWN, New IntPtr(9 + i), IntPtr.Zero)
                         Next
                     End If
                 Else
-                    If TargetControl IsNot Nothing Then
-                        RemoveHandler TargetControl.MouseDown, AddressOf form_MouseDown
-                        RemoveHandler TargetControl.Resize, AddressOf form_Resize
-                        RemoveHandler TargetControl.MouseMove, AddressOf form_MouseMove
+                    If _targetForm IsNot Nothing Then
+                        RemoveHandler _targetForm.MouseDown, AddressOf form_MouseDown
+                        RemoveHandler _targetForm.Resize, AddressOf form_Resize
+                        RemoveHandler _targetForm.MouseMove, AddressOf form_MouseMove
                     End If
                 End If
-                TargetControl = _target
+                _targetForm = value
             End Set
         End Property
         Private Sub InitializeComponent()
@@ -67,78 +67,78 @@ Namespace WinForms
             MyBase.Dispose(disposing)
         End Sub
         ''' <summary>
-        ''' Shrinks the form to fit Section, then moves it inside. Example: Section 0,0 800x600 and
+        ''' Shrinks the form to fit section, then moves it inside. Example: section 0,0 800x600 and
         ''' a form 900 wide at X 50 give width 800 and X 0.
         ''' </summary>
-        Private Sub SizeControl(ByVal Section As Rectangle)
-            If TargetControl.Width > Section.Width Then
-                TargetControl.Width = Section.Width
+        Private Sub SizeControl(ByVal section As Rectangle)
+            If _targetForm.Width > section.Width Then
+                _targetForm.Width = section.Width
             End If
-            If TargetControl.Height > Section.Height Then
-                TargetControl.Height = Section.Height
-            End If
-
-            Dim _rtari, _x, _rtarb, _y As Integer
-            _rtari = TargetControl.Location.X
-            _rtarb = TargetControl.Location.Y
-            _x = Section.X + Section.Width
-            _y = Section.Y + Section.Height
-
-
-            If _rtari < Section.X Then _rtari = Section.X
-            If _rtarb < Section.Y Then _rtarb = Section.Y
-
-            If _rtari + TargetControl.Size.Width > _x Then
-                _rtari = _x - TargetControl.Size.Width
+            If _targetForm.Height > section.Height Then
+                _targetForm.Height = section.Height
             End If
 
-            If _rtarb + TargetControl.Size.Height > _y Then
-                _rtarb = _y - TargetControl.Size.Height
+            Dim left, right, top, bottom As Integer
+            left = _targetForm.Location.X
+            top = _targetForm.Location.Y
+            right = section.X + section.Width
+            bottom = section.Y + section.Height
+
+
+            If left < section.X Then left = section.X
+            If top < section.Y Then top = section.Y
+
+            If left + _targetForm.Size.Width > right Then
+                left = right - _targetForm.Size.Width
             End If
 
-            TargetControl.Location = New Point(_rtari, _rtarb)
+            If top + _targetForm.Size.Height > bottom Then
+                top = bottom - _targetForm.Size.Height
+            End If
+
+            _targetForm.Location = New Point(left, top)
         End Sub
-        Private Function WhatResizingType() As Integer
-            HTLocation = TargetControl.PointToClient(Control.MousePosition)
+        Private Function GetResizeArea() As Integer
+            pointerLocation = _targetForm.PointToClient(Control.MousePosition)
 
             ' Each edge band is 7 pixels wide, measured in client coordinates.
-            a_Left = HTLocation.X < 7
-            a_Right = HTLocation.X > TargetControl.Size.Width - 7
-            a_Top = HTLocation.Y < 7
-            a_Bottom = HTLocation.Y > TargetControl.Size.Height - 7
+            atLeft = pointerLocation.X < 7
+            atRight = pointerLocation.X > _targetForm.Size.Width - 7
+            atTop = pointerLocation.Y < 7
+            atBottom = pointerLocation.Y > _targetForm.Size.Height - 7
 
             ' Corners are tested before single edges so that they win where two bands overlap.
-            If a_Left AndAlso a_Top Then
+            If atLeft AndAlso atTop Then
                 Return 4
-            ElseIf a_Left AndAlso a_Bottom Then
+            ElseIf atLeft AndAlso atBottom Then
                 Return 7
-            ElseIf a_Right AndAlso a_Top Then
+            ElseIf atRight AndAlso atTop Then
                 Return 5
-            ElseIf a_Right AndAlso a_Bottom Then
+            ElseIf atRight AndAlso atBottom Then
                 Return 8
-            ElseIf a_Left Then
+            ElseIf atLeft Then
                 Return 1
-            ElseIf a_Right Then
+            ElseIf atRight Then
                 Return 2
-            ElseIf a_Top Then
+            ElseIf atTop Then
                 Return 3
-            ElseIf a_Bottom Then
+            ElseIf atBottom Then
                 Return 6
             Else
                 Return 0
             End If
         End Function
         Private Sub SetCursor()
-            area = WhatResizingType()
+            area = GetResizeArea()
             ' The cursor is reassigned only when the area changes, not on every call.
-            If area <> prevarea Then
-                prevarea = area
-                Select Case prevarea
-                    Case 0 : TargetControl.Cursor = Cursors.Default
-                    Case 1, 2 : TargetControl.Cursor = Cursors.SizeWE
-                    Case 3, 6 : TargetControl.Cursor = Cursors.SizeNS
-                    Case 4, 8 : TargetControl.Cursor = Cursors.SizeNWSE
-                    Case 5, 7 : TargetControl.Cursor = Cursors.SizeNESW
+            If area <> previousArea Then
+                previousArea = area
+                Select Case previousArea
+                    Case 0 : _targetForm.Cursor = Cursors.Default
+                    Case 1, 2 : _targetForm.Cursor = Cursors.SizeWE
+                    Case 3, 6 : _targetForm.Cursor = Cursors.SizeNS
+                    Case 4, 8 : _targetForm.Cursor = Cursors.SizeNWSE
+                    Case 5, 7 : _targetForm.Cursor = Cursors.SizeNESW
                 End Select
             End If
         End Sub
@@ -153,7 +153,7 @@ Namespace WinForms
         End Sub
         Private Sub form_Resize(ByVal sender As Object, ByVal e As EventArgs)
             ' Over a child control the form shows the normal cursor instead of a resize cursor.
-            If sender.GetChildAtPoint(TargetControl.PointToClient(sender.MousePosition)) IsNot Nothing Then
+            If sender.GetChildAtPoint(_targetForm.PointToClient(sender.MousePosition)) IsNot Nothing Then
                 sender.Cursor = Cursors.Default
             End If
         End Sub
@@ -161,14 +161,14 @@ Namespace WinForms
             If e.Button = Windows.Forms.MouseButtons.Left Then
                 If sender.WindowState <> FormWindowState.Maximized Then
                     sender.Capture = False
-                    ' In a normal window only an edge or corner area sends a message; m(0) is sent
+                    ' In a normal window only an edge or corner area sends a message; resizeMessages(0) is sent
                     ' only while maximized.
-                    If prevarea <> 0 Then
-                        GunaPanel1.DefWndProc(m(prevarea))
+                    If previousArea <> 0 Then
+                        messagePanel.DefWndProc(resizeMessages(previousArea))
                     End If
                 Else
                     sender.Capture = False
-                    GunaPanel1.DefWndProc(m(0))
+                    messagePanel.DefWndProc(resizeMessages(0))
                 End If
             End If
         End Sub

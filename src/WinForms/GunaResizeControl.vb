@@ -108,13 +108,13 @@ Public Class GunaResizeControl : Inherits Control
 
     Protected Overloads Overrides Sub OnPaint(e As PaintEventArgs)
         ' ForeColorDepth replaces ForeColor's own alpha.
-        Dim buff = New SolidBrush(Color.FromArgb(ForeColorDepth, ForeColor))
+        Dim brush = New SolidBrush(Color.FromArgb(ForeColorDepth, ForeColor))
         Try
             Dim rectSize As New Size(2, 2)
             Dim G As Graphics = e.Graphics
             ' Six 2x2 dots on a 4-pixel pitch form a triangle of three, two and one dots pointing
             ' into the corner.
-            G.FillRectangles(buff, New Rectangle() {
+            G.FillRectangles(brush, New Rectangle() {
                 New Rectangle(New Point(ClientRectangle.Right - 6, ClientRectangle.Bottom - 6), rectSize),
                 New Rectangle(New Point(ClientRectangle.Right - 10, ClientRectangle.Bottom - 10), rectSize),
                 New Rectangle(New Point(ClientRectangle.Right - 10, ClientRectangle.Bottom - 6), rectSize),
@@ -123,7 +123,7 @@ Public Class GunaResizeControl : Inherits Control
                 New Rectangle(New Point(ClientRectangle.Right - 6, ClientRectangle.Bottom - 14), rectSize)
             })
         Finally
-            If buff IsNot Nothing Then buff.Dispose()
+            If brush IsNot Nothing Then brush.Dispose()
         End Try
         MyBase.OnPaint(e)
     End Sub

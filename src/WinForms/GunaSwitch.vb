@@ -198,8 +198,8 @@ Namespace WinForms
         End Sub
 
         Private _checkedOnColor As Color = PaintHelper.AccentColors.PrimaryAccent
-        Private _checkedOffColor As Color = Holder16.Value()
-        Private _fillColor As Color = Holder45.Value()
+        Private _checkedOffColor As Color = DefaultSwitchOffColor.Value()
+        Private _fillColor As Color = DefaultSwitchFillColor.Value()
         Private _baseColor As Color
 
         Public Sub New()

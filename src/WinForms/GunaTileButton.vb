@@ -22,7 +22,7 @@ Public Class GunaTileButton
         ' Animation ticks repaint often; double buffering keeps those repaints from flickering.
         DoubleBuffered = True
         SetDefaults()
-        Image = Resources2.Cat_Profile_52px
+        Image = Resources.Cat_Profile_52px
         Font = PaintHelper.HeaderFont
         ForeColor = Color.White
         Size = New Size(160, 160)

@@ -84,10 +84,10 @@ Public Class GunaVTrackBar : Inherits Control
     Private m_PressedState As Boolean
     Private m_Focused As Boolean
 
-    Private m_TrackHoverColor As Color = MarkerVesper.Invoke()
-    Private m_TrackIdleColor As Color = StaticHolder125.Invoke()
-    Private m_TrackColor As Color = SingletonHolder124.Invoke()
-    Private m_TrackPressedColor As Color = SingletonHolder066.Invoke()
+    Private m_TrackHoverColor As Color = DefaultTrackHoverColor.Invoke()
+    Private m_TrackIdleColor As Color = DefaultTrackIdleColor.Invoke()
+    Private m_TrackColor As Color = DefaultTrackColor.Invoke()
+    Private m_TrackPressedColor As Color = DefaultTrackPressedColor.Invoke()
 
 #End Region
 

@@ -110,21 +110,21 @@ Namespace WinForms
             Timer1.Enabled = False
 
             _default_1 = ImageResizer(
-            ColorOverlay(Resources2.Image001, DefaultForeColor, Me._brushColor), Width, Height)
+            ColorOverlay(Resources.Image001, DefaultForeColor, Me._brushColor), Width, Height)
             _default_2 = ImageResizer(
-            ColorOverlay(Resources2.Image002, DefaultForeColor, Me._brushColor), Width, Height)
+            ColorOverlay(Resources.Image002, DefaultForeColor, Me._brushColor), Width, Height)
             _default_3 = ImageResizer(
-            ColorOverlay(Resources2.Image003, DefaultForeColor, Me._brushColor), Width, Height)
+            ColorOverlay(Resources.Image003, DefaultForeColor, Me._brushColor), Width, Height)
             _default_4 = ImageResizer(
-            ColorOverlay(Resources2.Image004, DefaultForeColor, Me._brushColor), Width, Height)
+            ColorOverlay(Resources.Image004, DefaultForeColor, Me._brushColor), Width, Height)
             _default_5 = ImageResizer(
-            ColorOverlay(Resources2.Image005, DefaultForeColor, Me._brushColor), Width, Height)
+            ColorOverlay(Resources.Image005, DefaultForeColor, Me._brushColor), Width, Height)
             _default_6 = ImageResizer(
-            ColorOverlay(Resources2.Image006, DefaultForeColor, Me._brushColor), Width, Height)
+            ColorOverlay(Resources.Image006, DefaultForeColor, Me._brushColor), Width, Height)
             _default_7 = ImageResizer(
-            ColorOverlay(Resources2.Image007, DefaultForeColor, Me._brushColor), Width, Height)
+            ColorOverlay(Resources.Image007, DefaultForeColor, Me._brushColor), Width, Height)
             _default_8 = ImageResizer(
-            ColorOverlay(Resources2.Image008, DefaultForeColor, Me._brushColor), Width, Height)
+            ColorOverlay(Resources.Image008, DefaultForeColor, Me._brushColor), Width, Height)
 
             ' Shows the next frame at once rather than waiting for the first tick.
             changeImage()

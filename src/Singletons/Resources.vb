@@ -6,7 +6,7 @@ Namespace Global.Singletons
     ''' profile glyph, the date picker's calendar, the control box's icons and the eight frames of
     ''' the circle progress indicator.
     ''' </summary>
-    Friend NotInheritable Class Resources2
+    Friend NotInheritable Class Resources
         Private Shared ReadOnly cache As New Dictionary(Of String, Bitmap)
 
         ''' <summary>
