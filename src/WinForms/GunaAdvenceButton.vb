@@ -19,10 +19,10 @@ Namespace WinForms
             Bottom
             None
         End Enum
-        Private _DialogResult_ As DialogResult = System.Windows.Forms.DialogResult.None
+        Private _DialogResult As DialogResult = System.Windows.Forms.DialogResult.None
 
         Public Sub New()
-            _img = Resources.Cat_Profile_20px
+            _Image = Resources.Cat_Profile_20px
             ' SupportsTransparentBackColor must be set before Radius or UseTransfarantBackground
             ' assign Color.Transparent. WinForms rejects a transparent BackColor on controls
             ' without this style.
@@ -36,19 +36,19 @@ Namespace WinForms
             InitializeManagers()
             _CheckedBaseColor = Color.Gray
             _CheckedBorderColor = Color.Black
-            _LineCheckedColor = Color.DimGray
+            _CheckedLineColor = Color.DimGray
             _CheckedForeColor = Color.White
-            _CheckedImage = _img
+            _CheckedImage = _Image
             _baseColor = PaintHelper.AccentColors.PrimaryAccent
-            _baseColorfocus = PaintHelper.AccentColors.HoverAccent
+            _OnHoverBaseColor = PaintHelper.AccentColors.HoverAccent
         End Sub
 
         Public Property DialogResult() As System.Windows.Forms.DialogResult Implements System.Windows.Forms.IButtonControl.DialogResult
             Get
-                Return _DialogResult_
+                Return _DialogResult
             End Get
             Set(ByVal value As System.Windows.Forms.DialogResult)
-                _DialogResult_ = value
+                _DialogResult = value
             End Set
         End Property
         Public Sub NotifyDefault(ByVal value As Boolean) Implements System.Windows.Forms.IButtonControl.NotifyDefault
@@ -63,7 +63,7 @@ Namespace WinForms
         Dim _FocusedColor As Color = Color.Empty
         Dim _UseTransfarantBackground As Boolean = False
         Dim _buttonType As AdvenceButtonType
-        Dim _Hints As DrawingTextRenderingHint = DrawingTextRenderingHint.SystemDefault
+        Dim _TextRenderingHint As DrawingTextRenderingHint = DrawingTextRenderingHint.SystemDefault
         Dim _Checked As Boolean
         Public MouseState As MouseState = UI.WinForms.MouseState.OUT
         Public Property FocusedColor As Color
@@ -96,10 +96,10 @@ Namespace WinForms
         End Property
         <DefaultValue(5)> Public Property TextRenderingHint As DrawingTextRenderingHint
             Get
-                Return _Hints
+                Return _TextRenderingHint
             End Get
             Set(ByVal value As DrawingTextRenderingHint)
-                _Hints = value
+                _TextRenderingHint = value
                 Invalidate()
             End Set
         End Property
@@ -174,13 +174,13 @@ Namespace WinForms
                 Invalidate()
             End Set
         End Property
-        Dim _img As Image
+        Dim _Image As Image
         Public Property Image As Image
             Get
-                Return _img
+                Return _Image
             End Get
             Set(ByVal value As Image)
-                _img = value
+                _Image = value
                 Invalidate()
             End Set
         End Property
@@ -206,23 +206,23 @@ Namespace WinForms
             End Set
         End Property
 
-        Dim _ImageOffset_X As Integer = 0
+        Dim _ImageOffsetX As Integer = 0
         <DefaultValue(0)> Public Property ImageOffsetX As Integer
             Get
-                Return _ImageOffset_X
+                Return _ImageOffsetX
             End Get
             Set(ByVal value As Integer)
-                _ImageOffset_X = value
+                _ImageOffsetX = value
                 Invalidate()
             End Set
         End Property
-        Dim _TextOffset_X As Integer = 0
+        Dim _TextOffsetX As Integer = 0
         <DefaultValue(0)> Public Property TextOffsetX As Integer
             Get
-                Return _TextOffset_X
+                Return _TextOffsetX
             End Get
             Set(ByVal value As Integer)
-                _TextOffset_X = value
+                _TextOffsetX = value
                 Invalidate()
             End Set
         End Property
@@ -248,63 +248,63 @@ Namespace WinForms
                 Invalidate()
             End Set
         End Property
-        Dim _borderColorFocus As Color = Color.Black
+        Dim _OnHoverBorderColor As Color = Color.Black
         Public Property OnHoverBorderColor As Color
             Get
-                Return _borderColorFocus
+                Return _OnHoverBorderColor
             End Get
             Set(ByVal value As Color)
-                _borderColorFocus = value
+                _OnHoverBorderColor = value
                 Invalidate()
             End Set
         End Property
-        Dim _foreColorfocus As Color = Color.White
+        Dim _OnHoverForeColor As Color = Color.White
         Public Property OnHoverForeColor As Color
             Get
-                Return _foreColorfocus
+                Return _OnHoverForeColor
             End Get
             Set(ByVal value As Color)
-                _foreColorfocus = value
+                _OnHoverForeColor = value
                 Invalidate()
             End Set
         End Property
-        Dim _baseColorfocus As Color = Color.FromArgb(103, 58, 183)
+        Dim _OnHoverBaseColor As Color = Color.FromArgb(103, 58, 183)
         Public Property OnHoverBaseColor As Color
             Get
-                Return _baseColorfocus
+                Return _OnHoverBaseColor
             End Get
             Set(ByVal value As Color)
-                _baseColorfocus = value
+                _OnHoverBaseColor = value
                 Invalidate()
             End Set
         End Property
-        Dim _imageFocus As Image
+        Dim _OnHoverImage As Image
         Public Property OnHoverImage As Image
             Get
-                Return _imageFocus
+                Return _OnHoverImage
             End Get
             Set(ByVal value As Image)
-                _imageFocus = value
+                _OnHoverImage = value
                 Invalidate()
             End Set
         End Property
-        Dim _PressedColor As Color = Color.Black
+        Dim _OnPressedColor As Color = Color.Black
         Public Property OnPressedColor As Color
             Get
-                Return _PressedColor
+                Return _OnPressedColor
             End Get
             Set(ByVal value As Color)
-                _PressedColor = value
+                _OnPressedColor = value
                 Invalidate()
             End Set
         End Property
-        Dim _pressedDepth As Integer = 30
+        Dim _OnPressedDepth As Integer = 30
         <DefaultValue(30)> Public Property OnPressedDepth As Integer
             Get
-                Return _pressedDepth
+                Return _OnPressedDepth
             End Get
             Set(ByVal value As Integer)
-                _pressedDepth = value
+                _OnPressedDepth = value
                 Invalidate()
             End Set
         End Property
@@ -374,13 +374,13 @@ Namespace WinForms
                 _LineRight = value : Invalidate()
             End Set
         End Property
-        Dim _LineFocus As Color = PaintHelper.AccentColors.PressedAccent
+        Dim _OnHoverLineColor As Color = PaintHelper.AccentColors.PressedAccent
         Public Property OnHoverLineColor As Color
             Get
-                Return _LineFocus
+                Return _OnHoverLineColor
             End Get
             Set(ByVal value As Color)
-                _LineFocus = value : Invalidate()
+                _OnHoverLineColor = value : Invalidate()
             End Set
         End Property
         Dim _LineColor As Color = PaintHelper.AccentColors.PressedAccent
@@ -392,13 +392,13 @@ Namespace WinForms
                 _LineColor = value : Invalidate()
             End Set
         End Property
-        Dim _LineCheckedColor As Color
+        Dim _CheckedLineColor As Color
         Public Property CheckedLineColor As Color
             Get
-                Return _LineCheckedColor
+                Return _CheckedLineColor
             End Get
             Set(ByVal value As Color)
-                _LineCheckedColor = value : Invalidate()
+                _CheckedLineColor = value : Invalidate()
             End Set
         End Property
 
@@ -418,19 +418,19 @@ Namespace WinForms
             End Set
         End Property
 
-        Dim _AnimationSpeed_x As Single = 0.03
+        Dim _AnimationSpeed As Single = 0.03
         <DefaultValue(0.03)> Public Property AnimationSpeed As Single
             Get
-                Return _AnimationSpeed_x
+                Return _AnimationSpeed
             End Get
             Set(ByVal value As Single)
                 ' Values at or below zero, or above 10, fall back to 1, not to the 0.03 default.
                 If value <= 0 OrElse value > 10 Then
-                    _AnimationSpeed_x = 1
+                    _AnimationSpeed = 1
                 Else
-                    _AnimationSpeed_x = value
+                    _AnimationSpeed = value
                 End If
-                If manager IsNot Nothing Then manager.Increment = _AnimationSpeed_x
+                If manager IsNot Nothing Then manager.Increment = _AnimationSpeed
             End Set
         End Property
         Dim _AnimationHoverSpeed As Single = 0.07
@@ -541,7 +541,7 @@ Namespace WinForms
         Private hoverManager As AnimationManager
         Private Sub InitializeManagers()
             If manager Is Nothing Then
-                manager = New AnimationManager(False) With {.Increment = _AnimationSpeed_x, .AnimationType = AnimationType.EaseOut}
+                manager = New AnimationManager(False) With {.Increment = _AnimationSpeed, .AnimationType = AnimationType.EaseOut}
                 AddHandler manager.OnAnimationProgress, AddressOf OnAnimation
             End If
 
@@ -635,16 +635,16 @@ Namespace WinForms
         End Sub
         ''' <summary>
         ''' Draws one edge line as a strip of the control's rounded outline, so the line follows the
-        ''' corners. The bitmap is only cx by cy, so the full-size rounded rectangle is clipped to
+        ''' corners. The bitmap is only stripWidth by stripHeight, so the full-size rounded rectangle is clipped to
         ''' that strip. Right and Bottom shift the rectangle so its far edge lands inside the
         ''' bitmap.
         ''' </summary>
-        Private Function DrawLine(ByVal cx As Integer, ByVal cy As Integer, ByVal lineP As Posisition, ByVal drawColor As Color) As Image
-            Dim bmp As Bitmap = New Bitmap(cx, cy)
+        Private Function DrawLine(ByVal stripWidth As Integer, ByVal stripHeight As Integer, ByVal position As Posisition, ByVal drawColor As Color) As Image
+            Dim bmp As Bitmap = New Bitmap(stripWidth, stripHeight)
             Dim g As Graphics
             Dim rect As Rectangle
             Dim gp As GraphicsPath
-            Select Case lineP
+            Select Case position
                 Case Posisition.Top
                     rect = New Rectangle(0, 0, Width - 1, Height - 1)
                 Case Posisition.Left
@@ -665,39 +665,39 @@ Namespace WinForms
                 g.FillPath(brush, gp)
             End Using
 
-            Using pan As Pen = New Pen(drawColor, 1)
-                g.DrawPath(pan, gp)
+            Using pen As Pen = New Pen(drawColor, 1)
+                g.DrawPath(pen, gp)
             End Using
             gp.Dispose()
             g.Dispose()
             Return bmp
         End Function
         ''' <summary>
-        ''' Paints the body and the border. With Radius above zero it also rebuilds FillEagles,
-        ''' which FillFocus and the rounded ripple fill read afterwards, so it must run before them
+        ''' Paints the body and the border. With Radius above zero it also rebuilds RoundedPath,
+        ''' which DrawFocus and the rounded ripple fill read afterwards, so it must run before them
         ''' in every paint. A zero BorderSize still gets a rounded outline at least 1 pixel wide,
         ''' drawn in the body colour.
         ''' </summary>
-        Private Sub FillButton(ByVal g As Graphics, ByVal fill_color As Color, ByVal border_color As Color)
+        Private Sub DrawBackground(ByVal g As Graphics, ByVal edgeColor As Color, ByVal bodyColor As Color)
             g.PixelOffsetMode = PixelOffsetMode.Default
             If _Radius = 0 Then
-                g.FillRectangle(New SolidBrush(border_color), ClientRectangle)
+                g.FillRectangle(New SolidBrush(bodyColor), ClientRectangle)
                 If _borderSize > 0 And Enabled Then
-                    PaintHelper.DrawBrushBorder(g, New SolidBrush(fill_color), ClientRectangle, _borderSize)
+                    PaintHelper.DrawBrushBorder(g, New SolidBrush(edgeColor), ClientRectangle, _borderSize)
                 End If
             Else
-                FillEagles = GraphicsHelper.RoundRect(New Rectangle(0, 0, Width - 1, Height - 1), _Radius * 2)
+                RoundedPath = GraphicsHelper.RoundRect(New Rectangle(0, 0, Width - 1, Height - 1), _Radius * 2)
                 g.SmoothingMode = SmoothingMode.AntiAlias
-                g.FillPath(New SolidBrush(border_color), FillEagles)
-                PaintHelper.DrawRoundedBorder(g, If(BorderSize > 0, fill_color, border_color), New Rectangle(0, 0, Width, Height), _Radius, Math.Max(1, _borderSize))
+                g.FillPath(New SolidBrush(bodyColor), RoundedPath)
+                PaintHelper.DrawRoundedBorder(g, If(BorderSize > 0, edgeColor, bodyColor), New Rectangle(0, 0, Width, Height), _Radius, Math.Max(1, _borderSize))
             End If
 
         End Sub
-        Private Function clipImage(ByVal fillcolor As Color, ByVal rect As Rectangle, ByVal _Radius As Integer, ByVal border As Integer) As Bitmap
+        Private Function CreateBorderBitmap(ByVal borderColor As Color, ByVal rect As Rectangle, ByVal radius As Integer, ByVal border As Integer) As Bitmap
             Dim bmp As Bitmap = New Bitmap(Width, Height)
             Dim g As Graphics = Graphics.FromImage(bmp)
             g.SmoothingMode = SmoothingMode.AntiAlias
-            PaintHelper.DrawRoundedBorder(g, fillcolor, rect, _Radius, border)
+            PaintHelper.DrawRoundedBorder(g, borderColor, rect, radius, border)
             g.Dispose()
             Return bmp
         End Function
@@ -707,11 +707,11 @@ Namespace WinForms
         ''' Nothing, they are drawn onto a new Width by Height bitmap, which is returned for use as
         ''' a texture.
         ''' </summary>
-        Private Function Splash(ByVal graph As Graphics)
+        Private Function DrawRipple(ByVal graph As Graphics)
             Dim w As Integer = Width
             Dim tmp As Bitmap = If(graph Is Nothing, New Bitmap(w, Height), Nothing)
-            Dim gcx As Graphics = If(graph IsNot Nothing, graph, Graphics.FromImage(tmp))
-            gcx.SmoothingMode = SmoothingMode.AntiAlias
+            Dim rippleGraphics As Graphics = If(graph IsNot Nothing, graph, Graphics.FromImage(tmp))
+            rippleGraphics.SmoothingMode = SmoothingMode.AntiAlias
 
             For t As Integer = 0 To manager.GetAnimationCount - 1
 
@@ -725,17 +725,17 @@ Namespace WinForms
                 Try
                     ' The circle is centred on the press point, and its diameter reaches twice the
                     ' control width. At progress 0.5 and Width 180 it is 180 pixels across.
-                    Dim grow As Integer = CInt(progress * w * 2) : gcx.FillEllipse(brush, New Rectangle(CInt(sourcePoint.X - grow / 2), CInt(sourcePoint.Y - grow / 2), grow, grow))
+                    Dim rippleSize As Integer = CInt(progress * w * 2) : rippleGraphics.FillEllipse(brush, New Rectangle(CInt(sourcePoint.X - rippleSize / 2), CInt(sourcePoint.Y - rippleSize / 2), rippleSize, rippleSize))
 
                 Finally
                     If brush IsNot Nothing Then brush.Dispose()
                 End Try
             Next
-            If graph Is Nothing Then gcx.Dispose()
+            If graph Is Nothing Then rippleGraphics.Dispose()
             Return tmp
         End Function
 
-        Private Sub FillFocus(ByVal g As Graphics)
+        Private Sub DrawFocus(ByVal g As Graphics)
             If _Radius = 0 Then
                 ' Color.Empty disables the focus ring. The ring is 3 pixels wide and is drawn only
                 ' while the control is focused and enabled.
@@ -745,106 +745,106 @@ Namespace WinForms
             Else
                 If (Focused And Enabled) And _FocusedColor <> Color.Empty Then
                     ' The ring is drawn onto a full-size bitmap and applied as a texture through
-                    ' FillEagles, so it is clipped to the rounded shape.
-                    Using textureImage As Image = clipImage(_FocusedColor, New Rectangle(0, 0, Width, Height), _Radius, 3), txc As New TextureBrush(textureImage)
+                    ' RoundedPath, so it is clipped to the rounded shape.
+                    Using textureImage As Image = CreateBorderBitmap(_FocusedColor, New Rectangle(0, 0, Width, Height), _Radius, 3), txc As New TextureBrush(textureImage)
                         txc.TranslateTransform(0, 0)
-                        g.FillPath(txc, FillEagles)
+                        g.FillPath(txc, RoundedPath)
                     End Using
                 End If
             End If
         End Sub
-        Dim FillEagles As GraphicsPath
+        Dim RoundedPath As GraphicsPath
         Protected Overrides Sub OnPaint(ByVal e As PaintEventArgs)
             Dim g As Graphics = e.Graphics
-            Dim edgeColor As Color = _borderColor, fillColor As Color = BaseColor, ftColor As Color = ForeColor, LineCColor As Color = _LineColor
+            Dim edgeColor As Color = _borderColor, fillColor As Color = BaseColor, textColor As Color = ForeColor, lineDrawColor As Color = _LineColor
             If Not Animated Then
                 If Checked Then
                     fillColor = CheckedBaseColor
                     edgeColor = CheckedBorderColor
-                    ftColor = CheckedForeColor
-                    LineCColor = _LineCheckedColor
+                    textColor = CheckedForeColor
+                    lineDrawColor = _CheckedLineColor
                 Else
                     If MouseState = UI.WinForms.MouseState.DOWN Or MouseState = UI.WinForms.MouseState.HOVER Then
                         fillColor = OnHoverBaseColor
                         edgeColor = OnHoverBorderColor
-                        ftColor = OnHoverForeColor
-                        LineCColor = _LineFocus
+                        textColor = OnHoverForeColor
+                        lineDrawColor = _OnHoverLineColor
                     End If
                     If MouseState = UI.WinForms.MouseState.DOWN Then
                         ' Pressed colours start from the hover colours chosen above, then move
-                        ' toward OnPressedColor by _pressedDepth.
-                        fillColor = GraphicsHelper.GetColorScale(_pressedDepth, fillColor, _PressedColor)
-                        edgeColor = GraphicsHelper.GetColorScale(_pressedDepth, edgeColor, _PressedColor)
+                        ' toward OnPressedColor by _OnPressedDepth.
+                        fillColor = GraphicsHelper.GetColorScale(_OnPressedDepth, fillColor, _OnPressedColor)
+                        edgeColor = GraphicsHelper.GetColorScale(_OnPressedDepth, edgeColor, _OnPressedColor)
                     End If
                 End If
             Else
                 If Checked Then
                     fillColor = CheckedBaseColor
                     edgeColor = CheckedBorderColor
-                    ftColor = CheckedForeColor
-                    LineCColor = _LineCheckedColor
+                    textColor = CheckedForeColor
+                    lineDrawColor = _CheckedLineColor
                 Else
                     ' Hover progress is scaled to a whole-number percentage, for example 0.37
                     ' becomes 37. Each colour is then taken from GetColorScale between its normal
                     ' and hover value at that percentage. Animated mode has no pressed body
                     ' colour; a press shows only as the ripple.
-                    fillColor = GraphicsHelper.GetColorScale(CInt(hoverManager.GetProgress() * 100), _baseColor, _baseColorfocus)
-                    edgeColor = GraphicsHelper.GetColorScale(CInt(hoverManager.GetProgress() * 100), _borderColor, _borderColorFocus)
-                    ftColor = GraphicsHelper.GetColorScale(CInt(hoverManager.GetProgress() * 100), ForeColor, _foreColorfocus)
-                    LineCColor = GraphicsHelper.GetColorScale(CInt(hoverManager.GetProgress() * 100), _LineColor, _LineFocus)
+                    fillColor = GraphicsHelper.GetColorScale(CInt(hoverManager.GetProgress() * 100), _baseColor, _OnHoverBaseColor)
+                    edgeColor = GraphicsHelper.GetColorScale(CInt(hoverManager.GetProgress() * 100), _borderColor, _OnHoverBorderColor)
+                    textColor = GraphicsHelper.GetColorScale(CInt(hoverManager.GetProgress() * 100), ForeColor, _OnHoverForeColor)
+                    lineDrawColor = GraphicsHelper.GetColorScale(CInt(hoverManager.GetProgress() * 100), _LineColor, _OnHoverLineColor)
                 End If
             End If
 
-            ' The edge colour is passed first and the body colour second. Inside FillButton,
+            ' The edge colour is passed first and the body colour second. Inside DrawBackground,
             ' fill_color therefore holds the edge colour and border_color holds the body colour.
-            FillButton(g, edgeColor, fillColor)
+            DrawBackground(g, edgeColor, fillColor)
 
             If _Radius = 0 Then
-                PaintHelper.DrawBorders(g, LineCColor, ClientRectangle, _LineTop, _LineLeft, _LineRight, LineBottom)
+                PaintHelper.DrawBorders(g, lineDrawColor, ClientRectangle, _LineTop, _LineLeft, _LineRight, LineBottom)
 
-                FillFocus(g)
+                DrawFocus(g)
                 ' A checked button always shows CheckedImage, even when it is Nothing. Hover and
                 ' press show OnHoverImage when it is set, otherwise Image.
-                Dim newImage As Image = If(Checked, _CheckedImage, If(MouseState = UI.WinForms.MouseState.HOVER Or MouseState = UI.WinForms.MouseState.DOWN, If(_imageFocus IsNot Nothing, _imageFocus, Image), Image))
-                PaintButtons(g, ftColor, newImage)
+                Dim newImage As Image = If(Checked, _CheckedImage, If(MouseState = UI.WinForms.MouseState.HOVER Or MouseState = UI.WinForms.MouseState.DOWN, If(_OnHoverImage IsNot Nothing, _OnHoverImage, Image), Image))
+                DrawContent(g, textColor, newImage)
                 If Animated Then
                     ' An OnPressedDepth of 0 turns the ripple off.
-                    If _pressedDepth <> 0 Then
-                        Splash(g)
+                    If _OnPressedDepth <> 0 Then
+                        DrawRipple(g)
                     End If
                 End If
             Else
                 If LineTop > 0 Then
-                    Using line As Image = DrawLine(Width, LineTop, Posisition.Top, LineCColor)
+                    Using line As Image = DrawLine(Width, LineTop, Posisition.Top, lineDrawColor)
                         g.DrawImageUnscaled(line, New Rectangle(0, 0, Width, LineTop))
                     End Using
                 End If
                 If LineLeft > 0 Then
-                    Using line As Image = DrawLine(LineLeft, Height, Posisition.Left, LineCColor)
+                    Using line As Image = DrawLine(LineLeft, Height, Posisition.Left, lineDrawColor)
                         g.DrawImageUnscaled(line, New Rectangle(0, 0, LineLeft, Height))
                     End Using
                 End If
                 If LineRight > 0 Then
-                    Using line As Image = DrawLine(LineRight, Height, Posisition.Right, LineCColor)
+                    Using line As Image = DrawLine(LineRight, Height, Posisition.Right, lineDrawColor)
                         g.DrawImageUnscaled(line, New Rectangle(Width - LineRight, 0, LineRight, Height))
                     End Using
                 End If
                 If LineBottom > 0 Then
-                    Using line As Image = DrawLine(Width, LineBottom, Posisition.Bottom, LineCColor)
+                    Using line As Image = DrawLine(Width, LineBottom, Posisition.Bottom, lineDrawColor)
                         g.DrawImageUnscaled(line, New Rectangle(0, Height - LineBottom, Width, LineBottom))
                     End Using
                 End If
-                FillFocus(g)
-                Dim newImage As Image = If(Checked, _CheckedImage, If(MouseState = UI.WinForms.MouseState.HOVER Or MouseState = UI.WinForms.MouseState.DOWN, If(_imageFocus IsNot Nothing, _imageFocus, Image), Image))
-                PaintButtons(g, ftColor, newImage)
-                If Animated And _pressedDepth <> 0 Then
+                DrawFocus(g)
+                Dim newImage As Image = If(Checked, _CheckedImage, If(MouseState = UI.WinForms.MouseState.HOVER Or MouseState = UI.WinForms.MouseState.DOWN, If(_OnHoverImage IsNot Nothing, _OnHoverImage, Image), Image))
+                DrawContent(g, textColor, newImage)
+                If Animated And _OnPressedDepth <> 0 Then
                     If manager.IsAnimating Then
-                        ' The ripple bitmap is applied as a texture through FillEagles, so it
+                        ' The ripple bitmap is applied as a texture through RoundedPath, so it
                         ' stays inside the rounded corners. In the square branch it is drawn
                         ' straight onto the control instead.
-                        Using textureImage As Image = CType(Splash(Nothing), Bitmap), fillBrush As New TextureBrush(textureImage)
+                        Using textureImage As Image = CType(DrawRipple(Nothing), Bitmap), fillBrush As New TextureBrush(textureImage)
                             fillBrush.TranslateTransform(0, 0)
-                            g.FillPath(fillBrush, FillEagles)
+                            g.FillPath(fillBrush, RoundedPath)
                         End Using
                     End If
                 End If
@@ -857,8 +857,8 @@ Namespace WinForms
                 If _Radius = 0 Then
                     PaintHelper.FillBorderRectangle(g, ClientRectangle)
                 Else
-                    FillEagles = GraphicsHelper.RoundRect(New Rectangle(0, 0, Width - 1, Height - 1), _Radius * 2)
-                    PaintHelper.FillAndOutlinePath(g, FillEagles)
+                    RoundedPath = GraphicsHelper.RoundRect(New Rectangle(0, 0, Width - 1, Height - 1), _Radius * 2)
+                    PaintHelper.FillAndOutlinePath(g, RoundedPath)
                 End If
             End If
             MyBase.OnPaint(e)
@@ -872,60 +872,60 @@ Namespace WinForms
         ''' offset. When ImageAlign differs from TextAlign, the text is placed as if there were no
         ''' image. With empty text, only the image is drawn.
         ''' </summary>
-        Private Sub PaintButtons(ByVal g As Graphics, ByVal textColor As Color, ByVal im As Image)
-            Dim imp As Integer = _ImagePadding + _ImageOffset_X
-            Dim txp As Integer = _TextPadding + _TextOffset_X
-            Dim ptn As Integer = _ImageSize.Width + imp
+        Private Sub DrawContent(ByVal g As Graphics, ByVal textColor As Color, ByVal img As Image)
+            Dim imageOffset As Integer = _ImagePadding + _ImageOffsetX
+            Dim textOffset As Integer = _TextPadding + _TextOffsetX
+            Dim imageSpace As Integer = _ImageSize.Width + imageOffset
 
-            PaintHelper.ApplyTextRenderingHint(g, _Hints)
+            PaintHelper.ApplyTextRenderingHint(g, _TextRenderingHint)
             g.PixelOffsetMode = PixelOffsetMode.HighQuality
             If Not String.IsNullOrEmpty(Text) Then
                 Using baseBrush As SolidBrush = New SolidBrush(textColor)
                     Select Case TextAlign
                         Case HorizontalAlignment.Center
-                            If im Is Nothing Or ImageAlign <> TextAlign Then
+                            If img Is Nothing Or ImageAlign <> TextAlign Then
                                 PaintHelper.DrawCenteredText(g, Text, Font, textColor, ClientRectangle, StringAlignment.Center)
                             Else
                                 ' Centres image and text as one group. Example: Width 180,
-                                ' ImageSize.Width 20 and text 60 wide give cx 90 and mdv 90 - 40 =
-                                ' 50. With txp 8 the image starts at 46 and the text at 74.
-                                Dim cx As Integer = CInt(Width / 2), mdv As Integer = cx - CInt(CInt(ImageSize.Width + g.MeasureString(Text, Font).Width) / 2)
-                                PaintHelper.DrawImageInBounds(g, im, ImageSize, mdv - CInt(txp / 2), MiddleLeft())
-                                PaintHelper.DrawCenteredText(g, Text, Font, textColor, New Rectangle(mdv + ImageSize.Width + CInt(txp / 2), 0, Width, Height), StringAlignment.Near)
+                                ' ImageSize.Width 20 and text 60 wide give centerX 90 and contentLeft 90 - 40 =
+                                ' 50. With textOffset 8 the image starts at 46 and the text at 74.
+                                Dim centerX As Integer = CInt(Width / 2), contentLeft As Integer = centerX - CInt(CInt(ImageSize.Width + g.MeasureString(Text, Font).Width) / 2)
+                                PaintHelper.DrawImageInBounds(g, img, ImageSize, contentLeft - CInt(textOffset / 2), MiddleLeft())
+                                PaintHelper.DrawCenteredText(g, Text, Font, textColor, New Rectangle(contentLeft + ImageSize.Width + CInt(textOffset / 2), 0, Width, Height), StringAlignment.Near)
                                 ' The early Return skips the image switch below. The image is
                                 ' already drawn beside the centred text, and falling through would
                                 ' draw it a second time at CenterLeft.
                                 Return
                             End If
                         Case HorizontalAlignment.Left
-                            If im Is Nothing Or ImageAlign <> TextAlign Then
-                                PaintHelper.DrawCenteredText(g, Text, Font, textColor, New Rectangle(txp, 0, Width, Height), StringAlignment.Near)
+                            If img Is Nothing Or ImageAlign <> TextAlign Then
+                                PaintHelper.DrawCenteredText(g, Text, Font, textColor, New Rectangle(textOffset, 0, Width, Height), StringAlignment.Near)
                             Else
                                 ' With default sizes and zero offsets, the text starts at 20 + 10
                                 ' + 8 = 38 pixels.
-                                PaintHelper.DrawCenteredText(g, Text, Font, textColor, New Rectangle(ImageSize.Width + imp + txp, 0, Width, Height), StringAlignment.Near)
+                                PaintHelper.DrawCenteredText(g, Text, Font, textColor, New Rectangle(ImageSize.Width + imageOffset + textOffset, 0, Width, Height), StringAlignment.Near)
                             End If
                         Case HorizontalAlignment.Right
-                            If im Is Nothing Or ImageAlign <> TextAlign Then
-                                PaintHelper.DrawCenteredText(g, Text, Font, textColor, New Rectangle(-(txp - 3), 0, Width, Height), StringAlignment.Far)
+                            If img Is Nothing Or ImageAlign <> TextAlign Then
+                                PaintHelper.DrawCenteredText(g, Text, Font, textColor, New Rectangle(-(textOffset - 3), 0, Width, Height), StringAlignment.Far)
                             Else
-                                ' With default sizes ptn is 30, so the text's right edge sits 35
+                                ' With default sizes imageSpace is 30, so the text's right edge sits 35
                                 ' pixels in from the control's right edge. That is to the left of
                                 ' the image, which starts at Width - 30.
-                                PaintHelper.DrawCenteredText(g, Text, Font, textColor, New Rectangle(-(ptn + txp - 3), 0, Width, Height), StringAlignment.Far)
+                                PaintHelper.DrawCenteredText(g, Text, Font, textColor, New Rectangle(-(imageSpace + textOffset - 3), 0, Width, Height), StringAlignment.Far)
                             End If
 
                     End Select
                 End Using
             End If
-            If im IsNot Nothing Then
+            If img IsNot Nothing Then
                 Select Case ImageAlign
                     Case HorizontalAlignment.Center
-                        PaintHelper.DrawImageInBounds(g, im, ImageSize, CenterLeft(), MiddleLeft())
+                        PaintHelper.DrawImageInBounds(g, img, ImageSize, CenterLeft(), MiddleLeft())
                     Case HorizontalAlignment.Left
-                        PaintHelper.DrawImageInBounds(g, im, ImageSize, imp, MiddleLeft())
+                        PaintHelper.DrawImageInBounds(g, img, ImageSize, imageOffset, MiddleLeft())
                     Case HorizontalAlignment.Right
-                        PaintHelper.DrawImageInBounds(g, im, ImageSize, Width - ptn, MiddleLeft())
+                        PaintHelper.DrawImageInBounds(g, img, ImageSize, Width - imageSpace, MiddleLeft())
                 End Select
             End If
         End Sub

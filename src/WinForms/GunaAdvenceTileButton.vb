@@ -21,13 +21,13 @@ Namespace WinForms
 
 #Region "Dialog Result"
 
-        Dim btnDialog As DialogResult = DialogResult.None
+        Dim _dialogResult As DialogResult = DialogResult.None
         Public Property DialogResult As DialogResult Implements IButtonControl.DialogResult
             Get
-                Return btnDialog
+                Return _dialogResult
             End Get
             Set(ByVal value As DialogResult)
-                btnDialog = value
+                _dialogResult = value
             End Set
         End Property
 
@@ -46,18 +46,18 @@ Namespace WinForms
 #End Region
 
 
-        Private btnFocusedColor As Color = Color.Empty
+        Private _focusedColor As Color = Color.Empty
         Public Property FocusedColor As Color
             Get
-                Return btnFocusedColor
+                Return _focusedColor
             End Get
             Set(value As Color)
-                btnFocusedColor = value
+                _focusedColor = value
                 Invalidate()
             End Set
         End Property
 
-        Private btnUTB As Boolean = False
+        Private _useTransfarantBackground As Boolean = False
         ''' <summary>
         ''' When on, every paint renders each visible sibling behind that overlaps this control, so
         ''' the cost grows with overlapping controls.
@@ -65,50 +65,50 @@ Namespace WinForms
         <DefaultValue(False)>
         Public Property UseTransfarantBackground As Boolean
             Get
-                Return btnUTB
+                Return _useTransfarantBackground
             End Get
             Set(value As Boolean)
-                btnUTB = value
+                _useTransfarantBackground = value
                 Invalidate()
             End Set
         End Property
 
-        Private btnType As AdvenceButtonType = AdvenceButtonType.DefaultButton
+        Private _buttonType As AdvenceButtonType = AdvenceButtonType.DefaultButton
         <DefaultValue(AdvenceButtonType.DefaultButton)>
         Public Property ButtonType As AdvenceButtonType
             Get
-                Return btnType
+                Return _buttonType
             End Get
             Set(value As AdvenceButtonType)
-                btnType = value
+                _buttonType = value
                 Invalidate()
             End Set
         End Property
 
-        Private txtTR As DrawingTextRenderingHint = DrawingTextRenderingHint.SystemDefault
+        Private _textRenderingHint As DrawingTextRenderingHint = DrawingTextRenderingHint.SystemDefault
         <DefaultValue(DrawingTextRenderingHint.SystemDefault)>
         Public Property TextRenderingHint As DrawingTextRenderingHint
             Get
-                Return txtTR
+                Return _textRenderingHint
             End Get
             Set(value As DrawingTextRenderingHint)
-                txtTR = value
+                _textRenderingHint = value
                 Invalidate()
             End Set
         End Property
 
         Public Event CheckedChanged As EventHandler
-        Dim boolT As Boolean
+        Dim _checked As Boolean
         <DefaultValue(False)>
         Public Property Checked As Boolean
             Get
-                Return boolT
+                Return _checked
             End Get
             Set(value As Boolean)
                 ' UncheckOthers runs only in RadioButton mode and only when set to True.
                 ' CheckedChanged is raised on every assignment, even if the value is the same.
-                boolT = value
-                If btnType = AdvenceButtonType.RadioButton Then
+                _checked = value
+                If _buttonType = AdvenceButtonType.RadioButton Then
                     If value Then
                         UncheckOthers()
                     End If
@@ -118,46 +118,46 @@ Namespace WinForms
             End Set
         End Property
 
-        Dim imgChecked As Image
+        Dim _checkedImage As Image
         Public Property CheckedImage As Image
             Get
-                Return imgChecked
+                Return _checkedImage
             End Get
             Set(value As Image)
-                imgChecked = value
+                _checkedImage = value
                 Invalidate()
             End Set
         End Property
 
-        Dim clCheckedBase As Color
+        Dim _checkedBaseColor As Color
         Public Property CheckedBaseColor As Color
             Get
-                Return clCheckedBase
+                Return _checkedBaseColor
             End Get
             Set(value As Color)
-                clCheckedBase = value
+                _checkedBaseColor = value
                 Invalidate()
             End Set
         End Property
 
-        Dim clCheckedFore As Color
+        Dim _checkedForeColor As Color
         Public Property CheckedForeColor As Color
             Get
-                Return clCheckedFore
+                Return _checkedForeColor
             End Get
             Set(value As Color)
-                clCheckedFore = value
+                _checkedForeColor = value
                 Invalidate()
             End Set
         End Property
 
-        Dim clCheckedBorder As Color
+        Dim _checkedBorderColor As Color
         Public Property CheckedBorderColor As Color
             Get
-                Return clCheckedBorder
+                Return _checkedBorderColor
             End Get
             Set(value As Color)
-                clCheckedBorder = value
+                _checkedBorderColor = value
                 Invalidate()
             End Set
         End Property
@@ -174,13 +174,13 @@ Namespace WinForms
             End Set
         End Property
 
-        Dim stImg As Image
+        Dim _image As Image
         Public Property Image As Image
             Get
-                Return stImg
+                Return _image
             End Get
             Set(value As Image)
-                stImg = value
+                _image = value
                 Invalidate()
             End Set
         End Property
@@ -188,25 +188,25 @@ Namespace WinForms
         ''' <summary>
         ''' The default matches the 52 px default image set in the constructor.
         ''' </summary>
-        Dim stImgS As Size = New Size(52, 52)
+        Dim _imageSize As Size = New Size(52, 52)
         Public Property ImageSize As Size
             Get
-                Return stImgS
+                Return _imageSize
             End Get
             Set(value As Size)
-                stImgS = value
+                _imageSize = value
                 Invalidate()
             End Set
         End Property
 
-        Dim intR As Integer = 0
+        Dim _radius As Integer = 0
         <DefaultValue(0)>
         Public Property Radius As Integer
             Get
-                Return intR
+                Return _radius
             End Get
             Set(value As Integer)
-                intR = value
+                _radius = value
                 ' Rounded corners need the area outside the path to show the parent, so any
                 ' positive radius forces a transparent BackColor.
                 If (value > 0) And (BackColor <> Color.Transparent) Then
@@ -216,104 +216,104 @@ Namespace WinForms
             End Set
         End Property
 
-        Dim clBase As Color
+        Dim _baseColor As Color
         Public Property BaseColor As Color
             Get
-                Return clBase
+                Return _baseColor
             End Get
             Set(value As Color)
-                clBase = value
+                _baseColor = value
                 Invalidate()
             End Set
         End Property
 
-        Dim intTextOffsetY As Integer = 0
+        Dim _textImageOffsetY As Integer = 0
         <DefaultValue(0)>
         Public Property TextImageOffsetY As Integer
             Get
-                Return intTextOffsetY
+                Return _textImageOffsetY
             End Get
             Set(value As Integer)
-                intTextOffsetY = value
+                _textImageOffsetY = value
                 Invalidate()
             End Set
         End Property
 
-        Dim intBS As Integer = 0
+        Dim _borderSize As Integer = 0
         <DefaultValue(0)>
         Public Property BorderSize As Integer
             Get
-                Return intBS
+                Return _borderSize
             End Get
             Set(value As Integer)
                 ' Values above 3 are stored as 3, so 5 becomes 3.
-                intBS = Math.Min(3, value)
+                _borderSize = Math.Min(3, value)
                 Invalidate()
             End Set
         End Property
 
-        Dim clBorder As Color = Color.Black
+        Dim _borderColor As Color = Color.Black
         Public Property BorderColor As Color
             Get
-                Return clBorder
+                Return _borderColor
             End Get
             Set(value As Color)
-                clBorder = value
+                _borderColor = value
                 Invalidate()
             End Set
         End Property
 
-        Dim clBorderOnHover As Color = Color.Black
+        Dim _onHoverBorderColor As Color = Color.Black
         Public Property OnHoverBorderColor As Color
             Get
-                Return clBorderOnHover
+                Return _onHoverBorderColor
             End Get
             Set(value As Color)
-                clBorderOnHover = value
+                _onHoverBorderColor = value
                 Invalidate()
             End Set
         End Property
 
-        Dim clFontOnHover As Color = Color.White
+        Dim _onHoverForeColor As Color = Color.White
         Public Property OnHoverForeColor As Color
             Get
-                Return clFontOnHover
+                Return _onHoverForeColor
             End Get
             Set(value As Color)
-                clFontOnHover = value
+                _onHoverForeColor = value
                 Invalidate()
             End Set
         End Property
 
-        Dim clBaseOnHover As Color = Color.FromArgb(103, 58, 183)
+        Dim _onHoverBaseColor As Color = Color.FromArgb(103, 58, 183)
         Public Property OnHoverBaseColor As Color
             Get
-                Return clBaseOnHover
+                Return _onHoverBaseColor
             End Get
             Set(value As Color)
-                clBaseOnHover = value
+                _onHoverBaseColor = value
                 Invalidate()
             End Set
         End Property
 
-        Dim imgOH As Image
+        Dim _onHoverImage As Image
         Public Property OnHoverImage As Image
             Get
-                Return imgOH
+                Return _onHoverImage
             End Get
             Set(value As Image)
-                imgOH = value
+                _onHoverImage = value
                 Invalidate()
             End Set
         End Property
 
-        Dim clOnPressed As Color = Color.Black
+        Dim _onPressedColor As Color = Color.Black
         Public Property OnPressedColor As Color
             Get
-                Return clOnPressed
+                Return _onPressedColor
             End Get
             Set(value As Color)
-                clOnPressed = value
+                _onPressedColor = value
                 Invalidate()
             End Set
         End Property
@@ -322,178 +322,178 @@ Namespace WinForms
         ''' Without animation this is the blend amount toward OnPressedColor; with animation, 0
         ''' turns the ripple off.
         ''' </summary>
-        Dim intOPD As Integer = 30
+        Dim _onPressedDepth As Integer = 30
         <DefaultValue(30)>
         Public Property OnPressedDepth As Integer
             Get
-                Return intOPD
+                Return _onPressedDepth
             End Get
             Set(value As Integer)
-                intOPD = value
+                _onPressedDepth = value
                 Invalidate()
             End Set
         End Property
 
-        Dim boolAnimated As Boolean
+        Dim _animated As Boolean
         <DefaultValue(False)>
         Public Property Animated As Boolean
             Get
-                Return boolAnimated
+                Return _animated
             End Get
             Set(value As Boolean)
                 ' No Invalidate here; the new mode shows on the next repaint.
-                boolAnimated = value
+                _animated = value
             End Set
         End Property
 
-        Dim intLineBottom As Integer
+        Dim _lineBottom As Integer
         <DefaultValue(0)>
         Public Property LineBottom As Integer
             Get
-                Return intLineBottom
+                Return _lineBottom
             End Get
             Set(value As Integer)
-                intLineBottom = value
+                _lineBottom = value
                 Invalidate()
             End Set
         End Property
 
-        Dim intLineTop As Integer
+        Dim _lineTop As Integer
         <DefaultValue(0)>
         Public Property LineTop As Integer
             Get
-                Return intLineTop
+                Return _lineTop
             End Get
             Set(value As Integer)
-                intLineTop = value
+                _lineTop = value
                 Invalidate()
             End Set
         End Property
 
-        Dim intLineLeft As Integer
+        Dim _lineLeft As Integer
         <DefaultValue(0)>
         Public Property LineLeft As Integer
             Get
-                Return intLineLeft
+                Return _lineLeft
             End Get
             Set(value As Integer)
-                intLineLeft = value
+                _lineLeft = value
                 Invalidate()
             End Set
         End Property
 
-        Dim intLineRight As Integer
+        Dim _lineRight As Integer
         <DefaultValue(0)>
         Public Property LineRight As Integer
             Get
-                Return intLineRight
+                Return _lineRight
             End Get
             Set(value As Integer)
-                intLineRight = value
+                _lineRight = value
                 Invalidate()
             End Set
         End Property
 
         ''' <summary>
-        ''' This field backs OnHoverLineColor, while clLineOnHover below backs LineColor. OnPaint
-        ''' uses clLineOnHover as the resting line colour.
+        ''' This field backs OnHoverLineColor, while _lineColor below backs LineColor. OnPaint
+        ''' uses _lineColor as the resting line colour.
         ''' </summary>
-        Dim clLine As Color = PaintHelper.AccentColors.PressedAccent
+        Dim _onHoverLineColor As Color = PaintHelper.AccentColors.PressedAccent
         Public Property OnHoverLineColor As Color
             Get
-                Return clLine
+                Return _onHoverLineColor
             End Get
             Set(value As Color)
-                clLine = value
+                _onHoverLineColor = value
                 Invalidate()
             End Set
         End Property
 
-        Dim clLineOnHover As Color = PaintHelper.AccentColors.PressedAccent
+        Dim _lineColor As Color = PaintHelper.AccentColors.PressedAccent
         Public Property LineColor As Color
             Get
-                Return clLineOnHover
+                Return _lineColor
             End Get
             Set(value As Color)
-                clLineOnHover = value
+                _lineColor = value
                 Invalidate()
             End Set
         End Property
 
-        Dim clLinec As Color
+        Dim _checkedLineColor As Color
         Public Property CheckedLineColor As Color
             Get
-                Return clLinec
+                Return _checkedLineColor
             End Get
             Set(value As Color)
-                clLinec = value
+                _checkedLineColor = value
                 Invalidate()
             End Set
         End Property
 
-        Dim flatSpeed As Single = 0.03F
+        Dim _animationSpeed As Single = 0.03F
         <DefaultValue(0.03)>
         Public Property AnimationSpeed As Single
             Get
-                Return flatSpeed
+                Return _animationSpeed
             End Get
             Set(value As Single)
                 ' Out-of-range values (0 or less, or above 10) fall back to 1.0, not to the
                 ' default. This value is read only by InitializeAnimator, which builds the
                 ' managers once, from the constructor.
                 If (value <= 0.0F) Or (value > 10.0F) Then
-                    flatSpeed = 1.0F
+                    _animationSpeed = 1.0F
                 Else
-                    flatSpeed = value
+                    _animationSpeed = value
                 End If
-                If AnimationMngr IsNot Nothing Then AnimationMngr.Increment = flatSpeed
+                If _animationManager IsNot Nothing Then _animationManager.Increment = _animationSpeed
             End Set
         End Property
 
 
-        Dim flatSpeedHv As Single = 0.07F
+        Dim _animationHoverSpeed As Single = 0.07F
         <DefaultValue(0.07)>
         Public Property AnimationHoverSpeed As Single
             Get
-                Return flatSpeedHv
+                Return _animationHoverSpeed
             End Get
             Set(value As Single)
                 ' Same range rule as AnimationSpeed: 0 or less, or above 10, becomes 1.0.
                 If (value <= 0.0F) Or (value > 10.0F) Then
-                    flatSpeedHv = 1.0F
+                    _animationHoverSpeed = 1.0F
                 Else
-                    flatSpeedHv = value
+                    _animationHoverSpeed = value
                 End If
-                If SwitchAnimationMngr IsNot Nothing Then SwitchAnimationMngr.Increment = flatSpeedHv
+                If _onHoverAnimationManager IsNot Nothing Then _onHoverAnimationManager.Increment = _animationHoverSpeed
             End Set
         End Property
 
 #Region "Control animator"
 
-        Private AnimationMngr As AnimationManager
-        Private SwitchAnimationMngr As AnimationManager
+        Private _animationManager As AnimationManager
+        Private _onHoverAnimationManager As AnimationManager
 
         Private Sub InitializeAnimator()
             ' The press ripple uses EaseOut, and the hover fade below is Linear. Both progress
             ' handlers only repaint.
-            If AnimationMngr Is Nothing Then
-                AnimationMngr = New AnimationManager(False) With {
-                    .Increment = flatSpeed,
+            If _animationManager Is Nothing Then
+                _animationManager = New AnimationManager(False) With {
+                    .Increment = _animationSpeed,
                     .AnimationType = AnimationType.EaseOut
                 }
-                AddHandler AnimationMngr.OnAnimationProgress, AddressOf onAnimationProgress
+                AddHandler _animationManager.OnAnimationProgress, AddressOf onAnimationProgress
             End If
 
-            If SwitchAnimationMngr Is Nothing Then
-                SwitchAnimationMngr = New AnimationManager(True) With {
-                    .Increment = flatSpeedHv,
+            If _onHoverAnimationManager Is Nothing Then
+                _onHoverAnimationManager = New AnimationManager(True) With {
+                    .Increment = _animationHoverSpeed,
                     .AnimationType = AnimationType.Linear
                 }
-                AddHandler SwitchAnimationMngr.OnAnimationProgress, AddressOf onAnimationProgress2
+                AddHandler _onHoverAnimationManager.OnAnimationProgress, AddressOf onHoverAnimationProgress
             End If
         End Sub
 
-        Private Sub onAnimationProgress2(sender As Object)
+        Private Sub onHoverAnimationProgress(sender As Object)
             Invalidate()
         End Sub
 
@@ -506,10 +506,10 @@ Namespace WinForms
 #Region "Internal rendering logic"
         Public MouseState As MouseState = MouseState.OUT
         Private shapePath As GraphicsPath
-        Private Radius2 As Integer = 2
+        Private _textOffsetBase As Integer = 2
 
         Public Sub New()
-            stImg = Resources.Cat_Profile_52px
+            _image = Resources.Cat_Profile_52px
             SetStyle(ControlStyles.UserPaint Or ControlStyles.SupportsTransparentBackColor, True)
             DoubleBuffered = True
             Font = PaintHelper.HeaderFont
@@ -517,20 +517,20 @@ Namespace WinForms
             Size = New Size(160, 160)
             InitializeAnimator()
 
-            clCheckedBase = Color.Gray
-            clCheckedBorder = Color.Black
-            clLinec = Color.DimGray
-            clCheckedFore = Color.White
+            _checkedBaseColor = Color.Gray
+            _checkedBorderColor = Color.Black
+            _checkedLineColor = Color.DimGray
+            _checkedForeColor = Color.White
             ' CheckedImage starts as the default image. Assigning Image later does not change
             ' CheckedImage.
-            imgChecked = stImg
-            clBase = PaintHelper.AccentColors.PrimaryAccent
-            clBaseOnHover = PaintHelper.AccentColors.HoverAccent
+            _checkedImage = _image
+            _baseColor = PaintHelper.AccentColors.PrimaryAccent
+            _onHoverBaseColor = PaintHelper.AccentColors.HoverAccent
         End Sub
 
         Protected Overrides Sub OnPaintBackground(e As PaintEventArgs)
             MyBase.OnPaintBackground(e)
-            If btnUTB Then
+            If _useTransfarantBackground Then
                 Dim graph As Graphics = e.Graphics
                 graph.SmoothingMode = SmoothingMode.AntiAlias
                 graph.PixelOffsetMode = PixelOffsetMode.HighQuality
@@ -563,15 +563,15 @@ Namespace WinForms
         End Sub
 
         Protected Overrides Sub OnClick(e As EventArgs)
-            Select Case btnType
+            Select Case _buttonType
                 Case AdvenceButtonType.RadioButton
                     ' In radio mode a click can only check; unchecking happens through another
                     ' button in the group.
-                    If Not boolT Then
+                    If Not _checked Then
                         Checked = True
                     End If
                 Case AdvenceButtonType.ToogleButton
-                    If Not boolT Then
+                    If Not _checked Then
                         Checked = True
                     Else
                         Checked = False
@@ -579,7 +579,7 @@ Namespace WinForms
             End Select
             ' Checked is already updated here, so a toggle that has just become checked does not
             ' take focus.
-            If Not boolT Then
+            If Not _checked Then
                 Focus()
             End If
             ' As a form's button does: a DialogResult closes the modal dialog.
@@ -618,14 +618,14 @@ Namespace WinForms
                 If Not Animated Then
                     MouseState = MouseState.DOWN
                     Invalidate()
-                ElseIf Not (btnType = AdvenceButtonType.RadioButton AndAlso boolT) Then
+                ElseIf Not (_buttonType = AdvenceButtonType.RadioButton AndAlso _checked) Then
                     If Not DesignMode Then
                         ' Ripples start only for the left button, outside the designer, and only
                         ' when no ripple is running.
                         If e.Button = MouseButtons.Left Then
                             MouseState = MouseState.DOWN
-                            If Not AnimationMngr.IsAnimating() Then
-                                AnimationMngr.StartNewAnimation(AnimationDirection.In, e.Location)
+                            If Not _animationManager.IsAnimating() Then
+                                _animationManager.StartNewAnimation(AnimationDirection.In, e.Location)
                             End If
                         End If
                     End If
@@ -643,7 +643,7 @@ Namespace WinForms
                 If Not Animated Then
                     Invalidate()
                 ElseIf Not DesignMode Then
-                    SwitchAnimationMngr.StartNewAnimation(AnimationDirection.In)
+                    _onHoverAnimationManager.StartNewAnimation(AnimationDirection.In)
                 End If
             Else
                 MouseState = MouseState.OUT
@@ -657,7 +657,7 @@ Namespace WinForms
                 If Not Animated Then
                     Invalidate()
                 ElseIf Not DesignMode Then
-                    SwitchAnimationMngr.StartNewAnimation(AnimationDirection.In)
+                    _onHoverAnimationManager.StartNewAnimation(AnimationDirection.In)
                 End If
             Else
                 ' A checked button never enters HOVER, so hover colours and images do not override
@@ -674,7 +674,7 @@ Namespace WinForms
             If Not Animated Then
                 Invalidate()
             ElseIf Not DesignMode Then
-                SwitchAnimationMngr.StartNewAnimation(AnimationDirection.Out)
+                _onHoverAnimationManager.StartNewAnimation(AnimationDirection.Out)
             End If
             MyBase.OnMouseLeave(e)
         End Sub
@@ -684,26 +684,26 @@ Namespace WinForms
         ''' H bitmap. The strip then keeps the control's rounded corners.
         ''' </summary>
         Private Function DrawBorder(W As Integer, H As Integer, pos As Posisition, lineColor As Color) As Image
-            Dim bmg = New Bitmap(W, H)
-            Dim stringRect As Rectangle
+            Dim band = New Bitmap(W, H)
+            Dim shapeRect As Rectangle
             Select Case pos
                 Case Posisition.Top
-                    stringRect = New Rectangle(0, 0, Width - 1, Height - 1)
+                    shapeRect = New Rectangle(0, 0, Width - 1, Height - 1)
                 Case Posisition.Left
-                    stringRect = New Rectangle(0, 0, Width - 1, Height - 1)
+                    shapeRect = New Rectangle(0, 0, Width - 1, Height - 1)
                 Case Posisition.Right
                     ' For the right strip the rectangle starts at -(Width - LineRight). With Width
                     ' 160 and LineRight 4 it spans -156..3, so the 4-pixel bitmap holds its right
                     ' edge.
-                    stringRect = New Rectangle(0 - Width + intLineRight, 0, Width - 1, Height - 1)
+                    shapeRect = New Rectangle(0 - Width + _lineRight, 0, Width - 1, Height - 1)
                 Case Posisition.Bottom
                     ' For the bottom strip the rectangle is shifted up by Height - LineBottom, so
                     ' its bottom edge falls inside the strip bitmap.
-                    stringRect = New Rectangle(0, 0 - (Height - intLineBottom), Width - 1, Height - 1)
+                    shapeRect = New Rectangle(0, 0 - (Height - _lineBottom), Width - 1, Height - 1)
             End Select
-            Dim g = Graphics.FromImage(bmg)
+            Dim g = Graphics.FromImage(band)
             g.SmoothingMode = SmoothingMode.HighQuality
-            Dim path = GraphicsHelper.RoundRect(stringRect, Radius * 2)
+            Dim path = GraphicsHelper.RoundRect(shapeRect, Radius * 2)
             Using brush = New SolidBrush(lineColor)
                 g.FillPath(brush, path)
             End Using
@@ -711,7 +711,7 @@ Namespace WinForms
                 g.DrawPath(pen, path)
             End Using
             g.Dispose()
-            Return bmg
+            Return band
         End Function
 
         Private Sub DrawBackground(graph As Graphics, borderClr As Color, fillClr As Color)
@@ -729,7 +729,7 @@ Namespace WinForms
                 graph.FillPath(New SolidBrush(fillClr), shapePath)
                 ' When BorderSize is 0, the outline is still drawn at thickness 1 but in the fill
                 ' colour, so the edge shows no separate border colour.
-                PaintHelper.DrawRoundedBorder(graph, If(BorderSize > 0, borderClr, fillClr), New Rectangle(0, 0, Width, Height), intR, Math.Max(1, BorderSize))
+                PaintHelper.DrawRoundedBorder(graph, If(BorderSize > 0, borderClr, fillClr), New Rectangle(0, 0, Width, Height), _radius, Math.Max(1, BorderSize))
             End If
         End Sub
 
@@ -751,9 +751,9 @@ Namespace WinForms
             Dim g As Graphics = If(graph IsNot Nothing, graph, Graphics.FromImage(bmp))
             g.SmoothingMode = SmoothingMode.AntiAlias
             ' Several ripples can run at once; each one keeps its own progress and source point.
-            For i As Integer = 0 To AnimationMngr.GetAnimationCount() - 1
-                Dim progress As Double = AnimationMngr.GetProgress(i)
-                Dim source As Point = AnimationMngr.GetSource(i)
+            For i As Integer = 0 To _animationManager.GetAnimationCount() - 1
+                Dim progress As Double = _animationManager.GetProgress(i)
+                Dim source As Point = _animationManager.GetSource(i)
                 ' Alpha fades as progress grows. Progress 0 gives 101, progress 0.5 gives 51 and
                 ' progress 1 gives 1.
                 Using rippleBrush As Brush = New SolidBrush(Color.FromArgb(CInt(101 - progress * 100), OnPressedColor))
@@ -775,7 +775,7 @@ Namespace WinForms
             ElseIf Focused And Enabled And FocusedColor <> Color.Empty Then
                 ' The focus ring is drawn into a bitmap and used as a texture. Filling shapePath
                 ' with it keeps the ring inside the rounded corners.
-                Using textureImage As Image = CreateBorderBitmap(FocusedColor, New Rectangle(0, 0, Width, Height), intR, 3), focusBrush As New TextureBrush(textureImage)
+                Using textureImage As Image = CreateBorderBitmap(FocusedColor, New Rectangle(0, 0, Width, Height), _radius, 3), focusBrush As New TextureBrush(textureImage)
                     focusBrush.TranslateTransform(0.0F, 0.0F)
                     graph.FillPath(focusBrush, shapePath)
                 End Using
@@ -784,10 +784,10 @@ Namespace WinForms
 
         Protected Overrides Sub OnPaint(e As PaintEventArgs)
             Dim graph As Graphics = e.Graphics
-            Dim borderClr As Color = clBorder
+            Dim borderClr As Color = _borderColor
             Dim fillClr As Color = BaseColor
             Dim foreClr As Color = ForeColor
-            Dim lineClr As Color = clLineOnHover
+            Dim lineClr As Color = _lineColor
             If Not Animated Then
                 If Checked Then
                     fillClr = CheckedBaseColor
@@ -804,8 +804,8 @@ Namespace WinForms
                     If MouseState = MouseState.DOWN Then
                         ' The fill and border are blended toward OnPressedColor by OnPressedDepth.
                         ' This happens on top of the hover colours chosen just above.
-                        fillClr = GraphicsHelper.GetColorScale(intOPD, fillClr, clOnPressed)
-                        borderClr = GraphicsHelper.GetColorScale(intOPD, borderClr, clOnPressed)
+                        fillClr = GraphicsHelper.GetColorScale(_onPressedDepth, fillClr, _onPressedColor)
+                        borderClr = GraphicsHelper.GetColorScale(_onPressedDepth, borderClr, _onPressedColor)
                     End If
                 End If
             ElseIf Checked Then
@@ -816,52 +816,52 @@ Namespace WinForms
             Else
                 ' Hover progress 0..1 is scaled to 0..100 for GetColorScale, so 0.35 gives 35
                 ' between the resting and hover colours.
-                fillClr = GraphicsHelper.GetColorScale(CInt(SwitchAnimationMngr.GetProgress() * 100), BaseColor, OnHoverBaseColor)
-                borderClr = GraphicsHelper.GetColorScale(CInt(SwitchAnimationMngr.GetProgress() * 100), BorderColor, OnHoverBorderColor)
-                foreClr = GraphicsHelper.GetColorScale(CInt(SwitchAnimationMngr.GetProgress() * 100), ForeColor, OnHoverForeColor)
-                lineClr = GraphicsHelper.GetColorScale(CInt(SwitchAnimationMngr.GetProgress() * 100), LineColor, OnHoverLineColor)
+                fillClr = GraphicsHelper.GetColorScale(CInt(_onHoverAnimationManager.GetProgress() * 100), BaseColor, OnHoverBaseColor)
+                borderClr = GraphicsHelper.GetColorScale(CInt(_onHoverAnimationManager.GetProgress() * 100), BorderColor, OnHoverBorderColor)
+                foreClr = GraphicsHelper.GetColorScale(CInt(_onHoverAnimationManager.GetProgress() * 100), ForeColor, OnHoverForeColor)
+                lineClr = GraphicsHelper.GetColorScale(CInt(_onHoverAnimationManager.GetProgress() * 100), LineColor, OnHoverLineColor)
             End If
             DrawBackground(graph, borderClr, fillClr)
             ' Square tiles draw edge lines directly. Rounded tiles use clipped strip bitmaps so
             ' the lines follow the corners.
             If Radius = 0 Then
-                PaintHelper.DrawBorders(graph, lineClr, ClientRectangle, intLineTop, intLineLeft, intLineRight, intLineBottom)
+                PaintHelper.DrawBorders(graph, lineClr, ClientRectangle, _lineTop, _lineLeft, _lineRight, _lineBottom)
                 DrawFocus(graph)
                 ' A checked button always shows CheckedImage. On hover or press, OnHoverImage is
                 ' shown when set; otherwise Image is shown.
-                DrawContent(graph, foreClr, If(Checked, imgChecked, If(MouseState = MouseState.HOVER Or MouseState = MouseState.DOWN, If(OnHoverImage IsNot Nothing, OnHoverImage, Image), Image)))
+                DrawContent(graph, foreClr, If(Checked, _checkedImage, If(MouseState = MouseState.HOVER Or MouseState = MouseState.DOWN, If(OnHoverImage IsNot Nothing, OnHoverImage, Image), Image)))
                 If Animated Then
                     If OnPressedDepth <> 0 Then
                         DrawRipple(graph)
                     End If
                 End If
             Else
-                If intLineTop > 0 Then
-                    Using strip As Image = DrawBorder(Width, intLineTop, Posisition.Top, lineClr)
-                        graph.DrawImage(strip, New Rectangle(0, 0, Width, intLineTop))
+                If _lineTop > 0 Then
+                    Using strip As Image = DrawBorder(Width, _lineTop, Posisition.Top, lineClr)
+                        graph.DrawImage(strip, New Rectangle(0, 0, Width, _lineTop))
                     End Using
                 End If
-                If intLineLeft > 0 Then
-                    Using strip As Image = DrawBorder(intLineLeft, Height, Posisition.Left, lineClr)
-                        graph.DrawImage(strip, New Rectangle(0, 0, intLineLeft, Height))
+                If _lineLeft > 0 Then
+                    Using strip As Image = DrawBorder(_lineLeft, Height, Posisition.Left, lineClr)
+                        graph.DrawImage(strip, New Rectangle(0, 0, _lineLeft, Height))
                     End Using
                 End If
-                If intLineRight > 0 Then
-                    Using strip As Image = DrawBorder(intLineRight, Height, Posisition.Right, lineClr)
-                        graph.DrawImage(strip, New Rectangle(Width - intLineRight, 0, intLineRight, Height))
+                If _lineRight > 0 Then
+                    Using strip As Image = DrawBorder(_lineRight, Height, Posisition.Right, lineClr)
+                        graph.DrawImage(strip, New Rectangle(Width - _lineRight, 0, _lineRight, Height))
                     End Using
                 End If
-                If intLineBottom > 0 Then
-                    Using strip As Image = DrawBorder(Width, intLineBottom, Posisition.Bottom, lineClr)
-                        graph.DrawImage(strip, New Rectangle(0, Height - intLineBottom, Width, intLineBottom))
+                If _lineBottom > 0 Then
+                    Using strip As Image = DrawBorder(Width, _lineBottom, Posisition.Bottom, lineClr)
+                        graph.DrawImage(strip, New Rectangle(0, Height - _lineBottom, Width, _lineBottom))
                     End Using
                 End If
                 DrawFocus(graph)
-                DrawContent(graph, foreClr, If(Checked, imgChecked, If(MouseState = MouseState.HOVER Or MouseState = MouseState.DOWN, If(OnHoverImage IsNot Nothing, OnHoverImage, Image), Image)))
+                DrawContent(graph, foreClr, If(Checked, _checkedImage, If(MouseState = MouseState.HOVER Or MouseState = MouseState.DOWN, If(OnHoverImage IsNot Nothing, OnHoverImage, Image), Image)))
                 ' In the rounded case the ripple is drawn only while it is animating, and it is
                 ' clipped to shapePath so it stays inside the corners.
                 If Animated And OnPressedDepth <> 0 Then
-                    If AnimationMngr.IsAnimating() Then
+                    If _animationManager.IsAnimating() Then
                         Using textureImage As Image = CType(DrawRipple(Nothing), Bitmap), rippleBrush As New TextureBrush(textureImage)
                             rippleBrush.TranslateTransform(0.0F, 0.0F)
                             graph.FillPath(rippleBrush, shapePath)
@@ -872,7 +872,7 @@ Namespace WinForms
             ' The disabled overlay is painted last so it covers the content, lines and ripple.
             If Not Enabled Then
                 graph.PixelOffsetMode = PixelOffsetMode.Default
-                If intR = 0 Then
+                If _radius = 0 Then
                     PaintHelper.FillBorderRectangle(graph, ClientRectangle)
                 Else
                     shapePath = GraphicsHelper.RoundRect(New Rectangle(0, 0, Width - 1, Height - 1), Radius * 2)
@@ -885,8 +885,8 @@ Namespace WinForms
         Private Sub DrawContent(graph As Graphics, textColor As Color, img As Image)
             ' Half the offset moves the image up and half moves the text down. With
             ' TextImageOffsetY 10 the offset is 12, giving a 12 px gap between image and text.
-            Dim offset As Integer = Radius2 + TextImageOffsetY
-            PaintHelper.ApplyTextRenderingHint(graph, txtTR)
+            Dim offset As Integer = _textOffsetBase + TextImageOffsetY
+            PaintHelper.ApplyTextRenderingHint(graph, _textRenderingHint)
             graph.PixelOffsetMode = PixelOffsetMode.HighQuality
             If Text <> "" Then
                 Using textBrush As New SolidBrush(textColor)

@@ -553,7 +553,7 @@ Namespace WinForms
     ''' BorderSize &gt; 0 and the control is enabled. With a radius, the outline is always stroked,
     ''' in the fill colour at width 1 when BorderSize is 0 or less.
     ''' </summary>
-    Private Sub DrawCorners(ByVal g As Graphics, ByVal borderClr As Color, ByVal fillClr As Color)
+    Private Sub DrawBackground(ByVal g As Graphics, ByVal borderClr As Color, ByVal fillClr As Color)
         g.PixelOffsetMode = PixelOffsetMode.Default
         If Radius = 0 Then
             g.FillRectangle(New SolidBrush(fillClr), ClientRectangle)
@@ -563,27 +563,27 @@ Namespace WinForms
         Else
             ' The path is one pixel smaller than the client area, so its right and bottom edges
             ' land on the last pixel column and row.
-            p = GraphicsHelper.RoundRect(New Rectangle(0, 0, Width - 1, Height - 1), Radius * 2)
+            _shapePath = GraphicsHelper.RoundRect(New Rectangle(0, 0, Width - 1, Height - 1), Radius * 2)
             g.SmoothingMode = SmoothingMode.AntiAlias
-            g.FillPath(New SolidBrush(fillClr), p)
+            g.FillPath(New SolidBrush(fillClr), _shapePath)
             PaintHelper.DrawRoundedBorder(g, If(BorderSize > 0, borderClr, fillClr), New Rectangle(0, 0, Width, Height), _Radius, Math.Max(1, BorderSize))
         End If
     End Sub
 
     ''' <summary>
-    ''' Holds the rounded outline built by DrawCorners, or by the disabled overlay. PreRenderCorners
-    ''' and the rounded ripple fill read it, so DrawCorners must run before them in each paint. It
+    ''' Holds the rounded outline built by DrawBackground, or by the disabled overlay. DrawFocus
+    ''' and the rounded ripple fill read it, so DrawBackground must run before them in each paint. It
     ''' stays Nothing until the first paint with a radius.
     ''' </summary>
-    Private p As GraphicsPath
+    Private _shapePath As GraphicsPath
 
-    Private Function ImageHelper(ByVal basecolor As Color, ByVal r As Rectangle, ByVal radius As Integer, ByVal thickness As Integer) As Bitmap
-        Dim shapedimg As Bitmap = New Bitmap(Width, Height)
-        Dim g As Graphics = Graphics.FromImage(shapedimg)
+    Private Function CreateBorderBitmap(ByVal borderClr As Color, ByVal bounds As Rectangle, ByVal radius As Integer, ByVal thickness As Integer) As Bitmap
+        Dim bmp As Bitmap = New Bitmap(Width, Height)
+        Dim g As Graphics = Graphics.FromImage(bmp)
         g.SmoothingMode = SmoothingMode.AntiAlias
-        PaintHelper.DrawRoundedBorder(g, basecolor, r, radius, thickness)
+        PaintHelper.DrawRoundedBorder(g, borderClr, bounds, radius, thickness)
         g.Dispose()
-        Return shapedimg
+        Return bmp
     End Function
 
     ''' <summary>
@@ -591,26 +591,26 @@ Namespace WinForms
     ''' they go onto a new control-sized bitmap that is returned, so the caller can clip it to the
     ''' rounded path. The function has no declared return type, so it returns Object.
     ''' </summary>
-    Private Function PreRenderOnPress(Optional ByVal g As Graphics = Nothing)
+    Private Function DrawRipple(Optional ByVal g As Graphics = Nothing)
         Dim w As Integer = Width
-        Dim renderedimg As Bitmap = If(g Is Nothing, New Bitmap(w, Height), Nothing)
-        Dim G2 As Graphics = If(g IsNot Nothing, g, Graphics.FromImage(renderedimg))
-        G2.SmoothingMode = SmoothingMode.AntiAlias
+        Dim rippleImage As Bitmap = If(g Is Nothing, New Bitmap(w, Height), Nothing)
+        Dim rippleGraphics As Graphics = If(g IsNot Nothing, g, Graphics.FromImage(rippleImage))
+        rippleGraphics.SmoothingMode = SmoothingMode.AntiAlias
 
         For i As Integer = 0 To AnimationManager.GetAnimationCount - 1
             Dim progress As Double = AnimationManager.GetProgress(i)
-            Dim p As Point = AnimationManager.GetSource(i)
+            Dim source As Point = AnimationManager.GetSource(i)
             ' The first argument falls from 101 at progress 0 to 1 at progress 1.
-            Using shaderClr As Brush = New SolidBrush(Color.FromArgb(CInt(101 - (progress * 100)), OnPressedColor))
+            Using rippleBrush As Brush = New SolidBrush(Color.FromArgb(CInt(101 - (progress * 100)), OnPressedColor))
                 ' The ripple diameter is progress × Width × 2, centred on the press point. With
                 ' Width 160 and progress 0.25 the diameter is 80, so the ellipse starts 40 px left
                 ' of and above the press.
-                Dim t As Integer = CInt(progress * w * 2)
-                G2.FillEllipse(shaderClr, New Rectangle(CInt(p.X - t / 2), CInt(p.Y - t / 2), t, t))
+                Dim rippleSize As Integer = CInt(progress * w * 2)
+                rippleGraphics.FillEllipse(rippleBrush, New Rectangle(CInt(source.X - rippleSize / 2), CInt(source.Y - rippleSize / 2), rippleSize, rippleSize))
             End Using
         Next
-        If g Is Nothing Then G2.Dispose()
-        Return renderedimg
+        If g Is Nothing Then rippleGraphics.Dispose()
+        Return rippleImage
     End Function
 
     ''' <summary>
@@ -618,7 +618,7 @@ Namespace WinForms
     ''' FocusedColor is not Empty. The rounded version fills the path with a texture holding just
     ''' the outline.
     ''' </summary>
-    Private Sub PreRenderCorners(ByVal g As Graphics)
+    Private Sub DrawFocus(ByVal g As Graphics)
         If Radius = 0 Then
             If MyBase.Focused And Enabled And FocusedColor <> Color.Empty Then
                 PaintHelper.DrawBrushBorder(g, New SolidBrush(FocusedColor), ClientRectangle, 3)
@@ -626,9 +626,9 @@ Namespace WinForms
             End If
         Else
             If MyBase.Focused And Enabled And FocusedColor <> Color.Empty Then
-                Using textureImage As Image = ImageHelper(FocusedColor, New Rectangle(0, 0, Width, Height), _Radius, 3), b As New TextureBrush(textureImage)
+                Using textureImage As Image = CreateBorderBitmap(FocusedColor, New Rectangle(0, 0, Width, Height), _Radius, 3), b As New TextureBrush(textureImage)
                     b.TranslateTransform(0, 0)
-                    g.FillPath(b, p)
+                    g.FillPath(b, _shapePath)
                 End Using
             End If
         End If
@@ -641,51 +641,51 @@ Namespace WinForms
     ''' </summary>
     Protected Overrides Sub OnPaint(ByVal e As PaintEventArgs)
         Dim G As Graphics = e.Graphics
-        Dim Border As Color = BorderColor
-        Dim FillColor As Color = BaseColor
-        Dim ForeC As Color = MyBase.ForeColor
+        Dim borderClr As Color = BorderColor
+        Dim fillClr As Color = BaseColor
+        Dim foreClr As Color = MyBase.ForeColor
         If Not Animated Then
             If Me.MouseState = MouseState.DOWN Or Me.MouseState = MouseState.HOVER Then
-                FillColor = OnHoverBaseColor
-                Border = OnHoverBorderColor
-                ForeC = OnHoverForeColor
+                fillClr = OnHoverBaseColor
+                borderClr = OnHoverBorderColor
+                foreClr = OnHoverForeColor
             End If
             ' DOWN starts from the hover colours and then shifts them toward OnPressedColor by
             ' OnPressedDepth.
             If Me.MouseState = MouseState.DOWN Then
-                FillColor = GraphicsHelper.GetColorScale(OnPressedDepth, FillColor, OnPressedColor)
-                Border = GraphicsHelper.GetColorScale(OnPressedDepth, Border, OnPressedColor)
+                fillClr = GraphicsHelper.GetColorScale(OnPressedDepth, fillClr, OnPressedColor)
+                borderClr = GraphicsHelper.GetColorScale(OnPressedDepth, borderClr, OnPressedColor)
             End If
         Else
             ' In animated mode the colours blend by hover progress × 100, so progress 0.5 passes
             ' 50. OnPressedDepth only switches the ripple on or off here; when it is not 0, it is
             ' not used as an amount.
-            FillColor = GraphicsHelper.GetColorScale(CInt(OnHoverAnimationManager.GetProgress * 100), BaseColor, OnHoverBaseColor)
-            Border = GraphicsHelper.GetColorScale(CInt(OnHoverAnimationManager.GetProgress * 100), BorderColor, OnHoverBorderColor)
-            ForeC = GraphicsHelper.GetColorScale(CInt(OnHoverAnimationManager.GetProgress * 100), MyBase.ForeColor, OnHoverForeColor)
+            fillClr = GraphicsHelper.GetColorScale(CInt(OnHoverAnimationManager.GetProgress * 100), BaseColor, OnHoverBaseColor)
+            borderClr = GraphicsHelper.GetColorScale(CInt(OnHoverAnimationManager.GetProgress * 100), BorderColor, OnHoverBorderColor)
+            foreClr = GraphicsHelper.GetColorScale(CInt(OnHoverAnimationManager.GetProgress * 100), MyBase.ForeColor, OnHoverForeColor)
         End If
-        DrawCorners(G, Border, FillColor)
-        PreRenderCorners(G)
+        DrawBackground(G, borderClr, fillClr)
+        DrawFocus(G)
         If Radius = 0 Then
             ' The hover image is used for HOVER and DOWN. It falls back to Image when OnHoverImage
             ' is Nothing.
-            DrawContent(G, ForeC, If(Me.MouseState = MouseState.HOVER Or Me.MouseState = MouseState.DOWN,
+            DrawContent(G, foreClr, If(Me.MouseState = MouseState.HOVER Or Me.MouseState = MouseState.DOWN,
                 If(OnHoverImage IsNot Nothing, OnHoverImage, Image), Image))
             If Animated Then
                 If OnPressedDepth <> 0 Then
                     ' Without a radius the ripple is drawn unclipped over the whole rectangle.
                     ' With no running animations the loop draws nothing.
-                    PreRenderOnPress(G)
+                    DrawRipple(G)
                 End If
             End If
         Else
-            DrawContent(G, ForeC, If(Me.MouseState = MouseState.HOVER Or Me.MouseState = MouseState.DOWN,
+            DrawContent(G, foreClr, If(Me.MouseState = MouseState.HOVER Or Me.MouseState = MouseState.DOWN,
                 If(OnHoverImage IsNot Nothing, OnHoverImage, Image), Image))
             If Animated And OnPressedDepth <> 0 Then
                 If AnimationManager.IsAnimating Then
-                    Using textureImage As Image = CType(PreRenderOnPress(), Bitmap), shadebrush As New TextureBrush(textureImage)
+                    Using textureImage As Image = CType(DrawRipple(), Bitmap), shadebrush As New TextureBrush(textureImage)
                         shadebrush.TranslateTransform(0, 0)
-                        G.FillPath(shadebrush, p)
+                        G.FillPath(shadebrush, _shapePath)
                     End Using
                 End If
             End If
@@ -695,21 +695,21 @@ Namespace WinForms
             If _Radius = 0 Then
                 PaintHelper.FillBorderRectangle(G, ClientRectangle)
             Else
-                p = GraphicsHelper.RoundRect(New Rectangle(0, 0, Width - 1, Height - 1), Radius * 2)
-                PaintHelper.FillAndOutlinePath(G, p)
+                _shapePath = GraphicsHelper.RoundRect(New Rectangle(0, 0, Width - 1, Height - 1), Radius * 2)
+                PaintHelper.FillAndOutlinePath(G, _shapePath)
             End If
         End If
         MyBase.OnPaint(e)
     End Sub
 
     ''' <summary>
-    ''' Base offsets are 10 px for the image and 8 px for the text, plus the user offsets. textSize
+    ''' Base offsets are 10 px for the image and 8 px for the text, plus the user offsets. imageSpace
     ''' is the image width plus its offset, for example 20 + 10 = 30.
     ''' </summary>
     Private Sub DrawContent(ByVal g As Graphics, ByVal textColor As Color, ByVal img As Image)
         Dim imgOffset As Integer = _ImageOffsetBase + ImageOffsetX
         Dim textOffset As Integer = _TextOffsetBase + TextOffsetX
-        Dim textSize As Integer = ImageSize.Width + imgOffset
+        Dim imageSpace As Integer = ImageSize.Width + imgOffset
         PaintHelper.ApplyTextRenderingHint(g, TextRenderingHint)
         g.PixelOffsetMode = PixelOffsetMode.HighQuality
 
@@ -730,10 +730,10 @@ Namespace WinForms
                         If img Is Nothing Or ImageAlign <> TextAlign Then
                             PaintHelper.DrawCenteredText(g, Text, Font, textColor, New Rectangle(-(textOffset - 3), 0, Width, Height), StringAlignment.Far)
                         Else
-                            ' The text rectangle shifts left by textSize + textOffset − 3, which
+                            ' The text rectangle shifts left by imageSpace + textOffset − 3, which
                             ' is 35 with the defaults, so right-aligned text clears the right-hand
                             ' image.
-                            PaintHelper.DrawCenteredText(g, Text, Font, textColor, New Rectangle(-(textSize + textOffset - 3), 0, Width, Height), StringAlignment.Far)
+                            PaintHelper.DrawCenteredText(g, Text, Font, textColor, New Rectangle(-(imageSpace + textOffset - 3), 0, Width, Height), StringAlignment.Far)
                         End If
                         Exit Select
                     Case HorizontalAlignment.Center
@@ -766,7 +766,7 @@ Namespace WinForms
                 Case HorizontalAlignment.Right
                     ' The right-aligned image ends imgOffset px from the right edge; with Width
                     ' 160 it is drawn at 160 − 30 = 130.
-                    PaintHelper.DrawImageInBounds(g, img, ImageSize, Width - textSize, GetImageTopBounds)
+                    PaintHelper.DrawImageInBounds(g, img, ImageSize, Width - imageSpace, GetImageTopBounds)
             End Select
         End If
     End Sub

@@ -34,7 +34,7 @@ Namespace WinForms
         Private m_TextLeft As Integer = 0
 
         ''' <summary>
-        ''' Rebuilt in OnPaint when Radius &gt; 0. PaintFocused fills through it, so it must run
+        ''' Rebuilt in OnPaint when Radius &gt; 0. DrawFocus fills through it, so it must run
         ''' after OnPaint builds it.
         ''' </summary>
         Private GraphPath As GraphicsPath
@@ -253,16 +253,16 @@ Namespace WinForms
             MyBase.OnResize(e)
         End Sub
 
-        Private Function GenerateTrim(ByVal cr As Color, ByVal br As Rectangle, ByVal cs As Integer, ByVal bs As Integer) As Bitmap
+        Private Function CreateBorderBitmap(ByVal color As Color, ByVal bounds As Rectangle, ByVal radius As Integer, ByVal thickness As Integer) As Bitmap
             Dim bmp As Bitmap = New Bitmap(Width, Height)
             Using graph As Graphics = Graphics.FromImage(bmp)
                 graph.SmoothingMode = SmoothingMode.AntiAlias
-                PaintHelper.DrawRoundedBorder(graph, cr, br, cs, bs)
+                PaintHelper.DrawRoundedBorder(graph, color, bounds, radius, thickness)
             End Using
             Return bmp
         End Function
 
-        Private Sub PaintFocused(ByVal g As Graphics)
+        Private Sub DrawFocus(ByVal g As Graphics)
             ' Square corners get a 3 px brush border. Rounded corners are filled through GraphPath
             ' with a texture taken from a control-sized bitmap of the rounded border.
             If Radius = 0 Then
@@ -273,7 +273,7 @@ Namespace WinForms
             Else
                 If Focused And ContainsFocus And FocusedColor <> Color.Empty Then
 
-                    Dim trim As Bitmap = GenerateTrim(FocusedColor, New Rectangle(0, 0, Width, Height), m_Radius, 3)
+                    Dim trim As Bitmap = CreateBorderBitmap(FocusedColor, New Rectangle(0, 0, Width, Height), m_Radius, 3)
                     Dim TextureFocus As TextureBrush = New TextureBrush(trim)
 
                     Try
@@ -357,7 +357,7 @@ Namespace WinForms
             End Try
 
             ' Drawn after the text and arrow so the focus border sits on top.
-            PaintFocused(graph)
+            DrawFocus(graph)
 
             If Not Enabled Then
                 graph.PixelOffsetMode = PixelOffsetMode.Default

@@ -44,7 +44,7 @@ Public Class GunaHScrollBar
     Private firstHorizontalScroll As Boolean = True
     Private barOrientation As ScrollOrientation = ScrollOrientation.VerticalScroll
 
-    Private Sub OnScroll(eventType As ScrollEventType, oldValue As Integer, newValue As Integer, scrollOrientation As ScrollOrientation)
+    Private Sub OnScroll(eventType As ScrollEventType, oldValue As Integer, newValue As Integer, orientation As ScrollOrientation)
         If oldValue <> newValue Then
             RaiseEvent ValueChanged(Me, EventArgs.Empty)
         End If
@@ -52,7 +52,7 @@ Public Class GunaHScrollBar
         ' Nothing while no handler is attached.
         If ScrollEvent IsNot Nothing Then
 
-            If scrollOrientation = ScrollOrientation.HorizontalScroll Then
+            If orientation = ScrollOrientation.HorizontalScroll Then
                 ' The first event after the bar is built or after an EndScroll is raised as First;
                 ' the ones after it keep their own type until the next EndScroll.
                 If eventType <> ScrollEventType.EndScroll AndAlso firstHorizontalScroll Then
@@ -70,7 +70,7 @@ Public Class GunaHScrollBar
                 End If
             End If
 
-            RaiseEvent Scroll(Me, New ScrollEventArgs(eventType, oldValue, newValue, scrollOrientation))
+            RaiseEvent Scroll(Me, New ScrollEventArgs(eventType, oldValue, newValue, orientation))
         End If
     End Sub
     Private _mouseWheelBarPartitions As Integer = 10

@@ -48,35 +48,35 @@ Public Class GunaImageButton
     <EditorBrowsable(EditorBrowsableState.Never)> <Browsable(False)> _
     Public Shadows Property ForeColor As Color
 
-    Private InternalImageSize As Size
+    Private _imageSize As Size
     Public Property ImageSize As Size
         Get
-            Return InternalImageSize
+            Return _imageSize
         End Get
         Set(value As Size)
-            InternalImageSize = value
+            _imageSize = value
             Invalidate()
         End Set
     End Property
 
-    Private InternalImage As Image
+    Private _image As Image
     Public Property Image As Image
         Get
-            Return InternalImage
+            Return _image
         End Get
         Set(value As Image)
-            InternalImage = value
+            _image = value
             Invalidate()
         End Set
     End Property
 
-    Private InternalOnHoverImageOffset As New Point(0, 0)
+    Private _onHoverImageOffset As New Point(0, 0)
     Public Property OnHoverImageOffset As Point
         Get
-            Return InternalOnHoverImageOffset
+            Return _onHoverImageOffset
         End Get
         Set(value As Point)
-            InternalOnHoverImageOffset = value
+            _onHoverImageOffset = value
             Invalidate()
         End Set
     End Property
@@ -157,7 +157,7 @@ Public Class GunaImageButton
         SetStyle(ControlStyles.UserPaint Or ControlStyles.SupportsTransparentBackColor, True)
         DoubleBuffered = True
         Size = New Size(64, 64)
-        InternalImageSize = New Size(64, 64)
+        _imageSize = New Size(64, 64)
     End Sub
 
     Protected Overrides Sub OnPaint(e As PaintEventArgs)

@@ -449,16 +449,16 @@ Public Class GunaTileButton
                 ' at (-40,-40).
                 Dim index As Integer = Parent.Controls.GetChildIndex(Me)
                 For i As Integer = index + 1 To Parent.Controls.Count - 1
-                    Dim _c As Control = Parent.Controls(i)
-                    If (_c.Bounds.IntersectsWith(Bounds) AndAlso _c.Visible) Then
-                        Dim _cbmp As New Bitmap(_c.Width, _c.Height, p)
-                        _c.DrawToBitmap(_cbmp, _c.ClientRectangle)
-                        p.TranslateTransform(_c.Left - Me.Left, _c.Top - Me.Top)
-                        p.DrawImage(_cbmp, Point.Empty)
+                    Dim sibling As Control = Parent.Controls(i)
+                    If (sibling.Bounds.IntersectsWith(Bounds) AndAlso sibling.Visible) Then
+                        Dim siblingBitmap As New Bitmap(sibling.Width, sibling.Height, p)
+                        sibling.DrawToBitmap(siblingBitmap, sibling.ClientRectangle)
+                        p.TranslateTransform(sibling.Left - Me.Left, sibling.Top - Me.Top)
+                        p.DrawImage(siblingBitmap, Point.Empty)
                         ' Undoes the shift above so the next sibling's offset is measured from
                         ' this control's origin again.
-                        p.TranslateTransform(Me.Left - _c.Left, Me.Top - _c.Top)
-                        _cbmp.Dispose()
+                        p.TranslateTransform(Me.Left - sibling.Left, Me.Top - sibling.Top)
+                        siblingBitmap.Dispose()
                     End If
                 Next
             End If
@@ -469,7 +469,7 @@ Public Class GunaTileButton
     Protected Overrides Sub OnClick(e As EventArgs)
         ' Focus is taken before Click is raised, so the outline shows and handlers see a focused
         ' control. A click still fires if focus is refused.
-        Dim _state As Boolean = Focus()
+        Focus()
         ' As a form's button does: a DialogResult closes the modal dialog.
         If DialogResult <> Windows.Forms.DialogResult.None AndAlso FindForm() IsNot Nothing Then FindForm().DialogResult = DialogResult
         MyBase.OnClick(e)
@@ -521,62 +521,62 @@ Public Class GunaTileButton
             PaintHelper.DrawRoundedBorder(graph, If(BorderSize > 0, borderColor, baseColor), New Rectangle(0, 0, Width, Height), m_Radius, Math.Max(1, BorderSize))
         End If
     End Sub
-    Private Function GetFocusedBuffer(ByVal focusedColor As Color, ByVal r As Rectangle, ByVal radius1 As Integer, ByVal penSize As Integer) As Bitmap
-        Dim bm As Bitmap = New Bitmap(Width, Height)
-        Dim g As Graphics = Graphics.FromImage(bm)
+    Private Function CreateBorderBitmap(ByVal ringColor As Color, ByVal bounds As Rectangle, ByVal cornerRadius As Integer, ByVal thickness As Integer) As Bitmap
+        Dim bmp As Bitmap = New Bitmap(Width, Height)
+        Dim g As Graphics = Graphics.FromImage(bmp)
         g.SmoothingMode = SmoothingMode.AntiAlias
 
-        PaintHelper.DrawRoundedBorder(g, focusedColor, r, _
-                             radius1, penSize)
+        PaintHelper.DrawRoundedBorder(g, ringColor, bounds, _
+                             cornerRadius, thickness)
 
         g.Dispose()
-        Return bm
+        Return bmp
     End Function
     ''' <summary>
     ''' Draws the custom ripple effect.
     ''' </summary>
-    Private Function DrawRippleButton(ByVal g As Graphics) As Object
-        Dim _rippleSize As Integer = Width
+    Private Function DrawRipple(ByVal g As Graphics) As Object
+        Dim rippleWidth As Integer = Width
         ' With a Graphics the ripple is drawn in place and Nothing is returned. Without one it is
         ' drawn into a new Width×Height bitmap, which is returned.
-        Dim _image As Bitmap = If(g Is Nothing, New Bitmap(_rippleSize, Height), Nothing)
-        Dim _canvas As Graphics = If(g IsNot Nothing, g, Graphics.FromImage(_image))
-        _canvas.SmoothingMode = SmoothingMode.AntiAlias
+        Dim rippleImage As Bitmap = If(g Is Nothing, New Bitmap(rippleWidth, Height), Nothing)
+        Dim rippleGraphics As Graphics = If(g IsNot Nothing, g, Graphics.FromImage(rippleImage))
+        rippleGraphics.SmoothingMode = SmoothingMode.AntiAlias
         For i As Integer = 0 To AnimationManager.GetAnimationCount() - 1
-            Dim _animationValue As Double = AnimationManager.GetProgress(i)
-            Dim _animationSource As Point = AnimationManager.GetSource(i)
+            Dim progress As Double = AnimationManager.GetProgress(i)
+            Dim source As Point = AnimationManager.GetSource(i)
             ' Alpha drops as the circle grows: progress 0 gives 101, progress 1 gives 1.
-            Dim _rippleBrush As Brush = New SolidBrush(Color.FromArgb(CInt(101 - _animationValue * 100), OnPressedColor))
+            Dim rippleBrush As Brush = New SolidBrush(Color.FromArgb(CInt(101 - progress * 100), OnPressedColor))
             Try
                 ' The diameter reaches twice the width. On a 160px tile, progress 0.5 gives a
                 ' 160px circle centred on the press point.
-                Dim _rippleHeight As Integer = CInt(_animationValue * _rippleSize * 2)
-                _canvas.FillEllipse(_rippleBrush, New Rectangle(CInt(_animationSource.X - _rippleHeight / 2), CInt(_animationSource.Y - _rippleHeight / 2), _rippleHeight, _rippleHeight))
+                Dim rippleSize As Integer = CInt(progress * rippleWidth * 2)
+                rippleGraphics.FillEllipse(rippleBrush, New Rectangle(CInt(source.X - rippleSize / 2), CInt(source.Y - rippleSize / 2), rippleSize, rippleSize))
             Finally
-                If (_rippleBrush IsNot Nothing) Then _rippleBrush.Dispose()
+                If (rippleBrush IsNot Nothing) Then rippleBrush.Dispose()
             End Try
         Next
-        If g Is Nothing Then _canvas.Dispose()
-        Return _image
+        If g Is Nothing Then rippleGraphics.Dispose()
+        Return rippleImage
     End Function
 
-    Private Sub DrawFocusedBorder(ByVal gr As Graphics)
+    Private Sub DrawFocus(ByVal g As Graphics)
         If Radius = 0 Then
             If Focused And Enabled And FocusedColor <> Color.Empty Then
-                PaintHelper.DrawBrushBorder(gr, New SolidBrush(FocusedColor), ClientRectangle, 3)
+                PaintHelper.DrawBrushBorder(g, New SolidBrush(FocusedColor), ClientRectangle, 3)
                 Return
             End If
         Else
             If Focused And Enabled And FocusedColor <> Color.Empty Then
                 ' The 3px outline is drawn into a control-sized bitmap and then filled through the
                 ' rounded path, which clips it to the corners.
-                Dim textureImage As Image = GetFocusedBuffer(FocusedColor, New Rectangle(0, 0, Width, Height), m_Radius, 3)
-                Dim filliedBrush As TextureBrush = New TextureBrush(textureImage)
+                Dim textureImage As Image = CreateBorderBitmap(FocusedColor, New Rectangle(0, 0, Width, Height), m_Radius, 3)
+                Dim focusBrush As TextureBrush = New TextureBrush(textureImage)
                 Try
-                    filliedBrush.TranslateTransform(0, 0)
-                    gr.FillPath(filliedBrush, graphicPath)
+                    focusBrush.TranslateTransform(0, 0)
+                    g.FillPath(focusBrush, graphicPath)
                 Finally
-                    If filliedBrush IsNot Nothing Then filliedBrush.Dispose()
+                    If focusBrush IsNot Nothing Then focusBrush.Dispose()
                     textureImage.Dispose()
                 End Try
             End If
@@ -615,7 +615,7 @@ Public Class GunaTileButton
         ' outline and ripple below fill that same path.
         DrawBorders(graph, drawBorderColor, drawBaseColor) 'Draw borders
 
-        DrawFocusedBorder(graph)
+        DrawFocus(graph)
         If Radius = 0 Then
 
             ' While hovered or pressed the hover image is used if set, otherwise the normal image.
@@ -625,7 +625,7 @@ Public Class GunaTileButton
                 ' Square tiles draw the ripple straight onto the control after the text, so it
                 ' covers the caption.
                 If OnPressedDepth <> 0 Then
-                    Dim ripple As Object = DrawRippleButton(graph)
+                    Dim ripple As Object = DrawRipple(graph)
                 End If
             End If
         Else
@@ -636,7 +636,7 @@ Public Class GunaTileButton
                 ' Rounded tiles route the ripple through a texture filled into graphicPath, so the
                 ' circle never spills past the corners.
                 If AnimationManager.IsAnimating() Then
-                    Dim textureImage As Image = CType(DrawRippleButton(Nothing), Bitmap)
+                    Dim textureImage As Image = CType(DrawRipple(Nothing), Bitmap)
                     Dim textureBrush As TextureBrush = New TextureBrush(textureImage)
                     Try
                         textureBrush.TranslateTransform(0, 0)
