@@ -296,30 +296,30 @@ Namespace WinForms
                     ' back up objects index before doing any change
                     Dim i As Integer = Parent.Controls.IndexOf(Me)
                     ' loop through the upper objects
-                    For Index As Integer = Parent.Controls.Count - 1 To i + 1 Step -1
+                    For index As Integer = Parent.Controls.Count - 1 To i + 1 Step -1
                         ' get each control objects
-                        Dim _control As Control = Parent.Controls(Index)
+                        Dim sibling As Control = Parent.Controls(index)
                         ' get the control bounds
-                        Dim Zone As Rectangle = _control.Bounds
+                        Dim siblingBounds As Rectangle = sibling.Bounds
                         ' check if the control object overlaps this control
-                        If Zone.IntersectsWith(Bounds) AndAlso _control.Visible = True Then
+                        If siblingBounds.IntersectsWith(Bounds) AndAlso sibling.Visible = True Then
                             ' create new bitmap based on how much the control is wide and height
-                            Dim bmp As New Bitmap(_control.Width, _control.Height, g)
+                            Dim bmp As New Bitmap(sibling.Width, sibling.Height, g)
                             ' render the control object to this bitmap
-                            _control.DrawToBitmap(bmp, _control.ClientRectangle)
+                            sibling.DrawToBitmap(bmp, sibling.ClientRectangle)
                             ' draw the resulting image back at the control position
-                            g.TranslateTransform(_control.Left - Left, _control.Top - Top)
+                            g.TranslateTransform(sibling.Left - Left, sibling.Top - Top)
                             ' The graphics origin is this control's top-left, so the sibling is
                             ' drawn at its offset from this control. For example, a sibling at
                             ' Left 50 with this control at Left 40 is drawn 10 px right.
                             g.DrawImage(bmp, Point.Empty)
                             ' Undoes the shift above so the next sibling and the rest of the
                             ' painting start from the unshifted origin.
-                            g.TranslateTransform(Left - _control.Left, Top - _control.Top)
+                            g.TranslateTransform(Left - sibling.Left, Top - sibling.Top)
                             ' dispose the temp bitmap
                             bmp.Dispose()
                         End If
-                    Next Index
+                    Next index
                 End If
             End If
         End Sub
@@ -459,31 +459,31 @@ Namespace WinForms
         ''' Returns Nothing when a Graphics is passed in. A bitmap is returned only when the method
         ''' creates its own.
         ''' </summary>
-        Private Function CreateBlurImage(Optional grfxSource As Graphics = Nothing) As Bitmap
-            Dim diameter As Integer = Width
-            Dim bmpFinalPicture As Bitmap = If(grfxSource Is Nothing, New Bitmap(diameter, Height), Nothing)
-            Dim grfx As Graphics = If(grfxSource IsNot Nothing, grfxSource, Graphics.FromImage(bmpFinalPicture))
-            grfx.SmoothingMode = SmoothingMode.AntiAlias
+        Private Function DrawRipple(Optional target As Graphics = Nothing) As Bitmap
+            Dim rippleWidth As Integer = Width
+            Dim rippleImage As Bitmap = If(target Is Nothing, New Bitmap(rippleWidth, Height), Nothing)
+            Dim rippleGraphics As Graphics = If(target IsNot Nothing, target, Graphics.FromImage(rippleImage))
+            rippleGraphics.SmoothingMode = SmoothingMode.AntiAlias
             ' Draw animate progress.
             For animationIndex As Integer = 0 To AnimationManager.GetAnimationCount() - 1
                 Dim animationValue As Double = AnimationManager.GetProgress(animationIndex)
                 Dim animationSource As Point = AnimationManager.GetSource(animationIndex)
                 ' Setup the background brush which reacts with mouse click.
                 Using rippleBrush As Brush = New SolidBrush(Color.FromArgb(CInt(101D - (animationValue * 100D)), _onPressedColor))
-                    ' The ripple diameter grows to twice the width. For example, progress 0.5 on a
+                    ' The ripple rippleWidth grows to twice the width. For example, progress 0.5 on a
                     ' 120 px button gives a 120 px circle centred on the click point.
-                    Dim rippleSize As Integer = CInt(animationValue * diameter * 2)
+                    Dim rippleSize As Integer = CInt(animationValue * rippleWidth * 2)
                     ' Draw an circle shape with moving source (ripple-like effect).
-                    grfx.FillEllipse(rippleBrush, New Rectangle(CInt(animationSource.X - (rippleSize / 2D)), CInt(animationSource.Y - (rippleSize / 2D)), rippleSize, rippleSize))
+                    rippleGraphics.FillEllipse(rippleBrush, New Rectangle(CInt(animationSource.X - (rippleSize / 2D)), CInt(animationSource.Y - (rippleSize / 2D)), rippleSize, rippleSize))
                 End Using
 
             Next
 
-            If grfxSource Is Nothing Then grfx.Dispose()
-            Return bmpFinalPicture
+            If target Is Nothing Then rippleGraphics.Dispose()
+            Return rippleImage
         End Function
 
-        Private Sub DrawFocusBotomBorder(g As Graphics)
+        Private Sub DrawFocus(g As Graphics)
             ' A ring appears only when the control is focused, enabled and FocusedColor is not
             ' Empty. Its thickness is always 3, whatever BorderSize is.
             If Focused And Enabled And FocusedColor <> Color.Empty Then
@@ -499,14 +499,14 @@ Namespace WinForms
                     ' to keep the stroke inside the control. Thickness 3 would give CInt(1.5) = 2
                     ' under banker's rounding, so it is inset 1 instead. Thickness 5 gives
                     ' CInt(2.5) = 2.
-                    Dim radius As Integer = CInt((If(borderThickness = 3, 2, borderThickness)) / 2)
-                    path.AddEllipse(radius, radius, Width - borderThickness, Height - borderThickness)
+                    Dim offset As Integer = CInt((If(borderThickness = 3, 2, borderThickness)) / 2)
+                    path.AddEllipse(offset, offset, Width - borderThickness, Height - borderThickness)
                     g.DrawPath(New Pen(penColor, borderThickness), path)
                 End Using
             End If
         End Sub
 
-        Private Sub DrawIconAndText(g As Graphics, textColor As Color, img As Image)
+        Private Sub DrawContent(g As Graphics, textColor As Color, img As Image)
             ' Setup the text offset based on TextImageOffsetY value.
             Dim offset As Integer = _textImageSpacing + TextImageOffsetY
 
@@ -527,10 +527,10 @@ Namespace WinForms
                     Dim y As Integer
                     Dim imgNewSize = ImageSize
                     With imgNewSize
-                        Dim sf As SizeF = g.MeasureString(Text, Font)
+                        Dim textSize As SizeF = g.MeasureString(Text, Font)
                         ' Centres the image and text as one block. For example, Height 120, image
                         ' height 52 and text height 15 give 60 - CInt(33.5) = 60 - 34 = 26.
-                        y = centerY - CInt(CInt(.Height + sf.Height) / 2)
+                        y = centerY - CInt(CInt(.Height + textSize.Height) / 2)
                     End With
 
                     ' Adding some padding isn't a bad idea.
@@ -611,10 +611,10 @@ Namespace WinForms
                     End Using
 
                     DrawBorders(g, _borderSize, currentBorderColor)
-                    DrawFocusBotomBorder(g)
+                    DrawFocus(g)
                     ' The hover image is used while hovered or pressed when one is set. Otherwise
                     ' the normal image is used.
-                    DrawIconAndText(g, textColor, If(MouseState = MouseState.HOVER Or MouseState = MouseState.DOWN, If(OnHoverImage IsNot Nothing, OnHoverImage, _image), _image))
+                    DrawContent(g, textColor, If(MouseState = MouseState.HOVER Or MouseState = MouseState.DOWN, If(OnHoverImage IsNot Nothing, OnHoverImage, _image), _image))
                 Else
                     Dim bgColor As Color = GraphicsHelper.GetColorScale(CInt(HoverAnimationManager.GetProgress() * 100.0), _baseColor, OnHoverBaseColor)
                     Using fillBrush As New SolidBrush(bgColor)
@@ -622,14 +622,14 @@ Namespace WinForms
                     End Using
 
                     DrawBorders(g, _borderSize, currentBorderColor)
-                    DrawFocusBotomBorder(g)
-                    DrawIconAndText(g, textColor, If(MouseState = MouseState.HOVER Or MouseState = MouseState.DOWN, If(OnHoverImage IsNot Nothing, OnHoverImage, _image), _image))
+                    DrawFocus(g)
+                    DrawContent(g, textColor, If(MouseState = MouseState.HOVER Or MouseState = MouseState.DOWN, If(OnHoverImage IsNot Nothing, OnHoverImage, _image), _image))
                     ' An OnPressedDepth of 0 turns the ripple off in animated mode.
                     If OnPressedDepth <> 0 Then
                         If AnimationManager.IsAnimating() Then
                             ' The ripple bitmap is the size of the control and tiled from its
                             ' origin, so each ripple lines up with the point that was clicked.
-                            Using textureImage As Image = CreateBlurImage(), rippleBrush As New TextureBrush(textureImage)
+                            Using textureImage As Image = DrawRipple(), rippleBrush As New TextureBrush(textureImage)
                                 rippleBrush.TranslateTransform(0, 0)
                                 g.FillPath(rippleBrush, path)
                             End Using

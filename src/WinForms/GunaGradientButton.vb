@@ -36,9 +36,7 @@ Namespace WinForms
 #Region " Reserved "
 
         Private _DialogResult As DialogResult = DialogResult.None
-#Disable Warning BC42105 ' Function doesn't return a value on all code paths
         Property DialogResult() As DialogResult Implements IButtonControl.DialogResult
-#Enable Warning BC42105 ' Function doesn't return a value on all code paths
             Get
                 Return _DialogResult
             End Get
@@ -242,14 +240,14 @@ Namespace WinForms
             End Set
         End Property
 
-        Private _TextRendering As Drawing.Text.TextRenderingHint = Drawing.Text.TextRenderingHint.SystemDefault
+        Private _TextRenderingHint As Drawing.Text.TextRenderingHint = Drawing.Text.TextRenderingHint.SystemDefault
         <DefaultValue(5)>
         Property TextRenderingHint() As Drawing.Text.TextRenderingHint
             Get
-                Return _TextRendering
+                Return _TextRenderingHint
             End Get
             Set(ByVal value As Drawing.Text.TextRenderingHint)
-                _TextRendering = value
+                _TextRenderingHint = value
                 Invalidate()
             End Set
         End Property
@@ -491,10 +489,10 @@ Namespace WinForms
             MyBase.OnPaintBackground(e)
 
             If _UseTransfarantBackground Then
-                Dim G1 As Graphics = e.Graphics
-                G1.SmoothingMode = SmoothingMode.AntiAlias
-                G1.PixelOffsetMode = PixelOffsetMode.HighQuality
-                G1.CompositingQuality = CompositingQuality.GammaCorrected
+                Dim graph As Graphics = e.Graphics
+                graph.SmoothingMode = SmoothingMode.AntiAlias
+                graph.PixelOffsetMode = PixelOffsetMode.HighQuality
+                graph.CompositingQuality = CompositingQuality.GammaCorrected
 
                 If Not Parent Is Nothing Then
 
@@ -503,24 +501,24 @@ Namespace WinForms
                     BackColor = Color.Transparent
 
                     Dim bmp As Bitmap
-                    Dim siblings As Integer = Parent.Controls.GetChildIndex(Me)
+                    Dim ownIndex As Integer = Parent.Controls.GetChildIndex(Me)
 
                     ' Higher child indexes are further back in the z-order. Walking from the last
                     ' index down to just behind this control paints the farthest sibling first, so
                     ' nearer ones overwrite it.
-                    For i As Integer = Parent.Controls.Count - 1 To siblings + 1 Step -1
+                    For i As Integer = Parent.Controls.Count - 1 To ownIndex + 1 Step -1
 
                         With Parent.Controls.Item(i)
                             If .Bounds.IntersectsWith(Bounds) Then
                                 If .Visible Then
-                                    bmp = New Bitmap(.Width, .Height, G1)
+                                    bmp = New Bitmap(.Width, .Height, graph)
                                     .DrawToBitmap(bmp, .ClientRectangle)
                                     ' Moves the origin to the sibling's position relative to this
                                     ' control. The next transform undoes it so later siblings and
                                     ' the rest of the paint are not shifted.
-                                    G1.TranslateTransform(.Left - Left, .Top - Top)
-                                    G1.DrawImageUnscaled(bmp, Point.Empty)
-                                    G1.TranslateTransform(Left - .Left, Top - .Top)
+                                    graph.TranslateTransform(.Left - Left, .Top - Top)
+                                    graph.DrawImageUnscaled(bmp, Point.Empty)
+                                    graph.TranslateTransform(Left - .Left, Top - .Top)
                                     bmp.Dispose()
                                 End If
                             End If
@@ -535,7 +533,7 @@ Namespace WinForms
         End Sub
         Protected Overrides Sub OnClick(ByVal e As EventArgs)
             ' Taking focus on click lets the focus ring appear after a mouse press.
-            Dim resp As Boolean = Focus()
+            Focus()
             ' As a form's button does: a DialogResult closes the modal dialog.
             If DialogResult <> Windows.Forms.DialogResult.None AndAlso FindForm() IsNot Nothing Then FindForm().DialogResult = DialogResult
             MyBase.OnClick(e)
@@ -573,7 +571,7 @@ Namespace WinForms
         ''' Paints the gradient fill and border. It rebuilds RoundPath on every rounded paint. The
         ''' focus and ripple layers fill through that path afterwards, so this must run before them.
         ''' </summary>
-        Private Sub DrawBase(ByVal G As Graphics, ByVal border As Color, ByVal base1 As Color, ByVal base2 As Color)
+        Private Sub DrawBackground(ByVal G As Graphics, ByVal border As Color, ByVal base1 As Color, ByVal base2 As Color)
             G.PixelOffsetMode = PixelOffsetMode.Default
 
             If Radius = 0 Then
@@ -621,11 +619,11 @@ Namespace WinForms
         ''' Renders a focus outline into a control-sized bitmap, used below as a texture clipped to
         ''' RoundPath.
         ''' </summary>
-        Private Function DrawEffect(ByVal clr As Color, ByVal rect As Rectangle, ByVal offsetX As Integer, ByVal offsetY As Integer) As Bitmap
+        Private Function CreateBorderBitmap(ByVal ringColor As Color, ByVal bounds As Rectangle, ByVal radius As Integer, ByVal thickness As Integer) As Bitmap
             Dim bmp As New Bitmap(Width, Height)
             Dim G As Graphics = Graphics.FromImage(bmp)
             G.SmoothingMode = SmoothingMode.AntiAlias
-            PaintHelper.DrawRoundedBorder(G, clr, rect, offsetX, offsetY)
+            PaintHelper.DrawRoundedBorder(G, ringColor, bounds, radius, thickness)
             G.Dispose()
             Return bmp
         End Function
@@ -634,33 +632,33 @@ Namespace WinForms
         ''' onto it and returns Nothing. If G is Nothing, it draws onto a new control-sized bitmap
         ''' and returns that bitmap for use as a texture.
         ''' </summary>
-        Private Function DrawCircle(ByVal G As Graphics) As Object
-            Dim size As Integer = Width
-            Dim img As Bitmap = If(G Is Nothing, New Bitmap(size, Height), Nothing)
-            Dim G2 As Graphics = If(G IsNot Nothing, G, Graphics.FromImage(img))
-            G2.SmoothingMode = SmoothingMode.AntiAlias
+        Private Function DrawRipple(ByVal G As Graphics) As Object
+            Dim rippleWidth As Integer = Width
+            Dim rippleImage As Bitmap = If(G Is Nothing, New Bitmap(rippleWidth, Height), Nothing)
+            Dim rippleGraphics As Graphics = If(G IsNot Nothing, G, Graphics.FromImage(rippleImage))
+            rippleGraphics.SmoothingMode = SmoothingMode.AntiAlias
 
             For i As Integer = 0 To AnimationManager.GetAnimationCount - 1
-                Dim value As Double = AnimationManager.GetProgress(i)
+                Dim progress As Double = AnimationManager.GetProgress(i)
                 Dim source As Point = AnimationManager.GetSource(i)
 
                 ' Alpha fades from 101 at progress 0 down to 1 at progress 1, so it stays inside
                 ' 0..255 while progress is in 0..1.
-                Using b As Brush = New SolidBrush(Color.FromArgb(CInt(101 - (value * 100)), OnPressedColor))
+                Using rippleBrush As Brush = New SolidBrush(Color.FromArgb(CInt(101 - (progress * 100)), OnPressedColor))
                     ' The diameter grows to twice the width, centered on the click point. For
                     ' example, Width 160 at progress 0.5 gives a 160 px circle.
-                    Dim rSize As Integer = CInt(value * size * 2)
-                    G2.FillEllipse(b, New Rectangle(CInt(source.X - (rSize / 2)), CInt(source.Y - (rSize / 2)), rSize, rSize))
+                    Dim rippleSize As Integer = CInt(progress * rippleWidth * 2)
+                    rippleGraphics.FillEllipse(rippleBrush, New Rectangle(CInt(source.X - (rippleSize / 2)), CInt(source.Y - (rippleSize / 2)), rippleSize, rippleSize))
                 End Using
             Next
 
-            If G Is Nothing Then G2.Dispose()
-            Return img
+            If G Is Nothing Then rippleGraphics.Dispose()
+            Return rippleImage
         End Function
 
 #End Region
 
-        Private Sub DrawEffectLayer(ByVal G As Graphics)
+        Private Sub DrawFocus(ByVal G As Graphics)
 
             If Radius = 0 Then
 
@@ -672,7 +670,7 @@ Namespace WinForms
             Else
 
                 If Focused And Enabled And FocusedColor <> Color.Empty Then
-                    Using textureImage As Image = DrawEffect(FocusedColor, New Rectangle(0, 0, Width, Height), Radius, 3), b As New TextureBrush(textureImage)
+                    Using textureImage As Image = CreateBorderBitmap(FocusedColor, New Rectangle(0, 0, Width, Height), Radius, 3), b As New TextureBrush(textureImage)
                         b.TranslateTransform(0, 0)
                         G.FillPath(b, RoundPath)
                     End Using
@@ -681,13 +679,13 @@ Namespace WinForms
         End Sub
 
         ''' <summary>
-        ''' Draws the text, then the image. Defaults give imageX = 10 + 0, Correct = 8 + 0, and,
-        ''' with a 20 px image, startX = 30. Empty text skips straight to drawing the image.
+        ''' Draws the text, then the image. Defaults give imageOffset = 10 + 0, textOffset = 8 + 0, and,
+        ''' with a 20 px image, imageSpace = 30. Empty text skips straight to drawing the image.
         ''' </summary>
         Private Sub DrawText(ByVal G As Graphics, ByVal textColor As Color, ByVal img As Image)
-            Dim imageX As Integer = InnerDiameter + ImageOffsetX
-            Dim Correct As Integer = Pos + TextOffsetX
-            Dim startX As Integer = ImageSize.Width + imageX
+            Dim imageOffset As Integer = _ImageOffsetBase + ImageOffsetX
+            Dim textOffset As Integer = _TextOffsetBase + TextOffsetX
+            Dim imageSpace As Integer = ImageSize.Width + imageOffset
 
             PaintHelper.ApplyTextRenderingHint(G, TextRenderingHint)
             G.PixelOffsetMode = PixelOffsetMode.HighQuality
@@ -698,10 +696,10 @@ Namespace WinForms
                             ' Text is only shifted past the image when both are aligned the same
                             ' way. Otherwise they are placed independently.
                             If img Is Nothing Or Not (ImageAlign = TextAlign) Then
-                                PaintHelper.DrawCenteredText(G, Text, Font, textColor, New Rectangle(Correct, 0, Width, Height), StringAlignment.Near)
+                                PaintHelper.DrawCenteredText(G, Text, Font, textColor, New Rectangle(textOffset, 0, Width, Height), StringAlignment.Near)
                             Else
                                 ' Defaults put the text's left edge at 20 + 10 + 8 = 38.
-                                PaintHelper.DrawCenteredText(G, Text, Font, textColor, New Rectangle(ImageSize.Width + imageX + Correct, 0, Width, Height), StringAlignment.Near)
+                                PaintHelper.DrawCenteredText(G, Text, Font, textColor, New Rectangle(ImageSize.Width + imageOffset + textOffset, 0, Width, Height), StringAlignment.Near)
                             End If
 
                         Case HorizontalAlignment.Center
@@ -709,15 +707,15 @@ Namespace WinForms
                                 PaintHelper.DrawCenteredText(G, Text, Font, textColor, ClientRectangle, StringAlignment.Center)
                             Else
                                 ' Image and text are centered together as one block. For example,
-                                ' Width 160, image 20 and text 60 wide give startX_2 = 80 - 40 =
+                                ' Width 160, image 20 and text 60 wide give contentLeft = 80 - 40 =
                                 ' 40. The image then goes at 36 and the text at 64.
-                                Dim Center As Integer = CInt(Width / 2)
+                                Dim centerX As Integer = CInt(Width / 2)
                                 Dim imageWidth As Single = ImageSize.Width
                                 Dim textSize As SizeF = G.MeasureString(Text, Font)
-                                Dim startX_2 As Integer = Center - CInt(CInt(imageWidth + textSize.Width) / 2)
+                                Dim contentLeft As Integer = centerX - CInt(CInt(imageWidth + textSize.Width) / 2)
 
-                                PaintHelper.DrawImageInBounds(G, img, ImageSize, startX_2 - CInt(Correct / 2), GetImageY())
-                                PaintHelper.DrawCenteredText(G, Text, Font, textColor, New Rectangle(startX_2 + ImageSize.Width + CInt(Correct / 2), 0, Width, Height), StringAlignment.Near)
+                                PaintHelper.DrawImageInBounds(G, img, ImageSize, contentLeft - CInt(textOffset / 2), GetImageY())
+                                PaintHelper.DrawCenteredText(G, Text, Font, textColor, New Rectangle(contentLeft + ImageSize.Width + CInt(textOffset / 2), 0, Width, Height), StringAlignment.Near)
                                 ' The image is already drawn for this case, so the image block
                                 ' below must be skipped.
                                 Return
@@ -725,11 +723,11 @@ Namespace WinForms
 
                         Case HorizontalAlignment.Right
                             If img Is Nothing Or Not (ImageAlign = TextAlign) Then
-                                PaintHelper.DrawCenteredText(G, Text, Font, textColor, New Rectangle(-(Correct - 3), 0, Width, Height), StringAlignment.Far)
+                                PaintHelper.DrawCenteredText(G, Text, Font, textColor, New Rectangle(-(textOffset - 3), 0, Width, Height), StringAlignment.Far)
                             Else
-                                ' The rectangle is shifted left by startX + Correct - 3, which is
+                                ' The rectangle is shifted left by imageSpace + textOffset - 3, which is
                                 ' 35 with defaults, so far-aligned text clears a right-side image.
-                                PaintHelper.DrawCenteredText(G, Text, Font, textColor, New Rectangle(-(startX + Correct - 3), 0, Width, Height), StringAlignment.Far)
+                                PaintHelper.DrawCenteredText(G, Text, Font, textColor, New Rectangle(-(imageSpace + textOffset - 3), 0, Width, Height), StringAlignment.Far)
                             End If
                     End Select
                 End Using
@@ -741,11 +739,11 @@ Namespace WinForms
                         PaintHelper.DrawImageInBounds(G, img, ImageSize, GetImageCenter(), GetImageY())
 
                     Case HorizontalAlignment.Left
-                        PaintHelper.DrawImageInBounds(G, img, ImageSize, imageX, GetImageY())
+                        PaintHelper.DrawImageInBounds(G, img, ImageSize, imageOffset, GetImageY())
 
                     Case HorizontalAlignment.Right
                         ' With defaults and Width 160, the right-aligned image starts at 130.
-                        PaintHelper.DrawImageInBounds(G, img, ImageSize, Width - startX, GetImageY())
+                        PaintHelper.DrawImageInBounds(G, img, ImageSize, Width - imageSpace, GetImageY())
                 End Select
             End If
 
@@ -761,8 +759,8 @@ Namespace WinForms
         End Function
 
         Private RoundPath As GraphicsPath
-        Private InnerDiameter As Integer = 10
-        Private Pos As Integer = 8
+        Private _ImageOffsetBase As Integer = 10
+        Private _TextOffsetBase As Integer = 8
 
 #End Region
 
@@ -803,8 +801,8 @@ Namespace WinForms
                 c = GraphicsHelper.GetColorScale(CInt(OnHoverAnimationManager.GetProgress * 100), ForeColor, OnHoverForeColor)
                 border = GraphicsHelper.GetColorScale(CInt(OnHoverAnimationManager.GetProgress * 100), BorderColor, OnHoverBorderColor)
             End If
-            DrawBase(G, border, base1, base2)
-            DrawEffectLayer(G)
+            DrawBackground(G, border, base1, base2)
+            DrawFocus(G)
 
             If Radius = 0 Then
 
@@ -813,7 +811,7 @@ Namespace WinForms
                 DrawText(G, c, If(MouseState = MouseState.HOVER Or MouseState = MouseState.DOWN, If(OnHoverImage IsNot Nothing, OnHoverImage, Image), Image))
 
                 If Animated AndAlso _OnPressedDepth <> 0 Then
-                    DrawCircle(G)
+                    DrawRipple(G)
                 End If
             Else
 
@@ -823,7 +821,7 @@ Namespace WinForms
                 ' it stays inside the corners. This only happens while a press animation runs.
                 If Animated And _OnPressedDepth <> 0 Then
                     If AnimationManager.IsAnimating Then
-                        Using textureImage As Image = DirectCast(DrawCircle(Nothing), Bitmap), Brush As New TextureBrush(textureImage)
+                        Using textureImage As Image = DirectCast(DrawRipple(Nothing), Bitmap), Brush As New TextureBrush(textureImage)
                             Brush.TranslateTransform(0, 0)
                             G.FillPath(Brush, RoundPath)
                         End Using

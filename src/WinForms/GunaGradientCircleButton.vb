@@ -47,13 +47,13 @@ Namespace WinForms
 
 #Region " Variables "
 
-        Private _color As Color = Color.Empty
+        Private _focusedColor As Color = Color.Empty
 
-        Private _usetransparentbg As Boolean = False
+        Private _useTransfarantBackground As Boolean = False
 
-        Private _gradientmode As LinearGradientMode = LinearGradientMode.ForwardDiagonal
+        Private _gradientMode As LinearGradientMode = LinearGradientMode.ForwardDiagonal
 
-        Private _textRenderHint As DrawingTextRenderingHint = DrawingTextRenderingHint.SystemDefault
+        Private _textRenderingHint As DrawingTextRenderingHint = DrawingTextRenderingHint.SystemDefault
 
         Private _Image As Image
 
@@ -69,25 +69,25 @@ Namespace WinForms
 
         Private _borderColor As Color = Color.Black
 
-        Private _onhoverBorderColor As Color = Color.Black
+        Private _onHoverBorderColor As Color = Color.Black
 
-        Private _onhoverForeColor As Color = Color.White
+        Private _onHoverForeColor As Color = Color.White
 
-        Private _onhoverColor1 As Color = Color.FromArgb(155, 145, 221)
+        Private _onHoverColor1 As Color = Color.FromArgb(155, 145, 221)
 
-        Private _onhoverColor2 As Color = Color.FromArgb(255, 85, 255)
+        Private _onHoverColor2 As Color = Color.FromArgb(255, 85, 255)
 
-        Private _onhoverImage As Image
+        Private _onHoverImage As Image
 
-        Private _pressedColor As Color = Color.Black
+        Private _onPressedColor As Color = Color.Black
 
-        Private _pressedDepth As Integer = 30
+        Private _onPressedDepth As Integer = 30
 
         Private _animated As Boolean
 
-        Private _animationspeed As Single = 0.03F
+        Private _animationSpeed As Single = 0.03F
 
-        Private _animationhoverspeed As Single = 0.07F
+        Private _animationHoverSpeed As Single = 0.07F
 
         Private _animationColorManager As AnimationManager
 
@@ -103,7 +103,7 @@ Namespace WinForms
         ''' Only half of this value plus TextImageOffsetY is applied to each of the image and the
         ''' text.
         ''' </summary>
-        Private _offsetDrawY As Integer = 10
+        Private _textOffsetBase As Integer = 10
 
 #End Region
 
@@ -131,10 +131,10 @@ Namespace WinForms
         ''' </summary>
         Public Property FocusedColor As Color
             Get
-                Return _color
+                Return _focusedColor
             End Get
             Set(ByVal value As Color)
-                _color = value
+                _focusedColor = value
                 Invalidate()
             End Set
         End Property
@@ -145,10 +145,10 @@ Namespace WinForms
         <DefaultValue(False)>
         Public Property UseTransfarantBackground As Boolean
             Get
-                Return _usetransparentbg
+                Return _useTransfarantBackground
             End Get
             Set(ByVal value As Boolean)
-                _usetransparentbg = value
+                _useTransfarantBackground = value
                 Invalidate()
             End Set
         End Property
@@ -159,10 +159,10 @@ Namespace WinForms
         <DefaultValue(2)>
         Public Property GradientMode As LinearGradientMode
             Get
-                Return _gradientmode
+                Return _gradientMode
             End Get
             Set(ByVal value As LinearGradientMode)
-                _gradientmode = value
+                _gradientMode = value
                 Invalidate()
             End Set
         End Property
@@ -173,10 +173,10 @@ Namespace WinForms
         <DefaultValue(5)>
         Public Property TextRenderingHint As DrawingTextRenderingHint
             Get
-                Return _textRenderHint
+                Return _textRenderingHint
             End Get
             Set(ByVal value As DrawingTextRenderingHint)
-                _textRenderHint = value
+                _textRenderingHint = value
                 Invalidate()
             End Set
         End Property
@@ -267,60 +267,60 @@ Namespace WinForms
 
         Public Property OnHoverBorderColor As Color
             Get
-                Return _onhoverBorderColor
+                Return _onHoverBorderColor
             End Get
             Set(ByVal value As Color)
-                _onhoverBorderColor = value
+                _onHoverBorderColor = value
                 Invalidate()
             End Set
         End Property
 
         Public Property OnHoverForeColor As Color
             Get
-                Return _onhoverForeColor
+                Return _onHoverForeColor
             End Get
             Set(ByVal value As Color)
-                _onhoverForeColor = value
+                _onHoverForeColor = value
                 Invalidate()
             End Set
         End Property
 
         Public Property OnHoverBaseColor1 As Color
             Get
-                Return _onhoverColor1
+                Return _onHoverColor1
             End Get
             Set(ByVal value As Color)
-                _onhoverColor1 = value
+                _onHoverColor1 = value
                 Invalidate()
             End Set
         End Property
 
         Public Property OnHoverBaseColor2 As Color
             Get
-                Return _onhoverColor2
+                Return _onHoverColor2
             End Get
             Set(ByVal value As Color)
-                _onhoverColor2 = value
+                _onHoverColor2 = value
                 Invalidate()
             End Set
         End Property
 
         Public Property OnHoverImage As Image
             Get
-                Return _onhoverImage
+                Return _onHoverImage
             End Get
             Set(ByVal value As Image)
-                _onhoverImage = value
+                _onHoverImage = value
                 Invalidate()
             End Set
         End Property
 
         Public Property OnPressedColor As Color
             Get
-                Return _pressedColor
+                Return _onPressedColor
             End Get
             Set(ByVal value As Color)
-                _pressedColor = value
+                _onPressedColor = value
                 Invalidate()
             End Set
         End Property
@@ -328,10 +328,10 @@ Namespace WinForms
         <DefaultValue(30)>
         Public Property OnPressedDepth As Integer
             Get
-                Return _pressedDepth
+                Return _onPressedDepth
             End Get
             Set(ByVal value As Integer)
-                _pressedDepth = value
+                _onPressedDepth = value
                 Invalidate()
             End Set
         End Property
@@ -350,33 +350,33 @@ Namespace WinForms
         <DefaultValue(0.03)>
         Public Property AnimationSpeed As Single
             Get
-                Return _animationspeed
+                Return _animationSpeed
             End Get
             Set(ByVal v As Single)
                 ' Out-of-range values reset to 1 rather than to the nearest limit. 0 or 15 becomes
                 ' 1, while 0.5 is kept.
                 If (v <= 0) OrElse (v > 10) Then
-                    _animationspeed = 1
+                    _animationSpeed = 1
                 Else
-                    _animationspeed = v
+                    _animationSpeed = v
                 End If
-                If _animationColorManager IsNot Nothing Then _animationColorManager.Increment = _animationspeed
+                If _animationColorManager IsNot Nothing Then _animationColorManager.Increment = _animationSpeed
             End Set
         End Property
 
         <DefaultValue(0.07)>
         Public Property AnimationHoverSpeed As Single
             Get
-                Return _animationhoverspeed
+                Return _animationHoverSpeed
             End Get
             Set(ByVal v As Single)
                 ' Same rule as AnimationSpeed: values of 0 or less, or above 10, become 1.
                 If (v <= 0) OrElse (v > 10) Then
-                    _animationhoverspeed = 1
+                    _animationHoverSpeed = 1
                 Else
-                    _animationhoverspeed = v
+                    _animationHoverSpeed = v
                 End If
-                If _animationHoverManager IsNot Nothing Then _animationHoverManager.Increment = _animationhoverspeed
+                If _animationHoverManager IsNot Nothing Then _animationHoverManager.Increment = _animationHoverSpeed
             End Set
         End Property
 
@@ -386,7 +386,7 @@ Namespace WinForms
 
         Protected Overrides Sub OnPaintBackground(ByVal e As PaintEventArgs)
             MyBase.OnPaintBackground(e)
-            If _usetransparentbg Then
+            If _useTransfarantBackground Then
                 Dim G As Graphics = e.Graphics
                 G.SmoothingMode = SmoothingMode.AntiAlias
                 G.PixelOffsetMode = PixelOffsetMode.HighQuality
@@ -424,8 +424,6 @@ Namespace WinForms
         End Sub
 
         Protected Overrides Sub OnClick(e As EventArgs)
-            Dim AutoPerformClick = Me.DesignMode
-
             ' As a form's button does: a DialogResult closes the modal dialog.
             If DialogResult <> Windows.Forms.DialogResult.None AndAlso FindForm() IsNot Nothing Then FindForm().DialogResult = DialogResult
             MyBase.OnClick(e)
@@ -467,7 +465,7 @@ Namespace WinForms
         Private Sub AnimationSettings()
             If _animationColorManager Is Nothing Then
                 _animationColorManager = New AnimationManager(False) With {
-                    .Increment = _animationspeed,
+                    .Increment = _animationSpeed,
                     .AnimationType = AnimationType.EaseOut
                 }
                 AddHandler _animationColorManager.OnAnimationProgress, AddressOf AnimateColor
@@ -475,7 +473,7 @@ Namespace WinForms
 
             If _animationHoverManager Is Nothing Then
                 _animationHoverManager = New AnimationManager(True) With {
-                    .Increment = _animationhoverspeed,
+                    .Increment = _animationHoverSpeed,
                     .AnimationType = AnimationType.Linear
                 }
                 AddHandler _animationHoverManager.OnAnimationProgress, AddressOf AnimateHover
@@ -550,94 +548,92 @@ Namespace WinForms
             Dim G As Graphics = e.Graphics
             G.SmoothingMode = SmoothingMode.AntiAlias
 
-            ' These locals share names with the fields, so the field values must be read through
-            ' Me, as in the animated branch below.
-            Dim _borderColor As Color = Me.BorderColor
-            Dim _firstColor As Color = Me.BaseColor1
-            Dim _secondColor As Color = Me.BaseColor2
-            Dim _foreColor As Color = Me.ForeColor
+            Dim borderClr As Color = Me.BorderColor
+            Dim fillColor1 As Color = Me.BaseColor1
+            Dim fillColor2 As Color = Me.BaseColor2
+            Dim foreClr As Color = Me.ForeColor
 
             If Not Animated Then
                 If (MouseState = MouseState.DOWN) Or (MouseState = MouseState.HOVER) Then
-                    _firstColor = _onhoverColor1
-                    _secondColor = _onhoverColor2
-                    _borderColor = _onhoverBorderColor
-                    _foreColor = _onhoverForeColor
+                    fillColor1 = _onHoverColor1
+                    fillColor2 = _onHoverColor2
+                    borderClr = _onHoverBorderColor
+                    foreClr = _onHoverForeColor
                 End If
 
                 ' In the pressed state the hover colours chosen above are passed to GetColorScale
                 ' with OnPressedDepth and OnPressedColor. The base colours are not used.
                 If (MouseState = MouseState.DOWN) Then
-                    _firstColor = GraphicsHelper.GetColorScale(_pressedDepth, _firstColor, _pressedColor)
-                    _secondColor = GraphicsHelper.GetColorScale(_pressedDepth, _secondColor, _pressedColor)
-                    _borderColor = GraphicsHelper.GetColorScale(_pressedDepth, _borderColor, _pressedColor)
+                    fillColor1 = GraphicsHelper.GetColorScale(_onPressedDepth, fillColor1, _onPressedColor)
+                    fillColor2 = GraphicsHelper.GetColorScale(_onPressedDepth, fillColor2, _onPressedColor)
+                    borderClr = GraphicsHelper.GetColorScale(_onPressedDepth, borderClr, _onPressedColor)
                 End If
             Else
                 ' Hover progress is scaled to a 0..100 integer for GetColorScale. Progress 0.35
                 ' gives 35. The animated path blends from the base colours to the hover colours
                 ' and never applies OnPressedDepth to the fill.
-                _firstColor = GraphicsHelper.GetColorScale(CInt(_animationHoverManager.GetProgress() * 100), Me._firstColor, _onhoverColor1)
-                _secondColor = GraphicsHelper.GetColorScale(CInt(_animationHoverManager.GetProgress() * 100), Me._secondColor, _onhoverColor2)
-                _foreColor = GraphicsHelper.GetColorScale(CInt(_animationHoverManager.GetProgress() * 100), ForeColor, _onhoverForeColor)
-                _borderColor = GraphicsHelper.GetColorScale(CInt(_animationHoverManager.GetProgress() * 100), BorderColor, _onhoverBorderColor)
+                fillColor1 = GraphicsHelper.GetColorScale(CInt(_animationHoverManager.GetProgress() * 100), BaseColor1, _onHoverColor1)
+                fillColor2 = GraphicsHelper.GetColorScale(CInt(_animationHoverManager.GetProgress() * 100), BaseColor2, _onHoverColor2)
+                foreClr = GraphicsHelper.GetColorScale(CInt(_animationHoverManager.GetProgress() * 100), ForeColor, _onHoverForeColor)
+                borderClr = GraphicsHelper.GetColorScale(CInt(_animationHoverManager.GetProgress() * 100), BorderColor, _onHoverBorderColor)
             End If
 
-            Using _path As GraphicsPath = New GraphicsPath
+            Using path As GraphicsPath = New GraphicsPath
                 ' Width - 1 and Height - 1 keep the right and bottom edges of the ellipse inside
                 ' the client area.
-                _path.AddEllipse(0, 0, Width - 1, Height - 1)
+                path.AddEllipse(0, 0, Width - 1, Height - 1)
 
                 ' Draw order is fill, border, focus ring, then image and text, with the ripple
                 ' last so it covers them.
                 If _animated Then
-                    Using _brush As LinearGradientBrush = New LinearGradientBrush(New Rectangle(ClientRectangle.X - 1, ClientRectangle.Y, ClientRectangle.Width + 2, ClientRectangle.Height), _firstColor, _secondColor, _gradientmode)
-                        G.FillPath(_brush, _path)
+                    Using brush As LinearGradientBrush = New LinearGradientBrush(New Rectangle(ClientRectangle.X - 1, ClientRectangle.Y, ClientRectangle.Width + 2, ClientRectangle.Height), fillColor1, fillColor2, _gradientMode)
+                        G.FillPath(brush, path)
                     End Using
 
-                    DrawBorders(G, _borderSize, _borderColor)
-                    DrawBGColor(G)
+                    DrawBorders(G, _borderSize, borderClr)
+                    DrawFocus(G)
                     ' OnHoverImage replaces Image while hovered or pressed, but only when it is
                     ' set.
-                    DrawBGImageOnAnim(G, _foreColor, If((MouseState = MouseState.HOVER) Or (MouseState = MouseState.DOWN), If((OnHoverImage IsNot Nothing), OnHoverImage, Image), Image))
+                    DrawContent(G, foreClr, If((MouseState = MouseState.HOVER) Or (MouseState = MouseState.DOWN), If((OnHoverImage IsNot Nothing), OnHoverImage, Image), Image))
 
                     ' A depth of 0 turns the ripple off.
                     If (OnPressedDepth <> 0) AndAlso (_animationColorManager.IsAnimating()) Then
-                        Using textureImage As Image = DirectCast(PrepareRipple(Nothing), Bitmap), bg As New TextureBrush(textureImage)
+                        Using textureImage As Image = DirectCast(DrawRipple(Nothing), Bitmap), bg As New TextureBrush(textureImage)
                             bg.TranslateTransform(0, 0)
-                            G.FillPath(bg, _path)
+                            G.FillPath(bg, path)
                         End Using
                     End If
                 Else
-                    Using _brush As LinearGradientBrush = New LinearGradientBrush(New Rectangle(ClientRectangle.X - 1, ClientRectangle.Y, ClientRectangle.Width + 2, ClientRectangle.Height), _firstColor, _secondColor, _gradientmode)
-                        G.FillPath(_brush, _path)
+                    Using brush As LinearGradientBrush = New LinearGradientBrush(New Rectangle(ClientRectangle.X - 1, ClientRectangle.Y, ClientRectangle.Width + 2, ClientRectangle.Height), fillColor1, fillColor2, _gradientMode)
+                        G.FillPath(brush, path)
                     End Using
 
-                    DrawBorders(G, _borderSize, _borderColor)
-                    DrawBGColor(G)
-                    DrawBGImageOnAnim(G, _foreColor, If((MouseState = MouseState.HOVER) Or (MouseState = MouseState.DOWN), If((OnHoverImage IsNot Nothing), OnHoverImage, Image), Image))
+                    DrawBorders(G, _borderSize, borderClr)
+                    DrawFocus(G)
+                    DrawContent(G, foreClr, If((MouseState = MouseState.HOVER) Or (MouseState = MouseState.DOWN), If((OnHoverImage IsNot Nothing), OnHoverImage, Image), Image))
                 End If
 
                 If Not Me.Enabled Then
-                    G.FillPath(New SolidBrush(PaintHelper.BorderColor), _path)
+                    G.FillPath(New SolidBrush(PaintHelper.BorderColor), path)
                 End If
             End Using
 
             MyBase.OnPaint(e)
         End Sub
 
-        Private Function PrepareRipple(ByVal g As Graphics) As Object
-            Dim internalSize As Integer = Me.Width
+        Private Function DrawRipple(ByVal g As Graphics) As Object
+            Dim rippleWidth As Integer = Me.Width
 
             ' Called with Nothing, it draws into a new bitmap the size of the control, which
             ' becomes the texture for the ripple fill.
-            Dim rippleImage As Bitmap = If((g Is Nothing), New Bitmap(internalSize, Me.Height), Nothing)
+            Dim rippleImage As Bitmap = If((g Is Nothing), New Bitmap(rippleWidth, Me.Height), Nothing)
             Dim rippleGraphics As Graphics = If((g IsNot Nothing), g, Graphics.FromImage(rippleImage))
             rippleGraphics.SmoothingMode = SmoothingMode.AntiAlias
             For i As Integer = 0 To _animationColorManager.GetAnimationCount() - 1
                 Dim animationValue As Double = _animationColorManager.GetProgress(i)
                 Dim animationSource As Point = _animationColorManager.GetSource(i)
-                Using scaleBrush As Brush = New SolidBrush(Color.FromArgb(CInt(101 - (animationValue * 100)), _pressedColor))
-                    Dim rippleSize As Integer = CInt(animationValue * internalSize * 2)
+                Using scaleBrush As Brush = New SolidBrush(Color.FromArgb(CInt(101 - (animationValue * 100)), _onPressedColor))
+                    Dim rippleSize As Integer = CInt(animationValue * rippleWidth * 2)
                     rippleGraphics.FillEllipse(scaleBrush, New Rectangle(CInt(animationSource.X - (rippleSize / 2)), CInt(animationSource.Y - (rippleSize / 2)), rippleSize, rippleSize))
                 End Using
             Next
@@ -646,14 +642,14 @@ Namespace WinForms
             Return rippleImage
         End Function
 
-        Private Sub DrawBGImageOnAnim(ByVal g As Graphics, ByVal textColor As Color, ByVal drawImage As Image)
-            Dim textEllipseOffset As Integer = _offsetDrawY + TextImageOffsetY
-            PaintHelper.ApplyTextRenderingHint(g, _textRenderHint)
+        Private Sub DrawContent(ByVal g As Graphics, ByVal textColor As Color, ByVal img As Image)
+            Dim textOffset As Integer = _textOffsetBase + TextImageOffsetY
+            PaintHelper.ApplyTextRenderingHint(g, _textRenderingHint)
             g.PixelOffsetMode = PixelOffsetMode.HighQuality
 
             If Text <> String.Empty Then
                 Using foreBrush As SolidBrush = New SolidBrush(textColor)
-                    If drawImage Is Nothing Then
+                    If img Is Nothing Then
                         PaintHelper.DrawCenteredText(g, Text, Font, textColor, ClientRectangle, StringAlignment.Center)
                     Else
                         Dim pos As Integer = CInt(Height / 2)
@@ -667,7 +663,7 @@ Namespace WinForms
                         ' Half of the offset raises the image and half lowers the text. With the
                         ' default offset of 10 and the example above, the image top is 21 and the
                         ' text top is 83.
-                        PaintHelper.DrawImageInBounds(g, drawImage, ImageSize, GetImageDrawX(), imgHeight - CInt(textEllipseOffset / 2))
+                        PaintHelper.DrawImageInBounds(g, img, ImageSize, GetImageDrawX(), imgHeight - CInt(textOffset / 2))
 
                         Using textFormat As StringFormat = New StringFormat() With {
                                     .Alignment = StringAlignment.Center,
@@ -675,14 +671,14 @@ Namespace WinForms
                                 }
                             ' The text band is inset by Padding.Left on both sides, and
                             ' Padding.Right is not used.
-                            g.DrawString(Text, Font, foreBrush, New Rectangle(Padding.Left, imgHeight + ImageSize.Height + CInt(textEllipseOffset / 2), Width - Padding.Left * 2, Height), textFormat)
+                            g.DrawString(Text, Font, foreBrush, New Rectangle(Padding.Left, imgHeight + ImageSize.Height + CInt(textOffset / 2), Width - Padding.Left * 2, Height), textFormat)
                         End Using
                     End If
                 End Using
             Else
                 ' With no text, the image alone is centred on both axes.
-                If drawImage IsNot Nothing Then
-                    PaintHelper.DrawImageInBounds(g, drawImage, ImageSize, GetImageDrawX(), GetImageDrawY())
+                If img IsNot Nothing Then
+                    PaintHelper.DrawImageInBounds(g, img, ImageSize, GetImageDrawX(), GetImageDrawY())
                 End If
             End If
         End Sub
@@ -697,7 +693,7 @@ Namespace WinForms
             Return center - CInt(ImageSize.Height / 2)
         End Function
 
-        Private Sub DrawBGColor(ByVal g As Graphics)
+        Private Sub DrawFocus(ByVal g As Graphics)
             ' The ring is drawn only when the control is enabled and focused and FocusedColor has
             ' been set. Its default is Empty, so there is no ring unless it is set.
             If Me.Enabled And Me.Focused And FocusedColor <> Color.Empty Then

@@ -53,7 +53,7 @@ Public Class GunaGradientTileButton
         If Enabled Then Me.OnClick(EventArgs.Empty)
     End Sub
 
-    Private mode As LinearGradientMode = LinearGradientMode.Horizontal
+    Private _gradientMode As LinearGradientMode = LinearGradientMode.Horizontal
     Private _radius As Integer = 0
     Private _baseColor1 As Color = Color.SlateBlue
     Private _baseColor2 As Color = Color.Fuchsia
@@ -63,7 +63,7 @@ Public Class GunaGradientTileButton
     Private _onHoverBorderColor As Color = Color.Black
     Private _onHoverBaseColor1 As Color = Color.FromArgb(155, 145, 221)
     Private _onHoverBaseColor2 As Color = Color.FromArgb(255, 85, 255)
-    Private useWhitefarantBackground As Boolean = False
+    Private _useTransfarantBackground As Boolean = False
     Private _focusedColor As Color = Drawing.Color.Empty
     Private _textRenderingHint As DrawingTextRenderingHint = DrawingTextRenderingHint.SystemDefault
 
@@ -73,15 +73,15 @@ Public Class GunaGradientTileButton
     Private _onHoverForeColor As Color = Color.White
     Private _onHoverImage As Image
 
-    Private pressedcolor As Color = Color.Black
-    Private _ripplesize As Integer = 30
+    Private _onPressedColor As Color = Color.Black
+    Private _onPressedDepth As Integer = 30
 
-    Private useAnimation As Boolean = False
+    Private _animated As Boolean = False
     Private _animationSpeed As Single = 0.03F
     Private _onHoverAnimationSpeed As Single = 0.07F
 
 
-    Private basecoloranimationmanager As AnimationManager
+    Private _animationManager As AnimationManager
     Private _onHoverAnimationManager As AnimationManager
     Public MouseState As MouseState = MouseState.OUT
     Private gradientPath As GraphicsPath
@@ -94,11 +94,11 @@ Public Class GunaGradientTileButton
     <DefaultValue(0)>
     Public Property GradientMode() As LinearGradientMode
         Set(ByVal value As LinearGradientMode)
-            mode = value
+            _gradientMode = value
             Invalidate()
         End Set
         Get
-            Return mode
+            Return _gradientMode
         End Get
     End Property
 
@@ -204,11 +204,11 @@ Public Class GunaGradientTileButton
     <DefaultValue(False)>
     Public Property UseTransfarantBackground() As Boolean
         Set(ByVal value As Boolean)
-            useWhitefarantBackground = value
+            _useTransfarantBackground = value
             Invalidate()
         End Set
         Get
-            Return useWhitefarantBackground
+            Return _useTransfarantBackground
         End Get
     End Property
 
@@ -287,32 +287,32 @@ Public Class GunaGradientTileButton
 
     Public Property OnPressedColor() As Color
         Set(ByVal value As Color)
-            pressedcolor = value
+            _onPressedColor = value
             Invalidate()
         End Set
         Get
-            Return pressedcolor
+            Return _onPressedColor
         End Get
     End Property
 
     <DefaultValue(30)>
     Public Property OnPressedDepth() As Integer
         Set(ByVal value As Integer)
-            _ripplesize = value
+            _onPressedDepth = value
             Invalidate()
         End Set
         Get
-            Return _ripplesize
+            Return _onPressedDepth
         End Get
     End Property
 
     <DefaultValue(False)>
     Public Property Animated() As Boolean
         Set(ByVal value As Boolean)
-            useAnimation = value
+            _animated = value
         End Set
         Get
-            Return useAnimation
+            Return _animated
         End Get
     End Property
 
@@ -325,7 +325,7 @@ Public Class GunaGradientTileButton
             Else
                 _animationSpeed = value
             End If
-            If basecoloranimationmanager IsNot Nothing Then basecoloranimationmanager.Increment = _animationSpeed
+            If _animationManager IsNot Nothing Then _animationManager.Increment = _animationSpeed
         End Set
         Get
             Return _animationSpeed
@@ -351,7 +351,7 @@ Public Class GunaGradientTileButton
     <EditorBrowsable(EditorBrowsableState.Never)>
     Public ReadOnly Property AnimationManager() As AnimationManager
         Get
-            Return basecoloranimationmanager
+            Return _animationManager
         End Get
     End Property
     <Browsable(False)>
@@ -367,14 +367,14 @@ Public Class GunaGradientTileButton
     ''' handlers twice. Each tick only repaints.
     ''' </summary>
     Private Sub InitializeAnimation()
-        If basecoloranimationmanager Is Nothing Then
-            basecoloranimationmanager = New AnimationManager(False) With {
+        If _animationManager Is Nothing Then
+            _animationManager = New AnimationManager(False) With {
                    .Increment = AnimationSpeed,
                    .AnimationType = AnimationType.EaseOut
                   }
             ' The press manager carries the click location as its source, and DrawRipple centers
             ' each circle there.
-            AddHandler basecoloranimationmanager.OnAnimationProgress, AddressOf OnPressAnimationTick
+            AddHandler _animationManager.OnAnimationProgress, AddressOf OnPressAnimationTick
         End If
         If _onHoverAnimationManager Is Nothing Then
             _onHoverAnimationManager = New AnimationManager(True) With {
@@ -407,8 +407,8 @@ Public Class GunaGradientTileButton
         ElseIf Not DesignMode Then
             If e.Button = MouseButtons.Left Then
                 MouseState = MouseState.DOWN
-                If Not basecoloranimationmanager.IsAnimating Then
-                    basecoloranimationmanager.StartNewAnimation(AnimationDirection.In, e.Location, Nothing)
+                If Not _animationManager.IsAnimating Then
+                    _animationManager.StartNewAnimation(AnimationDirection.In, e.Location, Nothing)
                 End If
             End If
         End If
@@ -450,7 +450,7 @@ Public Class GunaGradientTileButton
 
     Protected Overrides Sub OnPaintBackground(e As PaintEventArgs)
         MyBase.OnPaintBackground(e)
-        If useWhitefarantBackground Then
+        If _useTransfarantBackground Then
             Dim G As Graphics = e.Graphics
             G.SmoothingMode = SmoothingMode.AntiAlias
             G.PixelOffsetMode = PixelOffsetMode.HighQuality
@@ -485,7 +485,7 @@ Public Class GunaGradientTileButton
     ''' Focus is taken before Click is raised so the focus outline appears on the repaint.
     ''' </summary>
     Protected Overrides Sub OnClick(e As EventArgs)
-        Dim hasFocus As Boolean = Focus()
+        Focus()
         ' As a form's button does: a DialogResult closes the modal dialog.
         If DialogResult <> Windows.Forms.DialogResult.None AndAlso FindForm() IsNot Nothing Then FindForm().DialogResult = DialogResult
         MyBase.OnClick(e)
@@ -531,22 +531,15 @@ Public Class GunaGradientTileButton
         If Radius = 0 Then
 
             bound = ClientRectangle
-            Dim x = bound.X - 1
-            bound = ClientRectangle
-            Dim y = bound.Y
-            bound = ClientRectangle
-            Dim w = bound.Width + 2
-            bound = ClientRectangle
-            Dim h = bound.Height
             ' The brush rectangle extends 1 px past each side, e.g. a 160 px client gives a 162 px
             ' brush starting at -1. This puts the gradient's ends just outside the filled area.
-            bodyBrush = New LinearGradientBrush(New Rectangle(x, y, w, h), BaseColor1, BaseColor2, mode)
+            bodyBrush = New LinearGradientBrush(New Rectangle(bound.X - 1, bound.Y, bound.Width + 2, bound.Height), BaseColor1, BaseColor2, _gradientMode)
 
             Try
                 G.FillRectangle(bodyBrush, ClientRectangle)
             Finally
                 If bodyBrush IsNot Nothing Then
-                    CType(bodyBrush, IDisposable).Dispose()
+                    bodyBrush.Dispose()
                 End If
             End Try
 
@@ -564,40 +557,34 @@ Public Class GunaGradientTileButton
 
         G.SmoothingMode = SmoothingMode.AntiAlias
         bound = ClientRectangle
-        Dim FTE_locX As Integer = bound.X - 1
-        bound = ClientRectangle
-        Dim FTE_locY As Integer = bound.Y
-        bound = ClientRectangle
-        Dim FTE_Width As Integer = bound.Width + 2
-        bound = ClientRectangle
-        Dim bodyBrushNew As LinearGradientBrush = New LinearGradientBrush(New Rectangle(FTE_locX, FTE_locY, FTE_Width, bound.Height), BaseColor1, BaseColor2, mode)
+        Dim roundedBodyBrush As LinearGradientBrush = New LinearGradientBrush(New Rectangle(bound.X - 1, bound.Y, bound.Width + 2, bound.Height), BaseColor1, BaseColor2, _gradientMode)
         Try
-            G.FillPath(bodyBrushNew, gradientPath)
+            G.FillPath(roundedBodyBrush, gradientPath)
             If BorderSize > 0 Then
                 PaintHelper.DrawRoundedBorder(G, BorderColor, New Rectangle(0, 0, Width, Height), _radius, Math.Max(1, BorderSize))
             Else
                 ' With no border set, a 1 px outline is drawn with the body brush itself, so the
                 ' rounded edge matches the fill. Math.Max keeps the width at least 1.
-                PaintHelper.DrawGradientRoundedBorder(G, bodyBrushNew, New Rectangle(0, 0, Width, Height), _radius, Math.Max(1, BorderSize))
+                PaintHelper.DrawGradientRoundedBorder(G, roundedBodyBrush, New Rectangle(0, 0, Width, Height), _radius, Math.Max(1, BorderSize))
             End If
         Finally
-            If bodyBrushNew IsNot Nothing Then
-                CType(bodyBrushNew, IDisposable).Dispose()
+            If roundedBodyBrush IsNot Nothing Then
+                roundedBodyBrush.Dispose()
             End If
         End Try
     End Sub
-    Private Function GetControlBitmap(ByVal ctrlColor As Color,
+    Private Function CreateBorderBitmap(ByVal ringColor As Color,
                                       ByVal bound As Rectangle,
                                       ByVal edgeRadius As Integer,
                                       ByVal borderSize As Integer) As Bitmap
 
-        Dim control As Bitmap = New Bitmap(Width, Height)
-        Dim G As Graphics = Graphics.FromImage(control)
+        Dim bmp As Bitmap = New Bitmap(Width, Height)
+        Dim G As Graphics = Graphics.FromImage(bmp)
         G.SmoothingMode = SmoothingMode.AntiAlias
-        PaintHelper.DrawRoundedBorder(G, ctrlColor, bound, edgeRadius, borderSize)
+        PaintHelper.DrawRoundedBorder(G, ringColor, bound, edgeRadius, borderSize)
 
         G.Dispose()
-        Return control
+        Return bmp
     End Function
     ''' <summary>
     ''' This works in two modes. When G is given, ripples are drawn straight onto it and Nothing is
@@ -605,14 +592,14 @@ Public Class GunaGradientTileButton
     ''' use as a texture.
     ''' </summary>
     Private Function DrawRipple(ByVal G As Graphics)
-        Dim rippleSize As Integer = Width
-        Dim nonAnimated = G Is Nothing
+        Dim rippleWidth As Integer = Width
+        Dim toBitmap = G Is Nothing
 
-        Dim ctrl As Bitmap = If(nonAnimated, New Bitmap(rippleSize, Height), Nothing)
+        Dim rippleImage As Bitmap = If(toBitmap, New Bitmap(rippleWidth, Height), Nothing)
 
-        Dim bitmapGraph As Graphics = If(G IsNot Nothing, G, Graphics.FromImage(ctrl))
+        Dim rippleGraphics As Graphics = If(G IsNot Nothing, G, Graphics.FromImage(rippleImage))
 
-        bitmapGraph.SmoothingMode = SmoothingMode.AntiAlias
+        rippleGraphics.SmoothingMode = SmoothingMode.AntiAlias
 
         For I As Integer = 0 To AnimationManager.GetAnimationCount() - 1
 
@@ -625,15 +612,15 @@ Public Class GunaGradientTileButton
             Using rippleBrush As Brush = New SolidBrush(Color.FromArgb(CInt(101 - (animationValue * 100)), OnPressedColor))
                 ' The diameter grows to twice the width. With Width 160 at progress 0.5, the
                 ' circle is 160 px across and centered on the click point.
-                Dim rippleAnimationSize = CInt(animationValue * rippleSize * 2)
+                Dim rippleSize = CInt(animationValue * rippleWidth * 2)
 
-                bitmapGraph.FillEllipse(rippleBrush, New Rectangle(CInt(animationSource.X - rippleAnimationSize / 2), CInt(animationSource.Y - rippleAnimationSize / 2), rippleAnimationSize, rippleAnimationSize))
+                rippleGraphics.FillEllipse(rippleBrush, New Rectangle(CInt(animationSource.X - rippleSize / 2), CInt(animationSource.Y - rippleSize / 2), rippleSize, rippleSize))
 
             End Using
         Next
 
-        If nonAnimated Then bitmapGraph.Dispose()
-        Return ctrl
+        If toBitmap Then rippleGraphics.Dispose()
+        Return rippleImage
     End Function
 
     ''' <summary>
@@ -649,7 +636,7 @@ Public Class GunaGradientTileButton
             End If
         Else
             If Focused And Enabled And Not FocusedColor = Color.Empty Then
-                Using textureImage As Image = GetControlBitmap(FocusedColor, New Rectangle(0, 0, Width, Height), _radius, 3), p As New TextureBrush(textureImage)
+                Using textureImage As Image = CreateBorderBitmap(FocusedColor, New Rectangle(0, 0, Width, Height), _radius, 3), p As New TextureBrush(textureImage)
                     p.TranslateTransform(0, 0)
                     G.FillPath(p, gradientPath)
                 End Using
@@ -736,15 +723,15 @@ Public Class GunaGradientTileButton
     ''' block. For Height 160, a 52 px image and text 20 px high: 80 - 36 = 44, the image top is 44
     ''' - 1 = 43, and the text top is 44 + 52 + 1 = 97.
     ''' </summary>
-    Private Sub DrawText(ByVal G As Graphics, ByVal textcolor As Color, ByVal imagee As Image)
+    Private Sub DrawText(ByVal G As Graphics, ByVal textColor As Color, ByVal img As Image)
         Dim textOffset As Integer = _textOffsetBase + TextImageOffsetY
         PaintHelper.ApplyTextRenderingHint(G, TextRenderingHint)
         G.PixelOffsetMode = PixelOffsetMode.HighQuality
         If Text <> String.Empty Then
 
-            Using b As SolidBrush = New SolidBrush(textcolor)
-                If imagee Is Nothing Then
-                    PaintHelper.DrawCenteredText(G, Text, Font, textcolor, ClientRectangle, StringAlignment.Center)
+            Using b As SolidBrush = New SolidBrush(textColor)
+                If img Is Nothing Then
+                    PaintHelper.DrawCenteredText(G, Text, Font, textColor, ClientRectangle, StringAlignment.Center)
                     Return
                 Else
                     Dim imgOffset As Integer = CInt((Height / 2))
@@ -755,32 +742,29 @@ Public Class GunaGradientTileButton
                     imageLocationY += Padding.Top
                     imageLocationY -= Padding.Bottom
 
-                    PaintHelper.DrawImageInBounds(G, imagee, ImageSize, getImageLocationX(), imageLocationY - CInt(textOffset / 2))
+                    PaintHelper.DrawImageInBounds(G, img, ImageSize, GetImageLocationX(), imageLocationY - CInt(textOffset / 2))
 
-                    Dim SF As StringFormat = New StringFormat()
-                    SF.Alignment = StringAlignment.Center
-                    SF.LineAlignment = StringAlignment.Near
-                    Using sf2 As StringFormat = SF
-                        G.DrawString(Text, Font, b, New Rectangle(Padding.Left, (imageLocationY + ImageSize.Height) + CInt(textOffset / 2), Width - Padding.Horizontal * 2, Height), sf2)
+                    Using format As New StringFormat() With {.Alignment = StringAlignment.Center, .LineAlignment = StringAlignment.Near}
+                        G.DrawString(Text, Font, b, New Rectangle(Padding.Left, (imageLocationY + ImageSize.Height) + CInt(textOffset / 2), Width - Padding.Horizontal * 2, Height), format)
                     End Using
                 End If
             End Using
         Else
             ' With empty text, the image is centered on both axes.
-            If imagee IsNot Nothing Then
-                PaintHelper.DrawImageInBounds(G, imagee, ImageSize, getImageLocationX(), getImageLocationY())
+            If img IsNot Nothing Then
+                PaintHelper.DrawImageInBounds(G, img, ImageSize, GetImageLocationX(), GetImageLocationY())
             End If
         End If
     End Sub
 
-    Private Function getImageLocationY() As Integer
+    Private Function GetImageLocationY() As Integer
         Dim imgOffset As Integer = CInt((Height / 2))
         Return imgOffset - CInt(ImageSize.Height / 2)
     End Function
     ''' <summary>
     ''' CInt rounds halves to even, so a Width of 161 gives a center of 80.
     ''' </summary>
-    Private Function getImageLocationX() As Integer
+    Private Function GetImageLocationX() As Integer
         Dim imgOffset As Integer = CInt((Width / 2))
         Return imgOffset - CInt(ImageSize.Width / 2)
     End Function
