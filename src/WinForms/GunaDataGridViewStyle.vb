@@ -63,14 +63,14 @@ Public Class GunaDataGridViewRowsStyle
     ''' Cached rather than read back from the grid, so until first set this reports SingleHorizontal
     ''' whatever the grid's CellBorderStyle is.
     ''' </summary>
-    Private B As DataGridViewCellBorderStyle = DataGridViewCellBorderStyle.SingleHorizontal
+    Private _borderStyle As DataGridViewCellBorderStyle = DataGridViewCellBorderStyle.SingleHorizontal
     Public Property BorderStyle As DataGridViewCellBorderStyle
         Get
-            Return B
+            Return _borderStyle
         End Get
         Set(value As DataGridViewCellBorderStyle)
             Self.CellBorderStyle = value
-            B = value
+            _borderStyle = value
         End Set
     End Property
 

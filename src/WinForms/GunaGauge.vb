@@ -217,11 +217,10 @@ Namespace WinForms
             ' - 30 = 62.
             lblpass.Top = Me.Height - lblpass.Height - 30
 
-            Dim mxlocation As Integer = Me.Height - lblmax.Height - 10
-            Dim mnlocation As Integer = mxlocation
+            Dim labelTop As Integer = Me.Height - lblmax.Height - 10
 
-            lblmax.Top = mxlocation
-            lblmin.Top = mnlocation
+            lblmax.Top = labelTop
+            lblmin.Top = labelTop
 
             Dim sideMargin As Integer = 20
             lblmin.Left = sideMargin

@@ -10,7 +10,7 @@ Public Class GunaGoogleSwitch
 
     Event CheckedChanged As EventHandler
 
-    Private p As Point() = {
+    Private checkMarkPoints As Point() = {
         (New Point(3, 8)),
         (New Point(7, 12)),
         (New Point(14, 5))
@@ -32,10 +32,10 @@ Public Class GunaGoogleSwitch
     Private _fillColor As Color = Color.WhiteSmoke
 
     ''' <summary>
-    ''' The track is drawn at (2, 3) with size W-1 by S-1, here 31 by 11.
+    ''' The track is drawn at (2, 3) with size _trackWidth - 1 by _trackHeight - 1, here 31 by 11.
     ''' </summary>
-    Private S As Integer = 12
-    Private W As Integer = 32
+    Private _trackHeight As Integer = 12
+    Private _trackWidth As Integer = 32
 
     Public Sub New()
         SetStyle(ControlStyles.UserPaint Or ControlStyles.SupportsTransparentBackColor, True)
@@ -122,7 +122,7 @@ Public Class GunaGoogleSwitch
         'init
         g.SmoothingMode = SmoothingMode.AntiAlias
         'track
-        Using p As GraphicsPath = GraphicsHelper.RoundRect(New Rectangle(2, 3, W - 1, S - 1), 10)
+        Using p As GraphicsPath = GraphicsHelper.RoundRect(New Rectangle(2, 3, _trackWidth - 1, _trackHeight - 1), 10)
             Using b As New SolidBrush(If(Checked = True, checked_on_color, checked_off_color))
                 g.FillPath(b, p)
                 Using outline As New Pen(Color.FromArgb(150, If(Checked = True, checked_on_color, checked_off_color)), 1.0F)
@@ -135,13 +135,13 @@ Public Class GunaGoogleSwitch
             End Using
             'thumb
             If _checked Then
-                ' With W at 32 the on thumb starts at x 18 and ends at 35, inside the default
+                ' With _trackWidth at 32 the on thumb starts at x 18 and ends at 35, inside the default
                 ' 38-pixel width. The two translucent ellipses form its shadow and must come
                 ' before the solid fill.
-                g.FillEllipse(New SolidBrush(Color.FromArgb(50, Color.DarkGray)), New Rectangle(W - 14, 0, 17, 18))
-                g.FillEllipse(New SolidBrush(Color.FromArgb(20, Color.DarkGray)), New Rectangle(W - 15, 0, 19, 19))
-                g.FillEllipse(New SolidBrush(FillColor), New Rectangle(W - 14, 0, 17, 17))
-                If Not Me.Enabled Then g.FillEllipse(New SolidBrush(PaintHelper.BorderColor), New Rectangle(W - 14, 0, 17, 17))
+                g.FillEllipse(New SolidBrush(Color.FromArgb(50, Color.DarkGray)), New Rectangle(_trackWidth - 14, 0, 17, 18))
+                g.FillEllipse(New SolidBrush(Color.FromArgb(20, Color.DarkGray)), New Rectangle(_trackWidth - 15, 0, 19, 19))
+                g.FillEllipse(New SolidBrush(FillColor), New Rectangle(_trackWidth - 14, 0, 17, 17))
+                If Not Me.Enabled Then g.FillEllipse(New SolidBrush(PaintHelper.BorderColor), New Rectangle(_trackWidth - 14, 0, 17, 17))
             Else
                 ' The off thumb repeats the same three layers at the left edge, x 0 to 1.
                 g.FillEllipse(New SolidBrush(Color.FromArgb(50, Color.DarkGray)), New Rectangle(1, 0, 17, 18))

@@ -13,7 +13,7 @@ Public Class GunaImageCheckBox
         DoubleBuffered = True
         Size = New Size(24, 24)
         ' A 20x20 image in a 24x24 control gives x = 12 - 10 = 2, a 2-pixel margin on each side.
-        InternalImageSize = New Size(20, 20)
+        _imageSize = New Size(20, 20)
     End Sub
 
     Public Event CheckedChanged As EventHandler
@@ -29,50 +29,50 @@ Public Class GunaImageCheckBox
     Public Shadows Property ForeColor As Color
 
 
-    Private InternalImageSize As Size
+    Private _imageSize As Size
     Public Property ImageSize As Size
         Get
-            Return InternalImageSize
+            Return _imageSize
         End Get
         Set(value As Size)
-            InternalImageSize = value
+            _imageSize = value
             Invalidate()
         End Set
     End Property
 
 
-    Private InternalImageCheckedOff As Image
+    Private _imageCheckedOff As Image
     Public Property ImageCheckedOff As Image
         Get
-            Return InternalImageCheckedOff
+            Return _imageCheckedOff
         End Get
         Set(value As Image)
-            InternalImageCheckedOff = value
+            _imageCheckedOff = value
             Invalidate()
         End Set
     End Property
 
 
-    Private InternalImageCheckedOn As Image
+    Private _imageCheckedOn As Image
     Public Property ImageCheckedOn As Image
         Get
-            Return InternalImageCheckedOn
+            Return _imageCheckedOn
         End Get
         Set(value As Image)
-            InternalImageCheckedOn = value
+            _imageCheckedOn = value
             Invalidate()
         End Set
     End Property
 
 
-    Private InternalChecked As Boolean
+    Private _checked As Boolean
     <DefaultValue(False)> _
     Public Property Checked As Boolean
         Get
-            Return InternalChecked
+            Return _checked
         End Get
         Set(value As Boolean)
-            InternalChecked = value
+            _checked = value
             Invalidate()
             ' Raised on every assignment, even when the value is unchanged. A handler that sets
             ' Checked re-enters this setter.

@@ -14,7 +14,7 @@ Namespace WinForms
             DoubleBuffered = True
             Size = New Size(24, 24)
             ' A 20 by 20 image in the 24 by 24 default size leaves a 2 pixel margin on each side.
-            miSizeImage = New Size(20, 20)
+            _imageSize = New Size(20, 20)
         End Sub
 
 
@@ -28,50 +28,50 @@ Namespace WinForms
         <Browsable(False), EditorBrowsable(EditorBrowsableState.Never)>
         Public Shadows Property ForeColor As Color
 
-        Private miSizeImage As Size
+        Private _imageSize As Size
         Public Property ImageSize As Size
             Get
-                Return miSizeImage
+                Return _imageSize
             End Get
             Set(value As Size)
-                miSizeImage = value
+                _imageSize = value
                 Invalidate()
             End Set
         End Property
 
-        Private mibOff As Image
+        Private _imageCheckedOff As Image
         Public Property ImageCheckedOff As Image
             Get
-                Return mibOff
+                Return _imageCheckedOff
             End Get
             Set(value As Image)
-                mibOff = value
+                _imageCheckedOff = value
                 Invalidate()
             End Set
         End Property
 
-        Private mibOn As Image
+        Private _imageCheckedOn As Image
         Public Property ImageCheckedOn As Image
             Get
-                Return mibOn
+                Return _imageCheckedOn
             End Get
             Set(value As Image)
-                mibOn = value
+                _imageCheckedOn = value
                 Invalidate()
             End Set
         End Property
 
 
-        Private mbChecked As Boolean
+        Private _checked As Boolean
         <DefaultValue(False)>
         Public Property Checked As Boolean
             Get
-                Return mbChecked
+                Return _checked
             End Get
             Set(value As Boolean)
                 ' CheckedChanged is raised on every set, even when the value is unchanged, and
                 ' only after siblings are unchecked.
-                mbChecked = value
+                _checked = value
                 If value Then UncheckSiblings()
                 Invalidate()
                 RaiseEvent CheckedChanged(Me, EventArgs.Empty)

@@ -10,24 +10,24 @@ Public Class GunaMediumCheckBox
     ''' <summary>
     ''' Vertices of the check mark polyline, in the 18x18 bitmap that DrawCheckMark draws into.
     ''' </summary>
-    Private checkpoints As Point() = New Point() {New Point(3, 8), New Point(7, 12), New Point(14, 5)}
-    Private checkboxsize As Integer = 3
+    Private checkMarkPoints As Point() = New Point() {New Point(3, 8), New Point(7, 12), New Point(14, 5)}
+    Private boxOffset As Integer = 3
     Private _checked As Boolean
     Private _radius As Integer = 2
     Private _font As Font
     Private _text As String
-    Private _forecolor As Color
-    Private _checkedoncolor As Color = Singletons.PaintHelper.AccentColors.PrimaryAccent
-    Private _basecolor As Color
-    Private _uncheckedoncolor As Color = Color.FromArgb(197, 197, 197)
-    Private _fillcolor As Color = Color.White
+    Private _foreColor As Color
+    Private _checkedOnColor As Color = Singletons.PaintHelper.AccentColors.PrimaryAccent
+    Private _baseColor As Color
+    Private _checkedOffColor As Color = Color.FromArgb(197, 197, 197)
+    Private _fillColor As Color = Color.White
 
     Public Sub New()
         Me.SetStyle(ControlStyles.UserPaint Or _
                     ControlStyles.SupportsTransparentBackColor, True)
         MyBase.DoubleBuffered = True
-        Me._basecolor = Color.White
-        ' Fixes the control at 20x20, which gives checkboxsize = CInt(20 / 2 - 9) = 1, so the box
+        Me._baseColor = Color.White
+        ' Fixes the control at 20x20, which gives boxOffset = CInt(20 / 2 - 9) = 1, so the box
         ' occupies (1,1) to (18,18).
         Me.AdjustSize()
     End Sub
@@ -64,10 +64,10 @@ Public Class GunaMediumCheckBox
     System.ComponentModel.EditorBrowsable(System.ComponentModel.EditorBrowsableState.Never)> _
     Public Shadows Property ForeColor As Color
         Get
-            Return Me._forecolor
+            Return Me._foreColor
         End Get
         Set(value As Color)
-            Me._forecolor = value
+            Me._foreColor = value
         End Set
     End Property
 
@@ -99,40 +99,40 @@ Public Class GunaMediumCheckBox
 
     Public Property BaseColor As Color
         Get
-            Return Me._basecolor
+            Return Me._baseColor
         End Get
         Set(value As Color)
-            Me._basecolor = value
+            Me._baseColor = value
             Me.Invalidate()
         End Set
     End Property
 
     Public Property CheckedOnColor As Color
         Get
-            Return Me._checkedoncolor
+            Return Me._checkedOnColor
         End Get
         Set(value As Color)
-            Me._checkedoncolor = value
+            Me._checkedOnColor = value
             Me.Invalidate()
         End Set
     End Property
 
     Public Property CheckedOffColor As Color
         Get
-            Return Me._uncheckedoncolor
+            Return Me._checkedOffColor
         End Get
         Set(value As Color)
-            Me._uncheckedoncolor = value
+            Me._checkedOffColor = value
             Me.Invalidate()
         End Set
     End Property
 
     Public Property FillColor As Color
         Get
-            Return Me._fillcolor
+            Return Me._fillColor
         End Get
         Set(value As Color)
-            Me._fillcolor = value
+            Me._fillColor = value
             Me.Invalidate()
         End Set
     End Property
@@ -145,17 +145,17 @@ Public Class GunaMediumCheckBox
         If Me.Radius = 0 Then
 
             Using sb As New SolidBrush(If(Me.Checked, clrActiveOn, clrActiveOff))
-                g.FillRectangle(sb, 1, 1, 18 - Me.checkboxsize, 18 - Me.checkboxsize)
+                g.FillRectangle(sb, 1, 1, 18 - Me.boxOffset, 18 - Me.boxOffset)
             End Using
 
             Using pn As New Pen(If(Me.Checked, clrActiveOn, clrActiveOff))
-                g.DrawRectangle(pn, 1, 1, 18 - Me.checkboxsize, 18 - Me.checkboxsize)
+                g.DrawRectangle(pn, 1, 1, 18 - Me.boxOffset, 18 - Me.boxOffset)
             End Using
 
         Else
 
             ' RoundRect receives twice the Radius.
-            rect = Guna.UI.Lib.GraphicsHelper.RoundRect(New Rectangle(1, 1, 18 - Me.checkboxsize, 18 - Me.checkboxsize), Me.Radius * 2)
+            rect = Guna.UI.Lib.GraphicsHelper.RoundRect(New Rectangle(1, 1, 18 - Me.boxOffset, 18 - Me.boxOffset), Me.Radius * 2)
 
             Using sb As New SolidBrush(If(Me.Checked, clrActiveOn, clrActiveOff))
                 g.FillPath(sb, rect)
@@ -168,20 +168,20 @@ Public Class GunaMediumCheckBox
         End If
 
         If Me.Checked Then
-            ' The 18x18 check bitmap is scaled into a 17x17 square at (checkboxsize,
-            ' checkboxsize).
+            ' The 18x18 check bitmap is scaled into a 17x17 square at (boxOffset,
+            ' boxOffset).
             Using checkMark As Bitmap = DrawCheckMark(Me.FillColor)
-                g.DrawImage(checkMark, New Rectangle(Me.checkboxsize, Me.checkboxsize, 17, 17))
+                g.DrawImage(checkMark, New Rectangle(Me.boxOffset, Me.boxOffset, 17, 17))
             End Using
         Else
             Using sb As New SolidBrush(Me.BaseColor)
-                ' With checkboxsize = 1 this covers (3,3) to (16,16), leaving a 2-pixel ring of
+                ' With boxOffset = 1 this covers (3,3) to (16,16), leaving a 2-pixel ring of
                 ' the off colour showing.
-                g.FillRectangle(sb, Me.checkboxsize + 2, Me.checkboxsize + 2, 13, 13)
+                g.FillRectangle(sb, Me.boxOffset + 2, Me.boxOffset + 2, 13, 13)
             End Using
 
             Using pn As New Pen(Me.BaseColor)
-                g.DrawRectangle(pn, Me.checkboxsize + 2, Me.checkboxsize + 2, 13, 13)
+                g.DrawRectangle(pn, Me.boxOffset + 2, Me.boxOffset + 2, 13, 13)
             End Using
         End If
 
@@ -202,7 +202,7 @@ Public Class GunaMediumCheckBox
         Dim gfx As Graphics = Graphics.FromImage(bmp)
 
         Using checkPen As New Pen(c, 2)
-            gfx.DrawLines(checkPen, Me.checkpoints)
+            gfx.DrawLines(checkPen, Me.checkMarkPoints)
         End Using
         gfx.Dispose()
 
@@ -222,7 +222,7 @@ Public Class GunaMediumCheckBox
     Private Sub AdjustSize()
         ' Every resize snaps back to 20x20. Setting the same size again raises no further resize.
         MyBase.Size = New Size(20, 20)
-        Me.checkboxsize = CInt(Me.Width / 2 - 9)
+        Me.boxOffset = CInt(Me.Width / 2 - 9)
     End Sub
 
     Protected Overrides Sub OnResize(e As EventArgs)

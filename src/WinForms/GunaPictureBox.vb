@@ -8,7 +8,7 @@ Namespace WinForms
     Public Class GunaPictureBox
         Inherits PictureBox
 
-        Private rad As Integer = 0
+        Private _radius As Integer = 0
         Private _useTransfarantBackground As Boolean = False
         Private _baseColor As Color = Color.White
 
@@ -20,10 +20,10 @@ Namespace WinForms
         <DefaultValue(0)>
         Public Property Radius As Integer
             Get
-                Return rad
+                Return _radius
             End Get
             Set(ByVal value As Integer)
-                rad = value
+                _radius = value
                 ' Corners outside the rounded path are left unpainted, so a transparent back color
                 ' lets the parent show there.
                 If value > 0 And BackColor <> Color.Transparent Then
@@ -149,7 +149,7 @@ Namespace WinForms
         End Function
 
         Protected Overrides Sub OnPaint(ByVal e As PaintEventArgs)
-            If rad > 0 Then
+            If _radius > 0 Then
                 e.Graphics.SmoothingMode = SmoothingMode.AntiAlias
                 ' The brush tiles from the client origin, so the off-screen bitmap lines up
                 ' one-to-one with the path.

@@ -20,7 +20,7 @@ Namespace WinForms
                 Return _BorderSize
             End Get
             Set(value As Integer)
-                _BorderSize = CInt(GraphicsValueHelper.BorderValue(3, value))
+                _BorderSize = GraphicsValueHelper.BorderValue(3, value)
                 Invalidate()
             End Set
         End Property
@@ -420,18 +420,18 @@ Namespace WinForms
         Private Sub OnNormalPaint(ByVal G As Graphics)
             ' Everything is drawn into an offscreen bitmap first. That bitmap is then painted
             ' through BaseRoundPath so the fill is clipped to the rounded outline.
-            Dim Maintex As New Bitmap(Width, Height)
-            Dim Texture As Graphics = Graphics.FromImage(Maintex)
-            Texture.SmoothingMode = SmoothingMode.HighQuality
+            Dim barImage As New Bitmap(Width, Height)
+            Dim barGraphics As Graphics = Graphics.FromImage(barImage)
+            barGraphics.SmoothingMode = SmoothingMode.HighQuality
             G.SmoothingMode = SmoothingMode.HighQuality
             'Draw base (background)
             Dim BaseRoundPath As GraphicsPath = GraphicsHelper.RoundRect(New Rectangle(0, 0, Width - 1, Height - 1), Radius * 2)
             Using idleBrush As New SolidBrush(IdleColor)
-                Texture.FillPath(idleBrush, BaseRoundPath)
+                barGraphics.FillPath(idleBrush, BaseRoundPath)
             End Using
             ' The outline is painted in IdleColor first so the rounded edge of the base is filled
             ' out before the progress is laid over it.
-            PaintHelper.DrawRoundedBorder(Texture, IdleColor, New Rectangle(0, 0, Width, Height), Radius, 1)
+            PaintHelper.DrawRoundedBorder(barGraphics, IdleColor, New Rectangle(0, 0, Width, Height), Radius, 1)
             'Draw progress
             If Me.Value > 0 Or Style = ProgressBarStyle.Marquee Then
                 Dim targetSize As Integer
@@ -453,10 +453,10 @@ Namespace WinForms
                         Brush = New LinearGradientBrush(New Rectangle(target.Left - 1, target.Top, target.Width + 2, target.Height), _ProgressMinColor, _ProgressMaxColor, LinearGradientMode.Horizontal)
 
                         Using Brush
-                            Texture.FillPath(Brush, GraphicsHelper.RoundRect(target, Radius * 2))
+                            barGraphics.FillPath(Brush, GraphicsHelper.RoundRect(target, Radius * 2))
                         End Using
                     Else
-                        Texture.FillPath(New SolidBrush(GraphicsHelper.GetColorScale(CInt(ProgressTotalPercent), _ProgressMinColor, _ProgressMaxColor)), GraphicsHelper.RoundRect(target, Radius * 2))
+                        barGraphics.FillPath(New SolidBrush(GraphicsHelper.GetColorScale(CInt(ProgressTotalPercent), _ProgressMinColor, _ProgressMaxColor)), GraphicsHelper.RoundRect(target, Radius * 2))
                     End If
                     'Default Style
                 Else
@@ -471,17 +471,17 @@ Namespace WinForms
                         Brush = New LinearGradientBrush(New Rectangle(target.X, target.Top - 1, target.Width, target.Height + 2), _ProgressMaxColor, _ProgressMinColor, LinearGradientMode.Vertical)
 
                         Using Brush
-                            Texture.FillPath(Brush, GraphicsHelper.RoundRect(target, Radius * 2))
+                            barGraphics.FillPath(Brush, GraphicsHelper.RoundRect(target, Radius * 2))
                         End Using
                     Else
-                        Texture.FillPath(New SolidBrush(GraphicsHelper.GetColorScale(CInt(ProgressTotalPercent), _ProgressMinColor, _ProgressMaxColor)), GraphicsHelper.RoundRect(target, Radius * 2))
+                        barGraphics.FillPath(New SolidBrush(GraphicsHelper.GetColorScale(CInt(ProgressTotalPercent), _ProgressMinColor, _ProgressMaxColor)), GraphicsHelper.RoundRect(target, Radius * 2))
                     End If
                     'Vertical Style
                 End If
             End If
 
             'Render
-            Using TBrush As New TextureBrush(Maintex)
+            Using TBrush As New TextureBrush(barImage)
                 TBrush.TranslateTransform(0, 0)
                 G.FillPath(TBrush, BaseRoundPath)
             End Using
@@ -491,8 +491,8 @@ Namespace WinForms
                 PaintHelper.FillAndOutlinePath(G, BaseRoundPath)
             End If
             BaseRoundPath.Dispose()
-            Texture.Dispose()
-            Maintex.Dispose()
+            barGraphics.Dispose()
+            barImage.Dispose()
         End Sub
 
         ''' <summary>

@@ -131,14 +131,14 @@ Partial Public Class GunaRadioButton
 
     Private Sub AdjustAuto()
         If AutoSize = True Then
-            Dim textSz As SizeF
+            Dim textSize As SizeF
             Using measure As Graphics = CreateGraphics()
-                textSz = measure.MeasureString(Text, Font)
+                textSize = measure.MeasureString(Text, Font)
             End Using
             ' Width is the text width plus 26 for the circle and its gap, height the text height
             ' plus 2, neither under 20. Text 40 × 15 gives a 66 × 20 control.
-            Width = CInt(Math.Max(20.0F, textSz.Width + 26.0F))
-            Height = CInt(Math.Max(20.0F, If(textSz.Height = 0.0F, 0.0F, textSz.Height + 2.0F)))
+            Width = CInt(Math.Max(20.0F, textSize.Width + 26.0F))
+            Height = CInt(Math.Max(20.0F, If(textSize.Height = 0.0F, 0.0F, textSize.Height + 2.0F)))
         End If
     End Sub
 

@@ -49,15 +49,15 @@ Namespace WinForms
             If Me.Parent IsNot Nothing Then
                 Me.BackColor = Color.Transparent
 
-                Dim InvalidatedLayer As Integer = Me.Parent.Controls.GetChildIndex(Me)
-                Dim NewMaxDepth As Integer = Me.Parent.Controls.Count - 1
+                Dim ownIndex As Integer = Me.Parent.Controls.GetChildIndex(Me)
+                Dim lastIndex As Integer = Me.Parent.Controls.Count - 1
                 ' Controls at higher indices lie further back in the z-order, so this loop paints
                 ' the farthest sibling first and nearer ones over it.
-                For i As Integer = NewMaxDepth To InvalidatedLayer + 1 Step -1
+                For i As Integer = lastIndex To ownIndex + 1 Step -1
                     Dim c As Control = Me.Parent.Controls(i)
-                    Dim ControlRectangle As Rectangle = c.Bounds
+                    Dim siblingBounds As Rectangle = c.Bounds
 
-                    If ControlRectangle.IntersectsWith(Me.Bounds) Then
+                    If siblingBounds.IntersectsWith(Me.Bounds) Then
                         If c.Visible Then
                             Dim b As Bitmap = New Bitmap(c.Width, c.Height, g)
                             Call c.DrawToBitmap(b, c.ClientRectangle)

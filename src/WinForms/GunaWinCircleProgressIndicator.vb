@@ -9,20 +9,20 @@ Namespace WinForms
     <ToolboxBitmap(GetType(ProgressBar))>
     Partial Public Class GunaWinCircleProgressIndicator
 
-        Private _default_1 As Image
-        Private _default_2 As Image
-        Private _default_3 As Image
-        Private _default_4 As Image
-        Private _default_5 As Image
-        Private _default_6 As Image
-        Private _default_7 As Image
-        Private _default_8 As Image
-        Private _img As Image
-        Private imgBorderRadius As ImageLayout
+        Private _frame1 As Image
+        Private _frame2 As Image
+        Private _frame3 As Image
+        Private _frame4 As Image
+        Private _frame5 As Image
+        Private _frame6 As Image
+        Private _frame7 As Image
+        Private _frame8 As Image
+        Private _backgroundImage As Image
+        Private _backgroundImageLayout As ImageLayout
         Private _font As Font
         Private _foreColor As Color
         Private _brushColor As Color = Color.FromArgb(0, 120, 204)
-        Private ProgIndc As Integer = 0
+        Private _frameIndex As Integer = 0
 
         Public Sub New()
             InitializeComponent()
@@ -45,10 +45,10 @@ Namespace WinForms
         <EditorBrowsable(EditorBrowsableState.Never)>
         Public Shadows Property BackgroundImage As Image
             Get
-                Return _img
+                Return _backgroundImage
             End Get
             Set
-                _img = Value
+                _backgroundImage = Value
             End Set
         End Property
 
@@ -56,10 +56,10 @@ Namespace WinForms
         <EditorBrowsable(EditorBrowsableState.Never)>
         Public Shadows Property BackgroundImageLayout As ImageLayout
             Get
-                Return imgBorderRadius
+                Return _backgroundImageLayout
             End Get
             Set
-                imgBorderRadius = Value
+                _backgroundImageLayout = Value
             End Set
         End Property
 
@@ -109,21 +109,21 @@ Namespace WinForms
         Public Sub updateImage()
             Timer1.Enabled = False
 
-            _default_1 = ImageResizer(
+            _frame1 = ImageResizer(
             ColorOverlay(Resources.Image001, DefaultForeColor, Me._brushColor), Width, Height)
-            _default_2 = ImageResizer(
+            _frame2 = ImageResizer(
             ColorOverlay(Resources.Image002, DefaultForeColor, Me._brushColor), Width, Height)
-            _default_3 = ImageResizer(
+            _frame3 = ImageResizer(
             ColorOverlay(Resources.Image003, DefaultForeColor, Me._brushColor), Width, Height)
-            _default_4 = ImageResizer(
+            _frame4 = ImageResizer(
             ColorOverlay(Resources.Image004, DefaultForeColor, Me._brushColor), Width, Height)
-            _default_5 = ImageResizer(
+            _frame5 = ImageResizer(
             ColorOverlay(Resources.Image005, DefaultForeColor, Me._brushColor), Width, Height)
-            _default_6 = ImageResizer(
+            _frame6 = ImageResizer(
             ColorOverlay(Resources.Image006, DefaultForeColor, Me._brushColor), Width, Height)
-            _default_7 = ImageResizer(
+            _frame7 = ImageResizer(
             ColorOverlay(Resources.Image007, DefaultForeColor, Me._brushColor), Width, Height)
-            _default_8 = ImageResizer(
+            _frame8 = ImageResizer(
             ColorOverlay(Resources.Image008, DefaultForeColor, Me._brushColor), Width, Height)
 
             ' Shows the next frame at once rather than waiting for the first tick.
@@ -134,7 +134,7 @@ Namespace WinForms
         Protected Overrides Sub OnEnabledChanged(e As EventArgs)
             MyBase.OnEnabledChanged(e)
             ' Pausing the timer keeps the current frame on screen. Resuming continues from
-            ' ProgIndc.
+            ' _frameIndex.
             If Me.Enabled Then
                 Timer1.Start()
             Else
@@ -162,40 +162,40 @@ Namespace WinForms
         End Sub
 
         Private Sub changeImage()
-            ' ProgIndc only takes values 0 to 7, because case 7 wraps it back to 0. At the Timer
+            ' _frameIndex only takes values 0 to 7, because case 7 wraps it back to 0. At the Timer
             ' default interval of 100 ms, one full turn takes 8 × 100 = 800 ms.
-            Select Case ProgIndc
+            Select Case _frameIndex
                 Case 0
-                    PictureBox1.Image = _default_1
-                    ProgIndc += 1
+                    PictureBox1.Image = _frame1
+                    _frameIndex += 1
                     Exit Select
                 Case 1
-                    PictureBox1.Image = _default_2
-                    ProgIndc += 1
+                    PictureBox1.Image = _frame2
+                    _frameIndex += 1
                     Exit Select
                 Case 2
-                    PictureBox1.Image = _default_3
-                    ProgIndc += 1
+                    PictureBox1.Image = _frame3
+                    _frameIndex += 1
                     Exit Select
                 Case 3
-                    PictureBox1.Image = _default_4
-                    ProgIndc += 1
+                    PictureBox1.Image = _frame4
+                    _frameIndex += 1
                     Exit Select
                 Case 4
-                    PictureBox1.Image = _default_5
-                    ProgIndc += 1
+                    PictureBox1.Image = _frame5
+                    _frameIndex += 1
                     Exit Select
                 Case 5
-                    PictureBox1.Image = _default_6
-                    ProgIndc += 1
+                    PictureBox1.Image = _frame6
+                    _frameIndex += 1
                     Exit Select
                 Case 6
-                    PictureBox1.Image = _default_7
-                    ProgIndc += 1
+                    PictureBox1.Image = _frame7
+                    _frameIndex += 1
                     Exit Select
                 Case 7
-                    PictureBox1.Image = _default_8
-                    ProgIndc = 0
+                    PictureBox1.Image = _frame8
+                    _frameIndex = 0
                     Exit Select
             End Select
         End Sub

@@ -125,13 +125,13 @@ Namespace WinForms
         ''' The track geometry is fixed and does not follow Size. With a height of 20 and a width of
         ''' 40, the default Size of 40x22 holds it.
         ''' </summary>
-        Private _borderSize As Integer = 20
-        Private _fields As Integer = 40
+        Private _trackHeight As Integer = 20
+        Private _trackWidth As Integer = 40
 
         Private Sub DrawSwitch(ByVal graph As Graphics, ByVal checkedColor As Color, ByVal uncheckedColor As Color)
-            Dim outer As Integer = 1
+            Dim trackTop As Integer = 1
             graph.SmoothingMode = SmoothingMode.AntiAlias
-            Using gp As GraphicsPath = [Lib].GraphicsHelper.RoundRect(New Rectangle(0, outer, _fields - 1, _borderSize - 1), 18)
+            Using gp As GraphicsPath = [Lib].GraphicsHelper.RoundRect(New Rectangle(0, trackTop, _trackWidth - 1, _trackHeight - 1), 18)
                 Using trackBrush As Brush = New SolidBrush(If(Checked, checkedColor, uncheckedColor))
                     graph.FillPath(trackBrush, gp)
                     ' The border uses the track colour at alpha 180.
@@ -144,11 +144,11 @@ Namespace WinForms
                     If _checked Then
                         ' The right thumb sits at x = 40 - (20 - 4) = 24 and is 11x11, so it spans
                         ' 24..35 inside the 39-wide track. The left thumb spans 4..15.
-                        graph.FillEllipse(brush, New Rectangle(_fields - (_borderSize - 4), 5, _borderSize - 9, _borderSize - 9))
-                        If Enabled = False Then graph.FillEllipse(New SolidBrush(Singletons.PaintHelper.BorderColor), New Rectangle(_fields - (_borderSize - 4), 5, _borderSize - 9, _borderSize - 9))
+                        graph.FillEllipse(brush, New Rectangle(_trackWidth - (_trackHeight - 4), 5, _trackHeight - 9, _trackHeight - 9))
+                        If Enabled = False Then graph.FillEllipse(New SolidBrush(Singletons.PaintHelper.BorderColor), New Rectangle(_trackWidth - (_trackHeight - 4), 5, _trackHeight - 9, _trackHeight - 9))
                     Else
-                        graph.FillEllipse(brush, New Rectangle(4, 5, _borderSize - 9, _borderSize - 9))
-                        If Enabled = False Then graph.FillEllipse(New SolidBrush(Singletons.PaintHelper.BorderColor), New Rectangle(4, 5, _borderSize - 9, _borderSize - 9))
+                        graph.FillEllipse(brush, New Rectangle(4, 5, _trackHeight - 9, _trackHeight - 9))
+                        If Enabled = False Then graph.FillEllipse(New SolidBrush(Singletons.PaintHelper.BorderColor), New Rectangle(4, 5, _trackHeight - 9, _trackHeight - 9))
                     End If
                 End Using
 
