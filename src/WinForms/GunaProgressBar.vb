@@ -302,7 +302,7 @@ Namespace WinForms
             ControlInitializer.Initialize()
             ' SupportsTransparentBackColor must be set, otherwise assigning Color.Transparent in
             ' the Radius setter is rejected by Control.
-            SetStyle(DirectCast((ControlStyles.UserPaint Or ControlStyles.SupportsTransparentBackColor), ControlStyles), True)
+            SetStyle(ControlStyles.UserPaint Or ControlStyles.SupportsTransparentBackColor, True)
             DoubleBuffered = True
 
             TM = New Timer()
