@@ -795,8 +795,6 @@ Namespace WinForms
                 End If
             End If
 
-            ' The edge colour is passed first and the body colour second. Inside DrawBackground,
-            ' fill_color therefore holds the edge colour and border_color holds the body colour.
             DrawBackground(g, edgeColor, fillColor)
 
             If _Radius = 0 Then
